@@ -496,7 +496,7 @@ Public Class UserAuth
 						UsePassword = Password
 
 						Select Case ValidateUserMust(UserName, UsePassword, _UserData, Domain)
-							Case Is = ITerminalIdenty.IdentyRetrunvals.retLogOn
+							Case Is = ITerminalIdenty.IdentyRetrunvals.ResultSuccessful
 								Dim UserID As Integer = GetAuthUserID()
 
 								If UserID > 0 Then
@@ -525,7 +525,7 @@ Public Class UserAuth
 
 						If String.IsNullOrEmpty(CurrentUser.UseDirectAuthTemplate) = False AndAlso IsExternalValidate() Then
 							Select Case ValidateUser(UserName, UsePassword, CurrentUser.UseDirectAuthTemplate, _UserData, Domain)
-								Case Is = ITerminalIdenty.IdentyRetrunvals.retLogOn
+								Case Is = ITerminalIdenty.IdentyRetrunvals.ResultSuccessful
 									LogonDomain = Domain
 								Case Else
 									LogonDeniedText = SR.GetString("ALogin_LoginFailed_Info1")
@@ -789,12 +789,12 @@ Public Class UserAuth
 						Dim retToken As ITerminalTokenValidation.TokenRetrunvals = CurrentTokenWorker.Worker.ValidateToken(New Guid(CurrentSession.InternalSessionID), mapper, LogonUserData.WebID, CurrentSession.LogonUser, CurrentSession.LogonPassword, Token, _UserData)
 						mapper = Nothing
 						Select Case retToken
-							Case ITerminalTokenValidation.TokenRetrunvals.retLogOn
+							Case ITerminalTokenValidation.TokenRetrunvals.ResultSuccessful
 								LogonDeniedCode = 0
 								CurrentSession.WaitForToken = 0
 								Waittoken = 0
 								Return True
-							Case ITerminalTokenValidation.TokenRetrunvals.retNeedMoreToken
+							Case ITerminalTokenValidation.TokenRetrunvals.ResultToken
 								LogonDeniedText = SR.GetString("SD_Proc_AuthenticationToken")
 								LogonDeniedCode = 13
 								Try
@@ -808,7 +808,7 @@ Public Class UserAuth
 								End Try
 
 								Return False
-							Case ITerminalTokenValidation.TokenRetrunvals.retError
+							Case ITerminalTokenValidation.TokenRetrunvals.ResultError
 								LogonDeniedText = SR.GetString("ALogin_LoginFailed_Info")
 								LogonDeniedCode = 14
 								Try
@@ -901,7 +901,7 @@ Public Class UserAuth
 	''' <remarks></remarks>
 	Public Function ValidateUser(ByVal UserName As String, ByVal Password As String, ByVal AuthProvider As String, ByVal UserData As String, ByRef Domain As String) As ITerminalIdenty.IdentyRetrunvals
 		Try
-			Dim rID As ITerminalIdenty.IdentyRetrunvals = ITerminalIdenty.IdentyRetrunvals.retCanceled
+			Dim rID As ITerminalIdenty.IdentyRetrunvals = ITerminalIdenty.IdentyRetrunvals.ResultError
 
 			For Each auth As AuthClass In _Authworker
 				If auth.Worker IsNot Nothing AndAlso auth.Name = AuthProvider Then
@@ -909,7 +909,7 @@ Public Class UserAuth
 					rID = auth.Worker.ValidateUser(Userpropertymapper, UserName, Password, UserData)
 					Userpropertymapper = Nothing
 
-					If rID = ITerminalIdenty.IdentyRetrunvals.retLogOn Then
+					If rID = ITerminalIdenty.IdentyRetrunvals.ResultSuccessful Then
 						Domain = auth.Worker.UsedDomainName
 						_AuthExternInterface = auth.Worker
 						Exit For
@@ -919,7 +919,7 @@ Public Class UserAuth
 
 			Return rID
 		Catch
-			Return ITerminalIdenty.IdentyRetrunvals.retCanceled
+			Return ITerminalIdenty.IdentyRetrunvals.ResultError
 		End Try
 	End Function
 
@@ -946,7 +946,7 @@ Public Class UserAuth
 						For i As Integer = 0 To IdentyTypes.Length - 1
 							Dim controlType As Type = IdentyTypes(i)
 
-							If controlType.GetInterface("IdentyInterface.ITerminalIdenty", True) IsNot Nothing Then
+							If controlType.GetInterface("TORBELIO.Terminal.IdentyInterface.ITerminalIdenty", True) IsNot Nothing Then
 								Aclass = DirectCast(loadedAssembly.CreateInstance(controlType.FullName), ITerminalIdenty)
 
 								If Aclass IsNot Nothing Then
@@ -986,7 +986,7 @@ Public Class UserAuth
 	''' <remarks></remarks>
 	Public Function ValidateUserMust(ByVal UserName As String, ByVal Password As String, ByVal Userdata As String, ByRef Domain As String) As ITerminalIdenty.IdentyRetrunvals
 		Try
-			Dim rID As ITerminalIdenty.IdentyRetrunvals = ITerminalIdenty.IdentyRetrunvals.retCanceled
+			Dim rID As ITerminalIdenty.IdentyRetrunvals = ITerminalIdenty.IdentyRetrunvals.ResultError
 
 			For Each auth As AuthClass In _Authworker
 				If auth.Worker IsNot Nothing AndAlso auth.Must = True Then
@@ -994,7 +994,7 @@ Public Class UserAuth
 					rID = auth.Worker.ValidateUser(Userpropertymapper, UserName, Password, Userdata)
 					Userpropertymapper = Nothing
 
-					If rID = ITerminalIdenty.IdentyRetrunvals.retLogOn Then
+					If rID = ITerminalIdenty.IdentyRetrunvals.ResultSuccessful Then
 						Domain = auth.Worker.UsedDomainName
 						_AuthExternInterface = auth.Worker
 						Exit For
@@ -1004,7 +1004,7 @@ Public Class UserAuth
 
 			Return rID
 		Catch
-			Return ITerminalIdenty.IdentyRetrunvals.retCanceled
+			Return ITerminalIdenty.IdentyRetrunvals.ResultError
 		End Try
 	End Function
 
@@ -1104,7 +1104,7 @@ Public Class UserAuth
 						For i As Integer = 0 To IdentyTypes.Length - 1
 							Dim controlType As Type = IdentyTypes(i)
 
-							If controlType.GetInterface("IdentyInterface.ITerminalTokenValidation", True) IsNot Nothing Then
+							If controlType.GetInterface("TORBELIO.Terminal.IdentyInterface.ITerminalTokenValidation", True) IsNot Nothing Then
 								currTokenVal = DirectCast(loadedAssembly.CreateInstance(controlType.FullName), ITerminalTokenValidation)
 
 								If currTokenVal IsNot Nothing Then

@@ -13,7 +13,7 @@ Partial Public Class WebMapper
 
     Public Function ValidateUser(ByVal UserName As String, ByVal Password As String, ByVal AuthProvider As String, ByVal UserData As String, ByRef Domain As String) As IdentyInterface.ITerminalIdenty.IdentyRetrunvals
         Try
-            Dim Ret As IdentyInterface.ITerminalIdenty.IdentyRetrunvals = IdentyInterface.ITerminalIdenty.IdentyRetrunvals.LoginFailure
+            Dim Ret As IdentyInterface.ITerminalIdenty.IdentyRetrunvals = IdentyInterface.ITerminalIdenty.IdentyRetrunvals.ResultFail
             ' A null list throws here and is caught below, giving LoginFailure. With no entry
             ' of the requested name, LoginFailure is returned as well.
             For Each aut In __TokenAuth
@@ -24,7 +24,7 @@ Partial Public Class WebMapper
                 Dim UserProperty As New UserProperty
                 Ret = aut.Worker.ValidateUser(UserProperty, UserName, Password, UserData)
                 UserProperty = Nothing
-                If Ret = IdentyInterface.ITerminalIdenty.IdentyRetrunvals.LoginSuccess Then
+                If Ret = IdentyInterface.ITerminalIdenty.IdentyRetrunvals.ResultSuccessful Then
                     ' Domain is written only on success. Otherwise the caller's value stays
                     ' unchanged.
                     Domain = aut.Worker.UsedDomainName
@@ -37,7 +37,7 @@ Partial Public Class WebMapper
             Return Ret
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)
-            Return IdentyInterface.ITerminalIdenty.IdentyRetrunvals.LoginFailure
+            Return IdentyInterface.ITerminalIdenty.IdentyRetrunvals.ResultFail
         End Try
     End Function
 

@@ -177,7 +177,7 @@ Partial Public Class WebMapper
                                 If Not String.IsNullOrEmpty(StringSeperator(1)) Then
 
                                     Select Case ValidateUserMust(User, PassWord, LocalIP, Domain)
-                                        Case ITerminalIdenty.IdentyRetrunvals.Succesfull
+                                        Case ITerminalIdenty.IdentyRetrunvals.ResultSuccessful
                                             Dim AuthUserID As Integer = GetAuthUserID()
                                             ' An ID of 0 or below leaves tmpUser as Nothing,
                                             ' which ends in denial 20.
@@ -208,7 +208,7 @@ Partial Public Class WebMapper
                                         ' non-success result is denied with code 1.
                                         If Not String.IsNullOrEmpty(tmpUser.UseDirectAuthTemplate) AndAlso IsExternalValidate() Then
                                             Select Case ValidateUser(User, PassWord, tmpUser.UseDirectAuthTemplate, LocalIP, Domain)
-                                                Case ITerminalIdenty.IdentyRetrunvals.Succesfull
+                                                Case ITerminalIdenty.IdentyRetrunvals.ResultSuccessful
                                                 Case Else
                                                     Logger("Code1001", "Denied")
                                                     Logger("Code1094", DeniedText_WrongPass)
@@ -344,9 +344,9 @@ Partial Public Class WebMapper
                                                     UserPro = Nothing
                                                     Select Case TokenResult
 
-                                                        Case ITerminalTokenValidation.TokenRetrunvals.OK
+                                                        Case ITerminalTokenValidation.TokenRetrunvals.ResultSuccessful
                                                             TokenState = False
-                                                        Case ITerminalTokenValidation.TokenRetrunvals.NoToken
+                                                        Case ITerminalTokenValidation.TokenRetrunvals.ResultFail
                                                             Logger("Code1001", "Denied")
                                                             Logger("Code1094", DeniedText_WrongToken2)
                                                             ResultUserLogon(User, tmpUser.ID, 51)
@@ -364,7 +364,7 @@ Partial Public Class WebMapper
                                                             Exit Sub
                                                         ' A process fault denies without calling
                                                         ' ResultUserLogon, unlike the NoToken case.
-                                                        Case ITerminalTokenValidation.TokenRetrunvals.FaultProcess
+                                                        Case ITerminalTokenValidation.TokenRetrunvals.ResultError
                                                             Logger("Code1001", "Denied")
                                                             Logger("Code1094", DeniedText_TokenSystemError)
                                                             Try

@@ -117,7 +117,7 @@ Partial Public Class WebMapper
 
 
                             Select Case ChangeUserPassword(id, TSUser.OrginLastLogonUser, Username, NewPass, TSUser.UseDirectAuthTemplate, HASH, errstring)
-                                Case IdentyInterface.ITerminalIdenty.IdentyRetrunvals.Successfull
+                                Case IdentyInterface.ITerminalIdenty.IdentyRetrunvals.ResultSuccessful
                                     WriteDebugLog(ST(4683), ST(4694))
                                 Case IdentyInterface.ITerminalIdenty.IdentyRetrunvals.PasswordExpirng
                                     WriteDebugLog(ST(4683), ST(4705))

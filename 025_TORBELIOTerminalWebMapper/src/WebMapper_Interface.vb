@@ -186,14 +186,14 @@ Partial Public Class WebMapper
 
     Public Function ValidateUserMust(ByVal UserName As String, ByVal Password As String, ByVal UserData As String, ByRef Domain As String) As ITerminalIdenty.IdentyRetrunvals
         Try
-            Dim ret As ITerminalIdenty.IdentyRetrunvals = ITerminalIdenty.IdentyRetrunvals.IRUnknown
+            Dim ret As ITerminalIdenty.IdentyRetrunvals = ITerminalIdenty.IdentyRetrunvals.ResultError
             For Each c As ExternalValidateEntry In ca9efcecf34cfb357c4e25f0f16e190e3
                 If Not c.Worker Is Nothing Then
                     If c.Must Then
                         Dim cIdentyUser As New IdentyUserProperty()
                         ret = c.Worker.ValidateUser(cIdentyUser, UserName, Password, UserData)
                         cIdentyUser = Nothing
-                        If ret = ITerminalIdenty.IdentyRetrunvals.IRValidated Then
+                        If ret = ITerminalIdenty.IdentyRetrunvals.ResultSuccessful Then
                             Domain = c.Worker.UsedDomainName
                             cf85406424f685b9b7b8909c8909b59b8 = c.Worker
                             Exit For
@@ -203,25 +203,25 @@ Partial Public Class WebMapper
             Next
             Return ret
         Catch ex As Exception
-            Return ITerminalIdenty.IdentyRetrunvals.IRUnknown
+            Return ITerminalIdenty.IdentyRetrunvals.ResultError
         End Try
     End Function
 
     Public Function ChangeUserPassword(ByVal UserProperty As ITerminalUserProperty, ByVal UserName As String, ByVal OldPassword As String, ByVal Password As String, ByVal AuthProvider As String, ByVal UserData As String, ByRef Domain As String) As ITerminalIdenty.IdentyRetrunvals
         Try
-            Dim ret As ITerminalIdenty.IdentyRetrunvals = ITerminalIdenty.IdentyRetrunvals.IRUnknown
+            Dim ret As ITerminalIdenty.IdentyRetrunvals = ITerminalIdenty.IdentyRetrunvals.ResultError
             For Each c As ExternalValidateEntry In ca9efcecf34cfb357c4e25f0f16e190e3
                 If Not c.Worker Is Nothing Then
                     If c.Name = AuthProvider Then
                         If c.Worker.SupportsPasswordChanged Then
                             ret = c.Worker.ChangeUserPassword(UserProperty, UserName, OldPassword, Password, UserData)
-                            If ret = ITerminalIdenty.IdentyRetrunvals.IRValidated Then
+                            If ret = ITerminalIdenty.IdentyRetrunvals.ResultSuccessful Then
                                 Domain = c.Worker.UsedDomainName
                                 cf85406424f685b9b7b8909c8909b59b8 = c.Worker
                                 Exit For
                             End If
                         Else
-                            Return ITerminalIdenty.IdentyRetrunvals.IRNotSupported
+                            Return ITerminalIdenty.IdentyRetrunvals.NotSupported
                         End If
                     End If
                 End If
@@ -229,7 +229,7 @@ Partial Public Class WebMapper
             Return ret
         Catch ex As Exception
             System.Diagnostics.Trace.WriteLine(ex.ToString)
-            Return ITerminalIdenty.IdentyRetrunvals.IRUnknown
+            Return ITerminalIdenty.IdentyRetrunvals.ResultError
         End Try
     End Function
 #End Region

@@ -156,9 +156,9 @@ Public Class Page_Login
                     If Not IsNothing(MasterPage.UserAuth.CurrentTokenWorker) Then
                         Dim SessionID As Guid = New Guid(MasterPage.UserAuth.CurrentSession.InternalSessionID)
                         Dim LCID As Integer = Globalization.CultureInfo.CurrentCulture.LCID
-                        TxtCtrlTitle.DirectText = MasterPage.UserAuth.CurrentTokenWorker.Worker.TokenText(SessionID, Terminal.IdentyInterface.ITerminalTokenValidation.TokenTexts.Title, LCID)
-                        TxtCtrlDesc.DirectText = MasterPage.UserAuth.CurrentTokenWorker.Worker.TokenText(SessionID, Terminal.IdentyInterface.ITerminalTokenValidation.TokenTexts.Description, LCID)
-                        TxtCtrlTxtToken.DirectText = MasterPage.UserAuth.CurrentTokenWorker.Worker.TokenText(SessionID, Terminal.IdentyInterface.ITerminalTokenValidation.TokenTexts.Token, LCID)
+                        TxtCtrlTitle.DirectText = MasterPage.UserAuth.CurrentTokenWorker.Worker.TokenText(SessionID, Terminal.IdentyInterface.ITerminalTokenValidation.TokenTexts.TextTitle, LCID)
+                        TxtCtrlDesc.DirectText = MasterPage.UserAuth.CurrentTokenWorker.Worker.TokenText(SessionID, Terminal.IdentyInterface.ITerminalTokenValidation.TokenTexts.TextDescription, LCID)
+                        TxtCtrlTxtToken.DirectText = MasterPage.UserAuth.CurrentTokenWorker.Worker.TokenText(SessionID, Terminal.IdentyInterface.ITerminalTokenValidation.TokenTexts.TextLabel, LCID)
                         TokenWebData = New TokenWeb
                         TokenWebData.TokenPlugin = MasterPage.UserAuth.CurrentTokenWorker.Worker
                         TokenWebData.Index = MasterPage.UserAuth.CurrentTokenWorker.Index
