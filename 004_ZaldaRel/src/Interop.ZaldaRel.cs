@@ -4,7 +4,7 @@ namespace ZaldaRel {
   /// Tracks event subscribers for the component's connection point; Init must run before any
   /// connection point use.
   /// </summary>
-  internal sealed class _IAISControlDataEvents_EventProvider : _IAISControlDataEvents_Event, System.IDisposable {
+  internal sealed partial class _IAISControlDataEvents_EventProvider : _IAISControlDataEvents_Event, System.IDisposable {
     private void Init() {
       System.Runtime.InteropServices.ComTypes.IConnectionPoint tmp = default(System.Runtime.InteropServices.ComTypes.IConnectionPoint);
       System.Guid tmp0 = default(System.Guid);
@@ -48,7 +48,7 @@ namespace ZaldaRel {
     }
     
     public void Dispose() {
-      this.Finalize();
+      this.UnadviseAll();
       System.GC.SuppressFinalize(this);
     }
   }

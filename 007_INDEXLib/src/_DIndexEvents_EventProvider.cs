@@ -287,7 +287,7 @@ namespace INDEXLib
 
         public void Dispose()// IDisposable
         {
-            Finalize();
+            UnadviseAll();
             // Finalization is suppressed after Finalize has run, so the cleanup does not run again
             // from the finalizer thread.
             GC.SuppressFinalize(this);
