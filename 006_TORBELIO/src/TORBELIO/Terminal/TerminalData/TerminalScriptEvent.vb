@@ -257,7 +257,7 @@ Public Class TerminalScriptEvent
         Select Case ScriptType
             Case TerminalScript.ScriptTypes.TerminalServer
                 ts = TerminalScript.GetScriptsForServer(ParentID, EventType)
-            Case TerminalScript.ScriptTypes.User
+            Case TerminalScript.ScriptTypes.UserSystem
                 ts = TerminalScript.GetScriptsForUser(ParentID, EventType)
         End Select
         If ts IsNot Nothing AndAlso ts.ScriptEventEnable Then
