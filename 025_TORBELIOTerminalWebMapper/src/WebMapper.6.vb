@@ -111,347 +111,46 @@ Friend Class DataHandlerMapper
 End Class
 
 ''' <summary>
-''' Handles the Terminal Sql commands
-''' </summary>
-''' <remarks></remarks>
-Friend Class DataHandler
-    Implements IDisposable
-    ''' <summary>
-    ''' holds the prarameter
-    ''' </summary>
-    ''' <remarks></remarks>
-    Private _Prarameter As Dictionary(Of String, Object)
-
-#Region "Constructor"
-    ''' <summary>
-    ''' Initializes a new instance of the DataHandler class.
-    ''' </summary>
-    ''' <remarks></remarks>
-    Public Sub New()
-        _CommandType = Data.CommandType.StoredProcedure
-        _CommandText = ""
-        _Prarameter = New Dictionary(Of String, Object)()
-    End Sub
-
-#End Region 'Constructor
-
-#Region "Public Properties"
-    Private _CommandType As CommandType
-    Private _CommandText As String
-
-    ''' <summary>
-    '''     Returns or Sets the CommandType
-    ''' </summary>
-    ''' <remarks></remarks>
-    Public Property CommandType() As CommandType
-        Get
-            Return _CommandType
-        End Get
-        Set(ByVal value As CommandType)
-            _CommandType = value
-        End Set
-    End Property
-    ''' <summary>
-    '''     Returns or Sets the CommandText
-    ''' </summary>
-    ''' <remarks></remarks>
-    Public Property CommandText() As String
-        Get
-            Return _CommandText
-        End Get
-        Set(ByVal value As String)
-            _CommandText = value
-        End Set
-    End Property
-    ''' <summary>
-    '''     Gets the Prarameter
-    ''' </summary>
-    ''' <remarks></remarks>
-    Public ReadOnly Property Prarameter() As Dictionary(Of String, Object)
-        Get
-            Return _Prarameter
-        End Get
-    End Property
-
-#End Region 'Public Properties
-
-#Region "Public Methods"
-    ''' <summary>
-    ''' Executes a Sql Command with Reader
-    ''' </summary>
-    ''' <returns></returns>
-    ''' <remarks></remarks>
-    Public Function ExecuteReader() As DataTable
-        Dim myResult As New DataTable("DATA")
-        Dim pCMD As System.Data.SqlClient.SqlCommand = Nothing
-        Dim pConnection As System.Data.SqlClient.SqlConnection = Nothing
-        Dim prdrOn As System.Data.IDataReader = Nothing
-        Try
-            If Not (String.IsNullOrEmpty(Me.CommandText)) Then
-                If pConnection Is Nothing Then
-                    'Try Standart Connection
-                    Try
-                        'Set Connecttimeout
-                        Dim cs As New SqlClient.SqlConnectionStringBuilder(TermSQLConnection.DefaultConnectionString)
-                        cs.ConnectTimeout = TermSQLConnection.DefaultConnectTimeOut
-                        pConnection = New SqlClient.SqlConnection(cs.ToString())
-                        pConnection.Open()
-                    Catch SQLEx As SqlClient.SqlException
-                        If Not (pConnection Is Nothing) Then
-                            pConnection.Dispose()
-                            pConnection = Nothing
-                        End If
-                        If Not String.IsNullOrEmpty(TermSQLConnection.AlternateConnectionString) Then
-                            pConnection = New SqlClient.SqlConnection(TermSQLConnection.AlternateConnectionString)
-                            pConnection.Open()
-                        End If
-                    End Try
-                End If
-                If Not pConnection Is Nothing Then
-                    If pConnection.State = ConnectionState.Open Then
-                        pCMD = New SqlClient.SqlCommand(
-                            Me.CommandText, pConnection)
-                        pCMD.CommandType = Me.CommandType
-                        'Add the Prarameters
-                        For Each prm As String In Me._Prarameter.Keys
-                            pCMD.Parameters.AddWithValue(prm, Me._Prarameter(prm))
-                        Next
-                        'Execute the command
-                        prdrOn = DirectCast(pCMD.ExecuteReader(), IDataReader)
-                        If Not (prdrOn Is Nothing) Then
-                            myResult.Load(prdrOn)
-                        End If
-                    End If
-                End If
-            End If
-
-        Finally
-            'Close all open connections
-            If Not prdrOn Is Nothing Then
-                prdrOn.Close()
-                prdrOn.Dispose()
-                prdrOn = Nothing
-            End If
-            If Not pCMD Is Nothing Then
-                pCMD.Dispose()
-                pCMD = Nothing
-            End If
-            If Not pConnection Is Nothing Then
-                pConnection.Close()
-                pConnection.Dispose()
-                pConnection = Nothing
-            End If
-        End Try
-        Return myResult
-    End Function
-    ''' <summary>
-    ''' Executes a Sql Command with nquerry
-    ''' </summary>
-    ''' <remarks></remarks>
-    Public Function ExecuteNonQuery() As Integer
-        Dim myReturnvalue As Integer = 0
-        Dim pCMD As System.Data.SqlClient.SqlCommand = Nothing
-        Dim pConnection As System.Data.SqlClient.SqlConnection = Nothing
-        Try
-            If Not (String.IsNullOrEmpty(Me.CommandText)) Then
-
-                If pConnection Is Nothing Then
-                    'Try Standart Connection
-                    Try
-                        'Set Connecttimeout
-                        Dim cs As New SqlClient.SqlConnectionStringBuilder(TermSQLConnection.DefaultConnectionString)
-                        cs.ConnectTimeout = TermSQLConnection.DefaultConnectTimeOut
-                        pConnection = New SqlClient.SqlConnection(cs.ToString())
-                        pConnection.Open()
-                    Catch SQLEx As SqlClient.SqlException
-                        If Not (pConnection Is Nothing) Then
-                            pConnection.Dispose()
-                            pConnection = Nothing
-                        End If
-                        If Not String.IsNullOrEmpty(TermSQLConnection.AlternateConnectionString) Then
-                            pConnection = New SqlClient.SqlConnection(TermSQLConnection.AlternateConnectionString)
-                            pConnection.Open()
-                        End If
-                    End Try
-                End If
-                If Not pConnection Is Nothing Then
-                    If pConnection.State = ConnectionState.Open Then
-                        pCMD = New SqlClient.SqlCommand(
-                            Me.CommandText, pConnection)
-                        pCMD.CommandType = Me.CommandType
-                        'Add the Prarameters
-                        For Each prm As String In Me._Prarameter.Keys
-                            pCMD.Parameters.AddWithValue(prm, Me._Prarameter(prm))
-                        Next
-
-                        'Execute the command
-                        myReturnvalue = pCMD.ExecuteNonQuery()
-                    End If
-                End If
-            End If
-        Finally
-            'Close all open connections
-            If Not pCMD Is Nothing Then
-                pCMD.Dispose()
-                pCMD = Nothing
-            End If
-            If Not pConnection Is Nothing Then
-                pConnection.Close()
-                pConnection.Dispose()
-                pConnection = Nothing
-            End If
-        End Try
-        Return myReturnvalue
-    End Function
-
-    ''' <summary>
-    ''' Executes a Sql Command with scalar
-    ''' </summary>
-    ''' <returns></returns>
-    ''' <remarks></remarks>
-    Public Function ExecuteScalar() As Object
-        Dim myReturnValue As Object = Nothing
-        Dim pCMD As System.Data.SqlClient.SqlCommand = Nothing
-        Dim pConnection As System.Data.SqlClient.SqlConnection = Nothing
-        Try
-            If Not (String.IsNullOrEmpty(Me.CommandText)) Then
-
-                If pConnection Is Nothing Then
-                    'Try Standart Connection
-                    Try
-                        'Set Connecttimeout
-                        Dim cs As New SqlClient.SqlConnectionStringBuilder(TermSQLConnection.DefaultConnectionString)
-                        cs.ConnectTimeout = TermSQLConnection.DefaultConnectTimeOut
-                        pConnection = New SqlClient.SqlConnection(cs.ToString())
-                        pConnection.Open()
-                    Catch SQLEx As SqlClient.SqlException
-                        If Not (pConnection Is Nothing) Then
-                            pConnection.Dispose()
-                            pConnection = Nothing
-                        End If
-                        If Not String.IsNullOrEmpty(TermSQLConnection.AlternateConnectionString) Then
-                            pConnection = New SqlClient.SqlConnection(TermSQLConnection.AlternateConnectionString)
-                            pConnection.Open()
-                        End If
-                    End Try
-                End If
-                If Not pConnection Is Nothing Then
-                    If pConnection.State = ConnectionState.Open Then
-                        pCMD = New SqlClient.SqlCommand(
-                            Me.CommandText, pConnection)
-                        pCMD.CommandType = Me.CommandType
-                        'Add the Prarameters
-                        For Each prm As String In Me._Prarameter.Keys
-                            pCMD.Parameters.AddWithValue(prm, Me._Prarameter(prm))
-                        Next
-
-                        'Execute the command
-                        myReturnValue = pCMD.ExecuteScalar()
-                    End If
-                End If
-            End If
-
-        Finally
-            'Close all open connections
-            If Not pCMD Is Nothing Then
-                pCMD.Dispose()
-                pCMD = Nothing
-            End If
-            If Not pConnection Is Nothing Then
-                pConnection.Close()
-                pConnection.Dispose()
-                pConnection = Nothing
-            End If
-        End Try
-        Return myReturnValue
-    End Function
-
-
-#End Region 'Public Methods
-
-#Region "IDisposable Support "
-    ' IDisposable
-    Private disposedValue As Boolean
-
-    ''' <summary>
-    ''' Disposes object
-    ''' </summary>
-    ''' <remarks></remarks>
-    Protected Overridable Sub Dispose(ByVal disposing As Boolean)
-        If Not Me.disposedValue Then
-            If disposing Then
-                ' Dispose other managed resources.
-            End If
-        End If
-        Me.disposedValue = True
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        ' Do not change this code.  Put cleanup code in Dispose(ByVal disposing As Boolean) above.
-        Dispose(True)
-        GC.SuppressFinalize(Me)
-    End Sub
-#End Region
-
-End Class
-
-''' <summary>
 ''' Terminalsql Connection
 ''' </summary>
 ''' <remarks></remarks>
 Friend Class TermSQLConnection
-    ''' <summary>
-    ''' holds the Default ConnectionString
-    ''' </summary>
-    ''' <remarks></remarks>
-    Private Shared _DefaultConnectionString As String = String.Empty
-    ''' <summary>
-    ''' holds the Alt Connectionstr
-    ''' </summary>
-    ''' <remarks></remarks>
-    Private Shared _AlternateConnectionString As String = String.Empty
-    ''' <summary>
-    '''     The default Connecttimeout for SQlConnection
-    ''' </summary>
-    ''' <remarks></remarks>
-    Private Shared _DBDefaultTimeout As Integer = 5000
-
     '''  <summary>
     '''     Clears Data
     '''  </summary>
     '''  <remarks></remarks>
     Friend Shared Sub Clear()
-        _DBDefaultTimeout = 5
-        _AlternateConnectionString = String.Empty
-        _DefaultConnectionString = String.Empty
+        Connection.DefaultConnectTimeOut = 5
+        Connection.AlternateConnectionString = String.Empty
+        Connection.DefaultConnectionString = String.Empty
     End Sub
     '''  <summary>
     '''     Read from Settings
     '''  </summary>
     '''  <remarks></remarks>
     Friend Shared Sub Read()
-        _DefaultConnectionString = WebMapper.SettingsTerm.DBConnectstring
-        _AlternateConnectionString = WebMapper.SettingsTerm.DBConnectstring
-        _DBDefaultTimeout = WebMapper.SettingsTerm.DBConnectTimeOut
+        Connection.DefaultConnectionString = WebMapper.SettingsTerm.DBConnectstring
+        Connection.AlternateConnectionString = WebMapper.SettingsTerm.DBConnectstringAlternate
+        Connection.DefaultConnectTimeOut = WebMapper.SettingsTerm.DBConnectTimeOut
     End Sub
     Public Shared ReadOnly Property DefaultConnectionString() As String
         Get
-            If String.IsNullOrEmpty(_DefaultConnectionString) Then
+            If String.IsNullOrEmpty(Connection.DefaultConnectionString) Then
                 Read()
             End If
-            Return _DefaultConnectionString
+            Return Connection.DefaultConnectionString
         End Get
     End Property
     Public Shared ReadOnly Property AlternateConnectionString() As String
         Get
-            Return _AlternateConnectionString
+            Return Connection.AlternateConnectionString
 
         End Get
     End Property
 
     Public Shared ReadOnly Property DefaultConnectTimeOut As Integer
         Get
-            Return _DBDefaultTimeout
+            Return Connection.DefaultConnectTimeOut
         End Get
     End Property
 End Class
