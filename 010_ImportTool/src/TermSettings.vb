@@ -452,20 +452,20 @@ Public Class TermSettings
         End Get
     End Property
 
-    Public ReadOnly Property LoaderExeName As Boolean
+    Public ReadOnly Property LoaderExeName As String
         Get
             Return _LoaderExeName
         End Get
     End Property
 
-    Public ReadOnly Property LoaderCompanyName As Boolean
+    Public ReadOnly Property LoaderCompanyName As String
         Get
             Return _LoaderCompanyName
         End Get
     End Property
 
 
-    Public ReadOnly Property LoaderExeTemplatePath As Boolean
+    Public ReadOnly Property LoaderExeTemplatePath As String
         Get
             Return _LoaderExeTemplatePath
         End Get
@@ -643,7 +643,7 @@ Public Class TermSettings
     End Property
 
 
-    Friend Property IntSetting(Region As String, Key As String, DefaultValue As String) As String
+    Friend Property IntSetting(Region As String, Key As String, Optional DefaultValue As String = "") As String
         Get
             If _ini IsNot Nothing AndAlso Not String.IsNullOrEmpty(Region) AndAlso Not String.IsNullOrEmpty(Key) AndAlso DefaultValue IsNot Nothing Then
                 Return _ini(Region)(Key, DefaultValue)
@@ -987,7 +987,7 @@ Public Class TermSettings
         Dim LanguageList As String = _ini.Global("Languages", "").Trim
         If Not String.IsNullOrEmpty(LanguageList) Then
             Dim allLanguages() As String
-            allLanguages = LanguageList.Split(",", StringSplitOptions.RemoveEmptyEntries)
+            allLanguages = LanguageList.Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries)
             Dim StringData As String = ""
             Dim strName As String
             For Each strName In allLanguages
@@ -1048,7 +1048,7 @@ Public Class TermSettings
 
             If String.IsNullOrEmpty(ProxyServer) = False Then
                 If IsEnctrypted(ProxyServer) Then
-                    _ini("License")("ProxyServer") = ""
+                    ProxyServer = ValueEncoded(ProxyServer)
                     _ini.Save()
                 End If
             End If

@@ -38,7 +38,7 @@ Partial Public Class WebMapper
         Else
             _Settings = New TermSettings(System.Web.Configuration.WebConfigurationManager.AppSettings(ST(11138)), ST(11194))
         End If
-        _Settings.NotifySettingsChange = AddressOf TermSettings_Change
+        _Settings.DataNewloadHandler = AddressOf TermSettings_Change
         _Settings.WatchChanges = True
         If Guid.Empty.Equals(TORBELIO.Terminal.TerminalData.Connection.AccessKey) Then
             Connection.AccessKey = New Guid(ST(3596))

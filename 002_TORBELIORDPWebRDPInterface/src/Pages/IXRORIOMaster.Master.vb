@@ -211,7 +211,7 @@ Public Partial Class VELDATECMasterPage
             Server_Control.ClientDownloadUrl = IIf(TermSettings.ClientAccessUrl.EndsWith("/"), TermSettings.ClientAccessUrl, TermSettings.ClientAccessUrl & "/") & "pcsui/AutoSetup/" & UserAuth.UserSetupID.ToString("D")
             If UserAuth.Waittoken = 0 Then
 
-               If (SettingsTerm.WebFlag And TORBELIO.RDPWeb.RDPInterface.TermSettings.WebFlags.DoNotAllowPasswordChange) Then
+               If (SettingsTerm.WebFlag And TORBELIO.Terminal.TerminalData.TermSettings.WebFlags.DoNotAllowPasswordChange) Then
                   Server_Control.ShowAccount = False
                Else
                   If UserAuth.LogonUserData IsNot Nothing Then
@@ -268,7 +268,7 @@ Public Partial Class VELDATECMasterPage
    End Function
 
    Public Function ShowClientDownload() As Boolean
-      If (TermSettings.WebFlag And TORBELIO.RDPWeb.RDPInterface.TermSettings.WebFlags.DoNotShowClientDownload) Then
+      If (TermSettings.WebFlag And TORBELIO.Terminal.TerminalData.TermSettings.WebFlags.DoNotShowClientDownload) Then
          ShowClientDownload = False
       Else
          ShowClientDownload = True

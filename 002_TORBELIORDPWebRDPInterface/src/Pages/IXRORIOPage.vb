@@ -160,19 +160,19 @@ Public Class IXRORIOPage
     ''' </summary>
     Friend NoShowPasswordSend As Boolean = False
     Public Function ShowPasswordSend() As Boolean
-        If (TermSettings.WebFlag And TORBELIO.RDPWeb.RDPInterface.TermSettings.WebFlags.DoNotAllowPasswordSend) = 0 AndAlso Not NoShowPasswordSend Then Return True
+        If (TermSettings.WebFlag And TORBELIO.Terminal.TerminalData.TermSettings.WebFlags.DoNotAllowPasswordSend) = 0 AndAlso Not NoShowPasswordSend Then Return True
         Return False
     End Function
     Public Function ShowHelp() As Boolean
-        If TermSettings.WebFlag And TORBELIO.RDPWeb.RDPInterface.TermSettings.WebFlags.DoNotAllowHelp Then Return False
+        If TermSettings.WebFlag And TORBELIO.Terminal.TerminalData.TermSettings.WebFlags.DoNotAllowHelp Then Return False
         Return True
     End Function
     Public Function ShowSupport() As Boolean
-        If TermSettings.WebFlag And TORBELIO.RDPWeb.RDPInterface.TermSettings.WebFlags.DoNotAllowSupport Then Return False
+        If TermSettings.WebFlag And TORBELIO.Terminal.TerminalData.TermSettings.WebFlags.DoNotAllowSupport Then Return False
         Return True
     End Function
     Public Function ShowClientDownload() As Boolean
-        If TermSettings.WebFlag And TORBELIO.RDPWeb.RDPInterface.TermSettings.WebFlags.DoNotAllowClientDownload Then Return False
+        If TermSettings.WebFlag And TORBELIO.Terminal.TerminalData.TermSettings.WebFlags.DoNotAllowClientDownload Then Return False
         Return True
     End Function
     ''' <summary>
