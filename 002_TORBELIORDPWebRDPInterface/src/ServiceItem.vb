@@ -157,7 +157,7 @@ Friend Class ServiceItem
                 ' very first poll.
                 _ScreenHasReadOnce = True
                 For Each BuffBitmap As RDPNET.Client.RDPEventArgs In RebuildData
-                    If BuffBitmap.EventType = RDPNET.Client.RDPEventArgs.RDPEventTypes.Bitmap Then
+                    If BuffBitmap.EventType = RDPNET.Client.RDPEventArgs.RDPEventTypes.DrawBitmap Then
                         Dim BuffImges = New BufferImages
                         ' Cloned before the event args are disposed, so the returned image
                         ' outlives them.

@@ -117,9 +117,10 @@ namespace TORBELIO.RDPNET.Client {
 
             // In queue mode, updates are collected into one off-screen bitmap plus a list of dirty
             // rectangles and are read back with GetBufferdBitmaps, instead of being raised as
-            // paint events.
+            // paint events. The buffer holds the colours as converted to 32 bpp (Mono's GDI+
+            // can't draw into 16 bpp or indexed bitmaps).
             if (QueueMode) {
-                _bufferbitmap = new Bitmap(settings.DesktopWidth, settings.DesktopHeight, settings.DesktopDeepPixelFormat);
+                _bufferbitmap = new Bitmap(settings.DesktopWidth, settings.DesktopHeight, PixelFormat.Format32bppRgb);
                 _queuelist = new List<Rectangle>();
             }
 
@@ -149,7 +150,7 @@ namespace TORBELIO.RDPNET.Client {
         /// </summary>
         public RDPEventArgs[] GetBufferdBitmaps() {
             List<RDPEventArgs> returnitems = new List<RDPEventArgs>();
-            _rwl.AcquireReaderLock(-1);
+            _rwl.AcquireWriterLock(-1);
 
             try {
                 if (_bufferbitmap != null) {
@@ -169,7 +170,7 @@ namespace TORBELIO.RDPNET.Client {
                 }
             }
             finally {
-                _rwl.ReleaseReaderLock();
+                _rwl.ReleaseWriterLock();
             }
 
             return returnitems.ToArray();
@@ -256,7 +257,12 @@ namespace TORBELIO.RDPNET.Client {
             KBD_NONE = 0x0000,
             KBD_FLAGS_EXTENDED = 0x0100,
             KBD_FLAGS_DOWN = 0x4000,
-            KBD_FLAGS_RELEASE = 0x8000
+            KBD_FLAGS_RELEASE = 0x8000,
+            // The names 002's ServiceItem uses for the same flags.
+            none = KBD_NONE,
+            tsrdp_extendedkey_flag = KBD_FLAGS_EXTENDED,
+            tsrdp_keydown_flag = KBD_FLAGS_DOWN,
+            tsrdp_keyup_flag = KBD_FLAGS_RELEASE
         }
 
         public enum MouseEventTypes {
@@ -472,6 +478,34 @@ namespace TORBELIO.RDPNET.Client {
             Console.WriteLine("IUpdateSurfaceBits");
             SurfaceBitsCommand cmd = new SurfaceBitsCommand();
             cmd.Read(surfaceBits);
+            if (QueueMode) {
+                PaintToBuffer(cmd.Bitmap, Color.Empty, cmd.Rectangle);
+                cmd.Bitmap.Dispose();
+            } else
+                AddBitmapToQueue(cmd.Bitmap, cmd.Rectangle, true);
+        }
+
+        /// <summary>
+        /// In queue mode, draws a bitmap (or, without one, a filled rectangle) into the buffer
+        /// bitmap and adds its rectangle to the dirty list that GetBufferdBitmaps reads.
+        /// </summary>
+        private void PaintToBuffer(Bitmap bitmap, Color color, Rectangle rectangle) {
+            _rwl.AcquireWriterLock(1000);
+            try {
+                if (_bufferbitmap == null)
+                    return;
+                using (var graphics = Graphics.FromImage(_bufferbitmap)) {
+                    if (bitmap != null)
+                        graphics.DrawImageUnscaled(bitmap, rectangle.Location);
+                    else
+                        using (var brush = new SolidBrush(color))
+                            graphics.FillRectangle(brush, rectangle);
+                }
+                _queuelist.Add(Rectangle.Intersect(rectangle, new Rectangle(Point.Empty, _bufferbitmap.Size)));
+            }
+            finally {
+                _rwl.ReleaseWriterLock();
+            }
         }
 
         void IPrimaryUpdate.DstBlt(rdpContext* context, DstBltOrder* dstblt) {
@@ -493,6 +527,8 @@ namespace TORBELIO.RDPNET.Client {
             // Converts the 16 bpp colour in the order to 32 bpp before building a Color from it.
             var color = RDP.pcsagrdp_color_convert_rgb(opaqueRect->color, 16, 32, _clrconv);
             Color colorObj = Color.FromArgb((int) color);
+            if (QueueMode)
+                PaintToBuffer(null, colorObj, new Rectangle(opaqueRect->nLeftRect, opaqueRect->nTopRect, opaqueRect->nWidth, opaqueRect->nHeight));
             var aselement = new RDPEventArgs(newid(), RDPEventArgs.RDPEventTypes.DrawRectangle, colorObj,
                 new Rectangle(opaqueRect->nLeftRect, opaqueRect->nTopRect, opaqueRect->nWidth,
                     opaqueRect->nHeight));
