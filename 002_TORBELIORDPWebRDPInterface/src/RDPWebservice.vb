@@ -418,7 +418,7 @@ Public Class RDPWebService
                                         serv.DoubleClickTime = WebGlobalASA.SettingsTerm.WebDoubleClickTime
 
                                         Select Case tsa.DescriptionSource
-                                            Case TORBELIO.Terminal.TerminalData.TerminalAllowServerUser.TerminalDescriptSource.UserDescription
+                                            Case TORBELIO.Terminal.TerminalData.TerminalAllowServerUser.TerminalDescriptSource.Custom
                                                 serv.ServerName = tsa.DescriptionShort.Trim
                                                 serv.ServerDesc = tsa.Description.Trim
                                             Case Else

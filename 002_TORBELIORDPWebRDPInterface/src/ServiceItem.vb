@@ -507,7 +507,7 @@ Friend Class ServiceItem
                                     ' reused, otherwise a free one is claimed. With an empty
                                     ' SessionID none is looked up, and the call ends with
                                     ' ServerIDNoUserPool.
-                                    If CBool(_AccessServer.Flags And TerminalServer.ServerFlags.ClearPoolLogin) Then
+                                    If CBool(_AccessServer.Flags And TerminalServer.TerminalServerFlags.ClearPoolLogin) Then
                                         If Not SessionID.Equals(Guid.Empty) Then
                                             UpList = TerminalUserPool.GetUsedListByServerUserIDSessionID(_AccessServer.ID, AUser.ID, SessionID)
                                             If UpList Is Nothing OrElse UpList.Count = 0 Then
@@ -645,7 +645,7 @@ Friend Class ServiceItem
                                     CurrentUserData = UserData
                                     Dim LogX As New TerminalLog()
                                     With LogX
-                                        .EventID = TerminalData.TerminalLog.EventIDs.TerminalLoginEvent
+                                        .EventID = TerminalData.TerminalLog.EventIDs.SessionStart
                                         .EventType = TerminalData.TerminalLog.EventTypes.Audit
                                         .SaaSServer = Environment.MachineName
                                         .UserID = _AccessData.UserID
@@ -662,7 +662,7 @@ Friend Class ServiceItem
                                         Dim Sesi As New TerminalSession()
                                         With Sesi
                                             .SessionAccess = AccessID
-                                            .CurrentState = TerminalSession.SessionStates.Connected
+                                            .CurrentState = TerminalSession.SessionStates.Logon
                                             .SessionClientIP = UserLocalHostAdress
                                             .SessionLogonUser = _AccessData.LastLogonUser
                                             .SessionServer = _AccessData.ServerID
@@ -778,7 +778,7 @@ Friend Class ServiceItem
                             Dim AUser As TerminalUser = TerminalUser.Create(_AccessData.UserID)
                             Dim tll As New TerminalLog
                             With tll
-                                .EventID = TerminalData.TerminalLog.EventIDs.TerminalLogOffEvent
+                                .EventID = TerminalData.TerminalLog.EventIDs.SessionEnd
                                 .EventType = TerminalData.TerminalLog.EventTypes.Audit
                                 .SaaSServer = Environment.MachineName
                                 .UserID = _AccessData.UserID
@@ -789,7 +789,7 @@ Friend Class ServiceItem
                             tll.Save()
                             ' Only bindings made under ClearPoolLogin are released. Accounts
                             ' taken without that flag were never bound to the user.
-                            Select Case CBool(_AccessServer.Flags And TerminalServer.ServerFlags.ClearPoolLogin)
+                            Select Case CBool(_AccessServer.Flags And TerminalServer.TerminalServerFlags.ClearPoolLogin)
                                 Case True
                                     Dim UpList As TerminalUserPoolCollection = TerminalUserPool.GetUsedListByServerUserIDSessionID(_AccessServer.ID, AUser.ID, SessionID)
                                     If UpList IsNot Nothing Then
@@ -805,7 +805,7 @@ Friend Class ServiceItem
                                     Dim Sesi As TerminalSession = TerminalSession.Create(CurrentSessionDBID)
                                     If Sesi IsNot Nothing Then
                                         With Sesi
-                                            .CurrentState = TerminalSession.SessionStates.Disconnected
+                                            .CurrentState = TerminalSession.SessionStates.Logoff
                                             .Save()
                                         End With
                                     End If

@@ -540,23 +540,23 @@ Public Class UserAuth
 							End If
 
 							Select Case TerminalUser.LogonUser(CurrentUser, UsePassword, MaxRetry, LockTime, HostAddress, "")
-								Case TerminalUser.LogonReturns.retWrongPassword
+								Case TerminalUser.LogonReturns.WrongUserOrPassword
 									LogonDeniedText = SR.GetString("ALogin_LoginFailed_Info1")
 									LogonDeniedCode = 2
 									Return False
-								Case TerminalUser.LogonReturns.retDisabled
+								Case TerminalUser.LogonReturns.UserDisabled
 									LogonDeniedText = SR.GetString("ALogin_LoginFailed_Info")
 									LogonDeniedCode = 3
 									Return False
-								Case TerminalUser.LogonReturns.retNoCredentials
+								Case TerminalUser.LogonReturns.NoCredentials
 									LogonDeniedText = SR.GetString("IVerifyPassword_Error_NoCredentials")
 									LogonDeniedCode = 11
 									Return False
-								Case TerminalUser.LogonReturns.retLocked
+								Case TerminalUser.LogonReturns.UserLocked
 									LogonDeniedText = SR.GetString("IVerifyPassword_Error_UserLockedTime", "")
 									LogonDeniedCode = 10
 									Return False
-								Case TerminalUser.LogonReturns.retLogOn
+								Case TerminalUser.LogonReturns.OK
 							End Select
 						End If
 					End If
@@ -566,7 +566,7 @@ Public Class UserAuth
 					Return False
 				End If
 
-				If (CurrentUser.UserFlag And UserFlags.fUserNoCredentials) <> UserFlags.fUserNoCredentials AndAlso (DisallowPasswordChange = True OrElse (CurrentUser.UserFlag And UserFlags.fNoChangePassword) = UserFlags.fNoChangePassword) Then
+				If (CurrentUser.UserFlag And TerminalUser.UserFlags.UserNoCredentials) <> TerminalUser.UserFlags.UserNoCredentials AndAlso (DisallowPasswordChange = True OrElse (CurrentUser.UserFlag And TerminalUser.UserFlags.DisallowPasswordChange) = TerminalUser.UserFlags.DisallowPasswordChange) Then
 					LogonDeniedText = SR.GetString("ALogin_LoginFailed_Info3")
 					LogonDeniedCode = 11
 
@@ -1271,7 +1271,7 @@ Public Class UserAuth
 	''' <returns></returns>
 	''' <remarks></remarks>
 	Public Function IsWebLoginAllowed() As Boolean
-		If LogonUserData IsNot Nothing AndAlso ((LogonUserData.UserFlag And UserFlags.fUserNoCredentials) = UserFlags.fUserNoCredentials) Then
+		If LogonUserData IsNot Nothing AndAlso ((LogonUserData.UserFlag And TerminalUser.UserFlags.UserNoCredentials) = TerminalUser.UserFlags.UserNoCredentials) Then
 			'Erlaubt nicht mehr anmelden
 			Return True
 		Else
@@ -1289,7 +1289,7 @@ Public Class UserAuth
 			Return False
 		End If
 
-		If (LogonUserData.UserFlag And UserFlags.fNoChangePassword) = UserFlags.fNoChangePassword Then
+		If (LogonUserData.UserFlag And TerminalUser.UserFlags.DisallowPasswordChange) = TerminalUser.UserFlags.DisallowPasswordChange Then
 			'Erlaubt Passwörter zu ändern
 			If DisallowPasswordChange = True Then
 				Return False

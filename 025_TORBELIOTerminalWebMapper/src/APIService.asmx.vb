@@ -633,8 +633,8 @@ Public Class APIService
                     Next
                     If FNDAPPID > 0 Then
                         Dim _Flags As TORBELIO.Terminal.TerminalData.TerminalUserApps.TerminalUserAppsFlags = 0
-                        If AutoStart Then _Flags = _Flags Or TORBELIO.Terminal.TerminalData.TerminalUserApps.TerminalUserAppsFlags.AutostartApp
-                        If ShowAsSession Then _Flags = _Flags Or TORBELIO.Terminal.TerminalData.TerminalUserApps.TerminalUserAppsFlags.SessionApp
+                        If AutoStart Then _Flags = _Flags Or TORBELIO.Terminal.TerminalData.TerminalUserApps.TerminalUserAppsFlags.AutoRun
+                        If ShowAsSession Then _Flags = _Flags Or TORBELIO.Terminal.TerminalData.TerminalUserApps.TerminalUserAppsFlags.ShowInStarter
                         Dim _Argument As String = ""
                         If Not String.IsNullOrEmpty(AppArgument) Then _Argument = AppArgument
 

@@ -148,8 +148,8 @@ Partial Public Class WebMapper
                             ' DbErrorLog and does not stop the logon.
                             Try
                                 With New TerminalLog
-                                    .EventID = TerminalLog.EventIDs.WrongLogon1
-                                    .EventType = TerminalLog.EventTypes.WarningAudit
+                                    .EventID = TerminalLog.EventIDs.UserLogonFaild
+                                    .EventType = TerminalLog.EventTypes.Warning
                                     .SaaSServer = c_SaasServerName
                                     .UserID = 0
                                     .Message = "Wrong logon from " & context.Request.ServerVariables("REMOTE_ADDR") & " for " & User
@@ -229,22 +229,22 @@ Partial Public Class WebMapper
                                             ' ToString throws into the outer Catch.
                                             Select Case TerminalUser.LogonUser(tmpUser, PassWord, SysConfig.UserPasswordWrongRetry, SysConfig.UserPasswordWrongLockMinutes, ClientAddress,
                                                                                "WebHandler " & ClientVersion.ToString)
-                                                Case TerminalUser.LogonReturns.WrongPassword
+                                                Case TerminalUser.LogonReturns.WrongUserOrPassword
                                                     Logger("Code1001", "Denied")
                                                     Logger("Code1094", DeniedText_WrongPass)
                                                     ResultUserLogon(User, tmpUser.ID, 2)
                                                     Exit Sub
-                                                Case TerminalUser.LogonReturns.Deactive
+                                                Case TerminalUser.LogonReturns.UserDisabled
                                                     Logger("Code1001", "Denied")
                                                     Logger("Code1094", DeniedText_Deactive)
                                                     ResultUserLogon(User, tmpUser.ID, 3)
                                                     Exit Sub
-                                                Case TerminalUser.LogonReturns.locked
+                                                Case TerminalUser.LogonReturns.UserLocked
                                                     Logger("Code1001", "Denied")
                                                     Logger("Code1094", DeniedText_locked)
                                                     ResultUserLogon(User, tmpUser.ID, 11)
                                                     Exit Sub
-                                                Case TerminalUser.LogonReturns.SystemError
+                                                Case TerminalUser.LogonReturns.Error
                                                     Logger("Code1001", "Denied")
                                                     Logger("Code1094", DeniedText_Code1096)
                                                     ResultUserLogon(User, tmpUser.ID, 10)
@@ -265,7 +265,7 @@ Partial Public Class WebMapper
                                 ' count, 5 start date, 6 end date, 7 before day start, 8 after
                                 ' day end, 9 weekend. The token step is reached only when all
                                 ' of these pass.
-                                If Not (CType(tmpUser.UserFlag, TerminalUser.TerminalUser_Flag) And TerminalUser.TerminalUser_Flag.Logon) = TerminalUser.TerminalUser_Flag.Logon Then
+                                If Not (CType(tmpUser.UserFlag, TerminalUser.UserFlags) And TerminalUser.UserFlags.AllowClientLogon) = TerminalUser.UserFlags.AllowClientLogon Then
                                     'Not allowed to Work
                                     Logger("Code1001", "Denied")
                                     Logger("Code1094", DeniedText_LogonNotAllowed)
@@ -569,10 +569,10 @@ Partial Public Class WebMapper
                                 ' Both values are the inverse of their flag: vpnactive is True
                                 ' when VPNLogout is not set, and VPNAssistent is True when
                                 ' UseAssistent is not set.
-                                Logger("vpnactive", Not (CType(tmpUser.UserFlag, TerminalUser.TerminalUser_Flag) And TerminalUser.TerminalUser_Flag.VPNLogout) = TerminalUser.TerminalUser_Flag.VPNLogout)
-                                Logger("VPNAssistent", Not (CType(tmpUser.UserFlag, TerminalUser.TerminalUser_Flag) And TerminalUser.TerminalUser_Flag.UseAssistent) = TerminalUser.TerminalUser_Flag.UseAssistent)
+                                Logger("vpnactive", Not (CType(tmpUser.UserFlag, TerminalUser.UserFlags) And TerminalUser.UserFlags.VPNLogout) = TerminalUser.UserFlags.VPNLogout)
+                                Logger("VPNAssistent", Not (CType(tmpUser.UserFlag, TerminalUser.UserFlags) And TerminalUser.UserFlags.UseAssistent) = TerminalUser.UserFlags.UseAssistent)
 
-                                Dim ServerDt As DataTable = tmpUser.GetServerLogonData(SessionID, LocalIP, ClientVersion, TerminalUser.LogonDataModes.Standard)
+                                Dim ServerDt As DataTable = tmpUser.GetServerLogonData(SessionID, LocalIP, ClientVersion, TerminalUser.LogonDataModes.ClientLogon)
 
 
                                 For Each r As DataRow In ServerDt.Rows
@@ -932,8 +932,8 @@ Partial Public Class WebMapper
                                 Logger("Code1001", "Accepted")
                                 Try
                                     With New TerminalLog
-                                        .EventID = TerminalLog.EventIDs.LogonRequest
-                                        .EventType = TerminalLog.EventTypes.SystemAudit
+                                        .EventID = TerminalLog.EventIDs.UserLogon
+                                        .EventType = TerminalLog.EventTypes.Audit
                                         .SaaSServer = c_SaasServerName
                                         .UserID = tmpUser.ID
                                         .Message = "Client Logon from " & context.Request.ServerVariables("REMOTE_ADDR") & " for " & User

@@ -201,7 +201,7 @@ Partial Public Class WebMapper
 
                 Try
                     Call (New TerminalLog() With { _
-                    .EventID = TerminalLog.EventIDs.Undefined, _
+                    .EventID = TerminalLog.EventIDs.None, _
                     .EventType = TerminalLog.EventTypes.Error, _
                     .UserID = UserId, _
                     .SaaSServer = SaaSServer, _

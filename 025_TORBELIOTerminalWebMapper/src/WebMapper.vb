@@ -108,7 +108,7 @@ Partial Public Class WebMapper
                     Return
                 End If
                 If TSUser.Enabled Then
-                    If ((TSUser.UserFlag And TerminalUserFlags.CantChangePassword) <> TerminalUserFlags.CantChangePassword) Then
+                    If ((TSUser.UserFlag And TerminalUser.UserFlags.DisallowPasswordChange) <> TerminalUser.UserFlags.DisallowPasswordChange) Then
                         If Not String.IsNullOrEmpty(TSUser.UseDirectAuthTemplate) AndAlso IsExternalValidate() Then
 
                             errstring = TSUser.OrginLastLogonDomain
@@ -223,7 +223,7 @@ Partial Public Class WebMapper
                     If pid IsNot Nothing Then
                         If pid IsNot Nothing Then
                             Dim TSUser As TerminalUser = TerminalUser.Create(pid.UserID)
-                            Dim TLOG As New TerminalData.TerminalLog() With {.EventID = TerminalLog.EventIDs.ServerLogon, .EventType = TerminalLog.EventTypes.Ok, .SaaSServer = _ServerName, .UserID = pid.UserID, .SoftwareID = id, .ServerID = pid.ServerID, .Message = ST(4923) & ids}
+                            Dim TLOG As New TerminalData.TerminalLog() With {.EventID = TerminalLog.EventIDs.SessionStart, .EventType = TerminalLog.EventTypes.Information, .SaaSServer = _ServerName, .UserID = pid.UserID, .SoftwareID = id, .ServerID = pid.ServerID, .Message = ST(4923) & ids}
                             TLOG.Save()
                             If Not String.IsNullOrEmpty(Context.Request.UserHostAddress) AndAlso Not String.IsNullOrEmpty(pid.LastLogonUser) Then
                                 Dim SESSION As New TerminalData.TerminalSession() With {

@@ -263,12 +263,12 @@ Partial Public Class WebMapper
                         If Not ce Is Nothing Then
 
 
-                            Call (New TerminalLog With {.EventID = TerminalLog.EventIDs.IDT_TERM_SESS_CLOSE, .EventType = TerminalLog.EventTypes.ETAudit, .SaaSServer = c66451258b53c9ae3a8e2e7e31e2b1d3a, .UserID = usr.UserID, .SoftwareID = cbk, .ServerID = usr.ServerID, .Message = "WebMapper.CloseSession"}).Save()
+                            Call (New TerminalLog With {.EventID = TerminalLog.EventIDs.SessionEnd, .EventType = TerminalLog.EventTypes.Audit, .SaaSServer = c66451258b53c9ae3a8e2e7e31e2b1d3a, .UserID = usr.UserID, .SoftwareID = cbk, .ServerID = usr.ServerID, .Message = "WebMapper.CloseSession"}).Save()
                             If Not String.IsNullOrEmpty(context.Request.UserHostAddress) AndAlso Not String.IsNullOrEmpty(usr.LastLogonUser) Then
-                                Dim ls As TerminalSessionCollection = TerminalSession.GetListByUserServer(usr.UserID, usr.ServerID, TerminalSession.SessionStates.SSActive)
+                                Dim ls As TerminalSessionCollection = TerminalSession.GetListByUserServer(usr.UserID, usr.ServerID, TerminalSession.SessionStates.Logon)
                                 For Each ss As TerminalSession In ls
 
-                                    ss.CurrentState = TerminalSession.SessionStates.SSClosed
+                                    ss.CurrentState = TerminalSession.SessionStates.Logoff
                                     ss.Save()
                                 Next
                             End If
@@ -329,7 +329,7 @@ Partial Public Class WebMapper
                 If Integer.TryParse(ds, cbk) Then
                     Dim ce As TerminalUser = TerminalUser.Create(cbk)
                     If Not ce Is Nothing Then
-                        Call (New TerminalLog With {.EventID = TerminalLog.EventIDs.IDT_TERM_USER_LOGROUT, .EventType = TerminalLog.EventTypes.ETAudit, .SaaSServer = c66451258b53c9ae3a8e2e7e31e2b1d3a, .UserID = ce.ID, .Message = "WebMapper.UserLogoff"}).Save()
+                        Call (New TerminalLog With {.EventID = TerminalLog.EventIDs.UserLogoff, .EventType = TerminalLog.EventTypes.Audit, .SaaSServer = c66451258b53c9ae3a8e2e7e31e2b1d3a, .UserID = ce.ID, .Message = "WebMapper.UserLogoff"}).Save()
                         If ce.UsePoolUser OrElse MustExternalValidate Then
                             If IsExternalValidate() Then
                                 For Each c As ExternalValidateEntry In ca9efcecf34cfb357c4e25f0f16e190e3
@@ -380,7 +380,7 @@ Partial Public Class WebMapper
                     If bt.Length > 0 Then
                         Dim msg As String = System.Text.Encoding.ASCII.GetString(bt)
                         Try
-                            Call (New TerminalLog With {.EventID = TerminalLog.EventIDs.IDT_NONE, .EventType = TerminalLog.EventTypes.ETAudit, .SaaSServer = c66451258b53c9ae3a8e2e7e31e2b1d3a, .UserID = System.Convert.ToInt32(ds), .Message = msg}).Save()
+                            Call (New TerminalLog With {.EventID = TerminalLog.EventIDs.None, .EventType = TerminalLog.EventTypes.Audit, .SaaSServer = c66451258b53c9ae3a8e2e7e31e2b1d3a, .UserID = System.Convert.ToInt32(ds), .Message = msg}).Save()
                         Catch exLog As Exception
                         End Try
                     End If

@@ -253,7 +253,7 @@ Imports System.Globalization
         ' the process ends.
         Try
             If Not oCurrentSession Is Nothing Then
-                oCurrentSession.CurrentState = TerminalSession.SessionStates.ClosedByApp
+                oCurrentSession.CurrentState = TerminalSession.SessionStates.Logoff
                 oCurrentSession.Save()
             End If
         Catch ex As Exception
@@ -471,7 +471,7 @@ Imports System.Globalization
                                 oCurrentSession = New TerminalSession()
                                 oCurrentSession.SessionUser = iLogOnUserId
                                 oCurrentSession.SessionServer = iTestServer
-                                oCurrentSession.CurrentState = TerminalSession.SessionStates.Connected
+                                oCurrentSession.CurrentState = TerminalSession.SessionStates.Logon
                                 oCurrentSession.SessionLogonUser = System.Environment.UserName
                                 Dim sWindowsUserName As String = System.Environment.GetEnvironmentVariable(MDI_TRUE_USERNAME_VARIABLE)
                                 If Not String.IsNullOrEmpty(sWindowsUserName) Then
@@ -1062,7 +1062,7 @@ Imports System.Globalization
             Dim app As New System.Text.StringBuilder()
             If bForceLogoff Then
                 Dim aUsersToRemove As List(Of String) = GetTerminalServerConnectedUsers()
-                Dim cUserLoopSes As TerminalSessionCollection = TerminalSession.GetListByServer(iTestServer, TerminalSession.SessionStates.Connected)
+                Dim cUserLoopSes As TerminalSessionCollection = TerminalSession.GetListByServer(iTestServer, TerminalSession.SessionStates.Logon)
                 app.AppendLine("<table>")
                 For Each tSession As TerminalSession In cUserLoopSes
                     ' Skipped are sessions with no user, the current user's own sessions, sessions

@@ -215,7 +215,7 @@ Partial Public Class Page_Default
 
             ' InternalSessionID must be a valid Guid string, or the Guid constructor throws before
             ' any row is read.
-            Dim tbl As DataTable = MasterPage.UserAuth.LogonUserData.GetServerLogonData(New Guid(MasterPage.UserAuth.CurrentSession.InternalSessionID), MasterPage.UserAuth._UserData, New Version(2, 8), TerminalUser.LogonDataModes.Desktop)
+            Dim tbl As DataTable = MasterPage.UserAuth.LogonUserData.GetServerLogonData(New Guid(MasterPage.UserAuth.CurrentSession.InternalSessionID), MasterPage.UserAuth._UserData, New Version(2, 8), TerminalUser.LogonDataModes.WebLogon)
 
             If tbl IsNot Nothing AndAlso tbl.Rows.Count > 0 Then
 

@@ -182,7 +182,7 @@ Public Class IXRORIOPage
         If IsMasterPage Then
             If MasterPage.UserAuth.IsLogOn Then
                 If Not MasterPage.UserAuth.LogonUserData Is Nothing Then
-                    If (MasterPage.UserAuth.LogonUserData.UserFlag And Terminal.TerminalData.TerminalUserFlags.WebLogon) = Terminal.TerminalData.TerminalUserFlags.WebLogon Then
+                    If (MasterPage.UserAuth.LogonUserData.UserFlag And Terminal.TerminalData.TerminalUser.UserFlags.AllowWebLogon) = Terminal.TerminalData.TerminalUser.UserFlags.AllowWebLogon Then
                         Return True
                     End If
                 End If
@@ -195,7 +195,7 @@ Public Class IXRORIOPage
             If MasterPage.UserAuth.IsLogOn Then
                 If Not MasterPage.UserAuth.LogonUserData Is Nothing Then
                     ' True only while the ChangeWebPassword bit is clear.
-                    If (MasterPage.UserAuth.LogonUserData.UserFlag And Terminal.TerminalData.TerminalUserFlags.ChangeWebPassword) <> Terminal.TerminalData.TerminalUserFlags.ChangeWebPassword Then
+                    If (MasterPage.UserAuth.LogonUserData.UserFlag And Terminal.TerminalData.TerminalUser.UserFlags.ChangeWebPassword) <> Terminal.TerminalData.TerminalUser.UserFlags.ChangeWebPassword Then
                         Return True
                     End If
                 End If

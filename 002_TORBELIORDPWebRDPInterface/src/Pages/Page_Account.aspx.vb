@@ -122,7 +122,7 @@ Public Class Page_Account
                 ' A user who may not change a password, or whose PasswordAlreadyChanged flag is
                 ' set, is sent home. Redirect with True ends the response, so nothing below runs
                 ' for them.
-                If Me.MasterPage.UserAuth.IsPasswordChangeAllowed = False OrElse (CType(Me.MasterPage.UserAuth.LogonUserData.UserFlag, TerminalData.UserFlag) And TerminalData.UserFlag.PasswordAlreadyChanged) = TerminalData.UserFlag.PasswordAlreadyChanged Then
+                If Me.MasterPage.UserAuth.IsPasswordChangeAllowed = False OrElse (CType(Me.MasterPage.UserAuth.LogonUserData.UserFlag, TerminalData.TerminalUser.UserFlags) And TerminalData.TerminalUser.UserFlags.PasswordAlreadyChanged) = TerminalData.TerminalUser.UserFlags.PasswordAlreadyChanged Then
                     'Das Kennwort wurde bereits einmal geändert. Und oder es ist nicht erlaubt das Benutzer ein Password ändern kann
                     Response.Redirect("Home.aspx", True)
                 End If
@@ -166,7 +166,7 @@ Public Class Page_Account
 
         ' The server repeats these checks itself and does not rely on the browser script or on the
         ' redirect in LoadData. Any failure here falls to the ErrWrongSettings message.
-        If Me.TermSettings.UserPasswordChange AndAlso Me.MasterPage.UserAuth.IsLogOn AndAlso Not Me.MasterPage.UserAuth.LogonUserData Is Nothing AndAlso Not ((CType(Me.MasterPage.UserAuth.LogonUserData.UserFlag, TerminalData.UserFlag) And TerminalData.UserFlag.PasswordAlreadyChanged) = TerminalData.UserFlag.PasswordAlreadyChanged) Then
+        If Me.TermSettings.UserPasswordChange AndAlso Me.MasterPage.UserAuth.IsLogOn AndAlso Not Me.MasterPage.UserAuth.LogonUserData Is Nothing AndAlso Not ((CType(Me.MasterPage.UserAuth.LogonUserData.UserFlag, TerminalData.TerminalUser.UserFlags) And TerminalData.TerminalUser.UserFlags.PasswordAlreadyChanged) = TerminalData.TerminalUser.UserFlags.PasswordAlreadyChanged) Then
             'Password Change
 
             'Check if Password Length Still OK

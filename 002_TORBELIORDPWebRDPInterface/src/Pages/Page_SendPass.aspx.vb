@@ -129,7 +129,7 @@ Public Class Page_SendPass
                 Exit Sub
             End If
 
-            If (myuser.UserFlag And TerminalUser.UserFlagBitValues.False_Password_Change) = TerminalUser.UserFlagBitValues.False_Password_Change Then
+            If (myuser.UserFlag And TerminalUser.UserFlags.DisallowPasswordChange) = TerminalUser.UserFlags.DisallowPasswordChange Then
                 Me.ErrorText.Visible = True
                 Me.ErrorTextTitle.Key = "Error"
                 Me.ErrorTextDesc.Text = TORBELIO.RDPWeb.RessourceData.SR.GetString("SessionCreationChangePasswordNotAllowed")

@@ -500,7 +500,7 @@ Friend Class ScriptEventService
                     Dim age As TimeSpan = currentTime.Subtract(runningEvent.CreatedDate)
                     If age.Hours > 1 Then
 
-                        runningEvent.State = TerminalScriptEvent.States.Failed
+                        runningEvent.State = TerminalScriptEvent.States.Error
                         runningEvent.Result = StringTable.GetString(10865)
                         runningEvent.Save()
                     End If
@@ -508,7 +508,7 @@ Friend Class ScriptEventService
 
             End If
 
-            events = TerminalScriptEvent.GetListByServerState(serverID, TerminalScriptEvent.States.Waiting)
+            events = TerminalScriptEvent.GetListByServerState(serverID, TerminalScriptEvent.States.Created)
             If Not events Is Nothing AndAlso events.Count > 0 Then
                 Dim accessID As Integer = 0
                 For Each waitingEvent As TerminalScriptEvent In events
@@ -559,7 +559,7 @@ Friend Class ScriptEventService
                     'if the ScriptText is a filename, read to string
                     'if filename does not exist this is a problem.
                     If scriptEvent.Script.ScriptFlag < 0 OrElse _
-                        (scriptEvent.Script.ScriptFlag And TerminalScript.ScriptFlags.FromFile) <> TerminalScript.ScriptFlags.FromFile Then
+                        (scriptEvent.Script.ScriptFlag And TerminalScript.ScriptFlags.AsFilePath) <> TerminalScript.ScriptFlags.AsFilePath Then
                         codetext = scriptEvent.Script.ScriptText
                     Else
                         Dim scriptFile As String = scriptEvent.Script.ScriptText
@@ -567,7 +567,7 @@ Friend Class ScriptEventService
                             ScriptLogger.SendString(StringTable.GetString(11040) & scriptEvent.Script.ScriptName & StringTable.GetString(11099) & scriptFile, Diagnostics.TraceLevel.Verbose)
                             codetext = System.IO.File.ReadAllText(scriptFile)
                         Else
-                            scriptEvent.State = TerminalScriptEvent.States.Failed
+                            scriptEvent.State = TerminalScriptEvent.States.Error
                             scriptEvent.Result = StringTable.GetString(11116) & scriptFile.ToString & StringTable.GetString(11131)
                             ScriptLogger.SendError(StringTable.GetString(11116) & scriptFile.ToString & StringTable.GetString(11131), Diagnostics.TraceLevel.Error)
                         End If
@@ -586,7 +586,7 @@ Friend Class ScriptEventService
                     ' A zero return from the host counts as success. Any other value marks the
                     ' event Failed.
                     If executeResult <> 0 Then
-                        scriptEvent.State = TerminalScriptEvent.States.Failed
+                        scriptEvent.State = TerminalScriptEvent.States.Error
                         ScriptLogger.SendError(StringTable.GetString(11164) & scriptEvent.Result, Diagnostics.TraceLevel.Error)
                     Else
                         scriptEvent.State = TerminalScriptEvent.States.Finished
@@ -595,7 +595,7 @@ Friend Class ScriptEventService
                     End If
 
                 Catch ex As Exception
-                    scriptEvent.State = TerminalScriptEvent.States.Failed
+                    scriptEvent.State = TerminalScriptEvent.States.Error
                     scriptEvent.Result = StringTable.GetString(1274) & ex.ToString
                     ScriptLogger.SendError(StringTable.GetString(11164) & scriptEvent.Result, Diagnostics.TraceLevel.Error)
                 End Try
@@ -622,14 +622,14 @@ Friend Class ScriptEventService
                     scriptEvent.Result = StringTable.GetString(11439)
                 Else
                     'unknown object type
-                    scriptEvent.State = TerminalScriptEvent.States.Failed
+                    scriptEvent.State = TerminalScriptEvent.States.Error
                     scriptEvent.Result = StringTable.GetString(11500)
                     ScriptLogger.SendError(StringTable.GetString(11565) & scriptEvent.Result, Diagnostics.TraceLevel.Error)
                 End If
             End If
 
         Catch ex As Exception
-            scriptEvent.State = TerminalScriptEvent.States.Failed
+            scriptEvent.State = TerminalScriptEvent.States.Error
             scriptEvent.Result = StringTable.GetString(11636) & ex.ToString
             ScriptLogger.SendError(scriptEvent.Result, Diagnostics.TraceLevel.Error)
             SystemLog.LogException(StringTable.GetString(10926), ex)
@@ -648,7 +648,7 @@ Friend Class ScriptEventService
                 ' Requested scripts are recorded against this server with the Server object type,
                 ' unlike queued events.
                 scriptEvent.DataObjectID = serverID
-                scriptEvent.DataObjectType = TerminalScriptEvent.OjectTypes.Server
+                scriptEvent.DataObjectType = TerminalScriptEvent.OjectTypes.TerminalServer
                 scriptEvent.ScriptID = script.ID
 
 
@@ -663,7 +663,7 @@ Friend Class ScriptEventService
                         If session.SessionAccess > 0 Then _
                         accessID = session.SessionAccess
                         ' The session is marked ScriptStarted and saved before the script runs.
-                        session.CurrentState = TerminalSession.SessionStates.ScriptStarted
+                        session.CurrentState = TerminalSession.SessionStates.LogonHandled
                         session.Save()
                     End If
                 End If

@@ -19,6 +19,8 @@ Namespace TORBELIO.Terminal.TerminalData
             Warning = 3
             Information = 4
             Verbose = 5
+            Audit = 6
+            System = 7
         End Enum
         ''' <summary>
         ''' Stored as an integer in EventID. Existing rows keep their numbers, so changing a value
@@ -46,6 +48,11 @@ Namespace TORBELIO.Terminal.TerminalData
             ScriptExecute = 1201
             ScriptExecuteEnds = 1202
             ScriptExecuteError = 1203
+
+            SD_Auth = 1301
+            ServerMessage = 1302
+            SoapRequestFrom = 1303
+            HtmlFileNotFound = 1304
         End Enum
 #End Region
 

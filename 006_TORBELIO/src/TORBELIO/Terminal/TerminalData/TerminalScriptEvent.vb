@@ -30,6 +30,7 @@ Public Class TerminalScriptEvent
         Access
         PrgrammCode
         DirectScript
+        Client
     End Enum
 
     ''' <summary>

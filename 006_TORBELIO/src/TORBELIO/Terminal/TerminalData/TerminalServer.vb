@@ -706,6 +706,7 @@ Namespace TORBELIO.Terminal.TerminalData
         Public Enum TerminalServerFlags As Integer
             None = 0
             UserPoolAlive = 1
+            ClearPoolLogin = 2
         End Enum
 
     End Class

@@ -376,6 +376,7 @@ Namespace TORBELIO.Terminal.TerminalData
       Logoff = 2
       Deleted = 3
       LogonHandled = 4
+      ByBackendClient = 5
     End Enum
 
 #End Region

@@ -284,6 +284,7 @@ Public Class TerminalUser
         UserDisabled = 2
         UserLocked = 3
         WrongUserOrPassword = 4
+        NoCredentials = 5
     End Enum
     Public Enum LogonDataModes
         ClientLogon = 0
@@ -1202,6 +1203,13 @@ Public Class TerminalUser
         DownloadWithPassword = 2048
         AllwaysIncludeLogon = 4096
         IsTemplate = 8192
+        PasswordAlreadyChanged = 16384
+        ChangeWebPassword = 32768
+        UserNoCredentials = 65536
+        VPNLogout = 131072
+        UseAssistent = 262144
+        Active = 524288
+        IsLocalUser = 1048576
     End Enum
 
     Public ReadOnly Property UserIsLocked() As Boolean
@@ -1503,6 +1511,7 @@ Public Class TerminalUser
         None = 0
         AutoUpdate = 1
         ForceUpdate = 2
+        NoUpdatable = 4
     End Enum
     Public Overridable Property ClientUpdateFlags() As ClientUpdatesFlags
         Get
