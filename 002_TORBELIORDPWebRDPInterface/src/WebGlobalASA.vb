@@ -166,7 +166,7 @@ Public Class WebGlobalASA
             Connection.SQLCEFile = SettingsTerm.DBCEDataBasefile
 
             ' Startup stops here when the database check fails, before sessiondata is created.
-            If Not Connection.CheckDB() Then
+            If Connection.CheckDB() Then
                 Throw New Exception("Cannot Connect Database")
             End If
 

@@ -1402,7 +1402,7 @@ Namespace TORBELIO.Terminal.TerminalData
                         ErrorMessage = "Trigger AccessByUserID does not exist!"
                     End If
                 Else
-                    ErrorMessage = "Table TermSrvIconStore does not exist!"
+                    ErrorMessage = "Table TerminalServer does not exist!"
                 End If
             Catch ex As Exception
                 Connection.LogException(ex)
@@ -1498,7 +1498,7 @@ Namespace TORBELIO.Terminal.TerminalData
             Catch ex As SqlException
                 ' On a SqlException the result is either -5, which makes UpdateSQL drop and
                 ' recreate the System table, or -1 after logging.
-                If ex.Message.IndexOf("Invalid object name 'System'.") <> 0 Then
+                If ex.Message.IndexOf("Invalid object name 'System'.") >= 0 Then
                     'If it is the first fime thar update is runing then create system table
                     OldVersion = -5 '"Create_System"
                 Else

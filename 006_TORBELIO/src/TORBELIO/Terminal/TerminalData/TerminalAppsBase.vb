@@ -386,8 +386,8 @@ Public Class TerminalAppsBase
             dad.Prarameter.Add("@ID", ID)
             data = dad.ExecuteReader
             If Not data Is Nothing AndAlso data.Rows.Count > 0 Then
-                mAppIconStore = Connection.GetIcon(data.Rows(0), 1, mAppIconStoreBytes)
-                mAppImageStore = Connection.GetBitmap(data.Rows(0), 2, mAppImageStoreBytes)
+                mAppIconStore = Connection.GetIcon(data.Rows(0), 0, mAppIconStoreBytes)
+                mAppImageStore = Connection.GetBitmap(data.Rows(0), 1, mAppImageStoreBytes)
             End If
         Catch ex As Exception
             Connection.LogException(ex)

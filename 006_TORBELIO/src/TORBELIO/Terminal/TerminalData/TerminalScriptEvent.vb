@@ -334,7 +334,7 @@ Public Class TerminalScriptEvent
             ' One parameter set serves both commands. The UPDATE additionally needs :parID to
             ' target the row.
             If IsNewDatabaseObject Then
-                dh.CommandText = "INSERT INTO AGTERM_SCRIPTEVENTS ( CREATEDDATE, EXECUTEDATE, [STATE], TSERVERID, SCRIPTID, DataObjectType, DataObjectID, DataObjectType1, DataObjectID1, Result ) VALUES ( :CREATEDDATE, :EXECUTEDATE, :STATE, :TSERVERID, :SCRIPTID, :DataObjectType, :DataObjectID, :DataObjectType1, :DataObjectID1, :Result ) "
+                dh.CommandText = "INSERT INTO AGTERM_SCRIPTEVENTS ( CREATEDDATE, EXECUTEDATE, [STATE], TSERVERID, SCRIPTID, DataObjectType, DataObjectID, DataObjectType1, DataObjectID1, Result ) VALUES ( :CREATEDDATE, :EXECUTEDATE, :STATE, :TSERVERID, :SCRIPTID, :DataObjectType, :DataObjectID, :DataObjectType1, :DataObjectID1, :Result ); SELECT SCOPE_IDENTITY() AS ID"
             Else
                 dh.Prarameter.Add(":parID", ID)
                 dh.CommandText = "UPDATE AGTERM_SCRIPTEVENTS SET	CREATEDDATE = :CREATEDDATE, EXECUTEDATE = :EXECUTEDATE, [STATE] = :STATE, TSERVERID = :TSERVERID, SCRIPTID = :SCRIPTID, DataObjectType = :DataObjectType, DataObjectID = :DataObjectID, DataObjectType1 = :DataObjectType1, DataObjectID1 = :DataObjectID1, Result = :Result WHERE ID = :parID "

@@ -90,7 +90,7 @@ Namespace TORBELIO.Terminal.TerminalData
                 obj.Prarameter.Add("@ID", ID)
                 tbl = obj.ExecuteReader
                 If (Not tbl Is Nothing) AndAlso tbl.Rows.Count > 0 Then
-                    _IconStore = Connection.GetIcon(tbl.Rows(0), 1, _IconStoreBytes)
+                    _IconStore = Connection.GetIcon(tbl.Rows(0), 0, _IconStoreBytes)
                 End If
             Catch ex As Exception
                 ' Load failures are logged and swallowed, so the icon fields keep their previous

@@ -243,10 +243,10 @@ Public Class TerminalUserProperty
             ' The INSERT and the identity select run as one batch, so scope_Identity() refers to
             ' this insert.
             dl.CommandText = "Insert Into TerminalUserProperty (PropID,UserID,PropertyName,PropertyType,PropertyValue)" & _
-                             "Values  (@PropID,@UserID,@PropertyName, @PropertyType,@PropertyValue) SELECT scope_Identity()"
+                             "Values  (@PropID,@UserID,@PropertyName, @PropertyType,@PropertyValue) SELECT scope_Identity() AS ID"
          Else
             dl.Prarameter.Add("@ID", ID)
-            dl.CommandText = "UPDATE TerminalUserProperty  SET PropID=@PropID, UserID=@UserID, PropertyName=@PropertyName, PropertyType=@PropertyType,PropertyValue=@PropertyValue WHERE ID=@ID SELECT scope_Identity()"
+            dl.CommandText = "UPDATE TerminalUserProperty  SET PropID=@PropID, UserID=@UserID, PropertyName=@PropertyName, PropertyType=@PropertyType,PropertyValue=@PropertyValue WHERE ID=@ID SELECT @ID AS ID"
          End If
          dl.Prarameter.Add("@PropID", _PropID)
          dl.Prarameter.Add("@UserID", _UserID)
