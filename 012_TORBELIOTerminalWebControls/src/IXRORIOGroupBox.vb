@@ -147,14 +147,43 @@ Public Class IXRORIOGroupBox
 
     End Sub
 
+    ''' <summary>
+    ''' One tab per language of the flag text boxes and drop-downs inside the box, in their order.
+    ''' The selected language (the first one until a tab is clicked) gets the selected tab, and only
+    ''' its flag controls are shown.
+    ''' </summary>
+    Private Sub FillLanguageMenu()
+        Dim flagControls As New List(Of WebControl)
+        FindFlagControls(Me, flagControls)
+        Dim selected As Integer = 0
+        If ViewState("SelectedLCID") IsNot Nothing Then selected = CInt(ViewState("SelectedLCID"))
+        If selected = 0 AndAlso flagControls.Count > 0 Then selected = CObj(flagControls(0)).CurrentEditLCID
+        For Each flagControl As WebControl In flagControls
+            Dim lcid As Integer = CObj(flagControl).CurrentEditLCID
+            flagControl.Visible = (lcid = selected)
+            If Not _MenuItems.Exists(Function(item) item.LCID = lcid) Then
+                Dim culture As System.Globalization.CultureInfo = System.Globalization.CultureInfo.GetCultureInfo(lcid)
+                _MenuItems.Add(New LanguageItem With {.Name = culture.TwoLetterISOLanguageName.ToUpper, .LCID = lcid, .IsSelect = (lcid = selected), .ToolTip = culture.DisplayName, .Enabled = flagControl.Enabled})
+            End If
+        Next
+    End Sub
+
+    Private Shared Sub FindFlagControls(parent As Control, found As List(Of WebControl))
+        For Each child As Control In parent.Controls
+            If TypeOf child Is IXRORIOFlagTextBox OrElse TypeOf child Is IXRORIOFlagDropDown Then found.Add(CType(child, WebControl))
+            FindFlagControls(child, found)
+        Next
+    End Sub
+
     Private Sub PageEditModeChanged(sender As Object, e As EventArgs)
 
     End Sub
 
     Private Sub IXRORIOGroupBox_Load(sender As Object, e As EventArgs) Handles Me.Load
         If _ShowLanguageMenu Then
-            ' The items are cleared on every Load, so items added before Load are not rendered.
+            ' The items are built again on every Load from the flag controls the box holds.
             _MenuItems.Clear()
+            FillLanguageMenu()
 
 
         End If
@@ -169,7 +198,9 @@ Public Class IXRORIOGroupBox
 
             Dim value As Integer = 0
             If Int32.TryParse(eventArgument, value) Then
-
+                ViewState("SelectedLCID") = value
+                _MenuItems.Clear()
+                FillLanguageMenu()
             End If
         End If
     End Sub

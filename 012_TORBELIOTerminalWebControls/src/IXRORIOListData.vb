@@ -1855,13 +1855,17 @@ Imports System.Web.UI.HtmlControls
                         AddSelectLetter = False
                         _SelectTypeUsed = Selecttypes.Letter
                         Me.SelectedLetter = myKey
+                        If _LetterData.ContainsKey(myKey) Then
                         _LetterData(myKey)._IsSelect = True
                         _LetterData(myKey)._CssClass = _CssClassSelectLetter
+                        End If
                         _DataList.Add(itm)
                     ElseIf Me.SelectedLetter.Equals(myKey, StringComparison.InvariantCultureIgnoreCase) Then
                         AddSelectLetter = False
+                        If _LetterData.ContainsKey(myKey) Then
                         _LetterData(myKey)._IsSelect = True
                         _LetterData(myKey)._CssClass = _CssClassSelectLetter
+                        End If
                         _SelectTypeUsed = Selecttypes.Letter
                         If Me.SelectedLetter = "" Then Me.SelectedLetter = myKey
                         _DataList.Add(itm)
@@ -1875,7 +1879,7 @@ Imports System.Web.UI.HtmlControls
 
             'Sort
             If Not String.IsNullOrEmpty(DataSortField) Then
-                Dim Sortt As New SortListArray(CBool(Me.DataSortDirection), Me.DataSortField)
+                Dim Sortt As New SortListArray(Me.DataSortDirection = ComponentModel.ListSortDirection.Ascending, Me.DataSortField)
                 _DataList.Sort(Sortt)
             End If
 
@@ -2056,6 +2060,58 @@ Imports System.Web.UI.HtmlControls
     ''' Layout is built right after the base Init so the child controls are present for view state
     ''' and postback data loading.
     ''' </summary>
+    ''' <summary>
+    ''' Creates the child controls, lists and resource reader that the layout and the binding use,
+    ''' and attaches their handlers. The pager buttons send the "PAGER" command with the arguments
+    ''' "1" (first) to "4" (last).
+    ''' </summary>
+    Public Sub New()
+        MyBase.New()
+        _basediv = New System.Web.UI.WebControls.WebControl(HtmlTextWriterTag.Div)
+        _LetterRepeater = New Repeater
+        _PageSizeRepeater = New Repeater
+        _SearchTextBox = New TextBox
+        _SearchTextDelete = New ImageButton
+        _FieldListBox = New ListBox
+        _DataRepeater = New DataList
+        _DataPanel = New Panel
+        _DataPanelScrollPos = New HtmlInputHidden
+        _CtlFirstPage = New ImageButton
+        _CtlPreviousPage = New ImageButton
+        _CtlNextPage = New ImageButton
+        _CtlLastPage = New ImageButton
+        _CtlSortDown = New ImageButton
+        _CtlSortUp = New ImageButton
+        _CtlPageText = New Label
+        _CtlPageText2 = New Label
+        _LabelText = New Label
+        _NoDataLabel = New Label
+        _LetterData = New Dictionary(Of String, LetterItem)
+        _PageSizeData = New List(Of PageSizeItem)
+        _FieldList = New List(Of FieldSelecterItem)
+        _DataList = New ArrayList
+        mydataSource = New PagedDataSource
+        _SR = New SR
+        _RaiseSelectEvent = True
+
+        Dim pagerArgument As Integer = 1
+        For Each pagerButton As ImageButton In New ImageButton() {_CtlFirstPage, _CtlPreviousPage, _CtlNextPage, _CtlLastPage}
+            pagerButton.CommandName = "PAGER"
+            pagerButton.CommandArgument = pagerArgument.ToString
+            AddHandler pagerButton.Command, AddressOf ItemCommand
+            pagerArgument += 1
+        Next
+        AddHandler _CtlSortDown.Click, AddressOf Sort_Click
+        AddHandler _CtlSortUp.Click, AddressOf Sort_Click
+        AddHandler _FieldListBox.SelectedIndexChanged, AddressOf FieldSelectedIndexChanged
+        AddHandler _LetterRepeater.ItemCommand, AddressOf LetterItemCommand
+        AddHandler _LetterRepeater.ItemDataBound, AddressOf LetterItemDataBound
+        AddHandler _PageSizeRepeater.ItemCommand, AddressOf LetterItemCommand
+        AddHandler _DataRepeater.ItemCommand, AddressOf RepeaterItemCommand
+        AddHandler _DataRepeater.ItemDataBound, AddressOf ListItemDataBound
+        AddHandler _DataRepeater.ItemDataBound, AddressOf RepeaterItemDataBound
+    End Sub
+
     Protected Overrides Sub OnInit(ByVal e As System.EventArgs)
         MyBase.OnInit(e)
 

@@ -26,7 +26,7 @@ Imports System.Web.UI.WebControls
         ' The box is centred by placing its top-left corner at the middle of the viewport and
         ' shifting it back by half its size. With the default 500 x 500 this gives margin-left and
         ' margin-top of -250px. An odd size such as 301 gives -150.5px.
-        writer.Write("<div " & IIf(String.IsNullOrEmpty(Me.BoxCssClass), "", "class=""" & Me.BoxCssClass & """ ") & "style=""width:" & Me.BoxWidthPixel & "px;height:" & Me.BoxHeightPixel & "px;top:50%;left:50%;margin-left: " & (Me.BoxWidthPixel / 2 * -1) & "px;margin-top: " & (Me.BoxHeightPixel / 2 * -1) & "px;position:fixed;"">")
+        writer.Write("<div " & IIf(String.IsNullOrEmpty(Me.BoxCssClass), "", "class=""" & Me.BoxCssClass & """ ") & "style=""width:" & Me.BoxWidthPixel & "px;height:" & Me.BoxHeightPixel & "px;top:50%;left:50%;margin-left: " & (Me.BoxWidthPixel / 2 * -1).ToString(Globalization.CultureInfo.InvariantCulture) & "px;margin-top: " & (Me.BoxHeightPixel / 2 * -1).ToString(Globalization.CultureInfo.InvariantCulture) & "px;position:fixed;"">")
 
     End Sub
 
@@ -245,9 +245,9 @@ Imports System.Web.UI.WebControls
     End Sub
 
     Protected Overrides Sub RenderChildren(ByVal writer As System.Web.UI.HtmlTextWriter)
-        ' Children render only while OpenModeMode is 1. ShowPopup sets it only when AutoClose is
-        ' False, and HidePopup clears it.
-        If ViewState("OpenModeMode") = 1 Then
+        ' With AutoClose the box is opened and closed on the client, so its children always render.
+        ' Otherwise they render only while OpenModeMode is 1: ShowPopup sets it, HidePopup clears it.
+        If Me.AutoClose OrElse ViewState("OpenModeMode") = 1 Then
             MyBase.RenderChildren(writer)
         End If
     End Sub

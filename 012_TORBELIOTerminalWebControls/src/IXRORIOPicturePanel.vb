@@ -441,6 +441,19 @@ Public Class IXRORIOPicturePanel
         End If
     End Sub
 
+    ''' <summary>
+    ''' Creates the tab table, the two tab links, the selection panel and the picture list that
+    ''' BuildControls lays out.
+    ''' </summary>
+    Public Sub New()
+        MyBase.New()
+        _baseTab = New Table
+        hyperTab1 = New HyperLink
+        hyperTab2 = New HyperLink
+        _PanelSelect = New Panel
+        _PictureList = New DataList
+    End Sub
+
     Private Sub IXRORIOPicturePanel_Init(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Init
 
         BuildControls()

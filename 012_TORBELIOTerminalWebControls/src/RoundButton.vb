@@ -92,7 +92,7 @@ Public Class RoundButton
             ' When enabled, clicking the span clicks the button through its ClientID. When
             ' disabled, the span gets ButtonImageCssDisabled and no handler.
             writer.Write("<span class=""" & IIf(Me.Enabled, ButtonImageCss, ButtonImageCssDisabled) & """" & _
-                        IIf(Me.Enabled, "onclick=""document.getElementById('" & Me.ClientID & "').click();""", "") & "></span>")
+                        IIf(Me.Enabled, " onclick=""document.getElementById('" & Me.ClientID & "').click();""", "") & "></span>")
         End If
         ' Closes the wrapper opened in RenderBeginTag. The two must stay paired.
         writer.Write("</div>")

@@ -21,7 +21,7 @@ Public Class SR
 
         Try
             If Not String.IsNullOrEmpty(Key) Then
-                Value = My.Resources.Website.ResourceManager.GetString(Key)
+                Value = My.Resources.Website.ResourceManager.GetString(Key, My.Resources.Website.Culture)
                 ' ResourceManager returns Nothing for an unknown key, so substitute a message and
                 ' never return Nothing.
                 If Value Is Nothing Then

@@ -19,15 +19,14 @@ Public Class ValueParser
 
                 For Each itemKey As String In ItemList
                     ' Empty parts are dropped. "User=bob;Flag" gives User=bob and Flag="". "k=a=b"
-                    ' gives k="". "=v" gives v="".
-                    Dim ItemValue As String() = itemKey.Split(New String() {ValueSeperator}, StringSplitOptions.RemoveEmptyEntries)
+                    ' gives k="a=b". "=v" gives v="".
+                    Dim ItemValue As String() = itemKey.Split(New String() {ValueSeperator}, 2, StringSplitOptions.RemoveEmptyEntries)
                     If ItemValue.Length > 0 Then
                         If ItemValue.Length = 2 Then
-                            ' A repeated key throws here. The catch then ends parsing, and only
-                            ' the pairs before it are returned.
-                            response.Add(ItemValue(0), ItemValue(1))
+                            ' A repeated key keeps its last value.
+                            response(ItemValue(0)) = ItemValue(1)
                         Else
-                            response.Add(ItemValue(0), "")
+                            response(ItemValue(0)) = ""
                         End If
                     End If
                 Next
