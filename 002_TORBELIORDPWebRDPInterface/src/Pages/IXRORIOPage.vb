@@ -164,15 +164,15 @@ Public Class IXRORIOPage
         Return False
     End Function
     Public Function ShowHelp() As Boolean
-        If TermSettings.WebFlag And TORBELIO.Terminal.TerminalData.TermSettings.WebFlags.DoNotAllowHelp Then Return False
+        If TermSettings.WebFlag And TORBELIO.Terminal.TerminalData.TermSettings.WebFlags.DoNotShowHelp Then Return False
         Return True
     End Function
     Public Function ShowSupport() As Boolean
-        If TermSettings.WebFlag And TORBELIO.Terminal.TerminalData.TermSettings.WebFlags.DoNotAllowSupport Then Return False
+        If TermSettings.WebFlag And TORBELIO.Terminal.TerminalData.TermSettings.WebFlags.DoNotShowSupport Then Return False
         Return True
     End Function
     Public Function ShowClientDownload() As Boolean
-        If TermSettings.WebFlag And TORBELIO.Terminal.TerminalData.TermSettings.WebFlags.DoNotAllowClientDownload Then Return False
+        If TermSettings.WebFlag And TORBELIO.Terminal.TerminalData.TermSettings.WebFlags.DoNotShowClientDownload Then Return False
         Return True
     End Function
     ''' <summary>

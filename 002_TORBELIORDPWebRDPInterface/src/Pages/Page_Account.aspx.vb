@@ -177,7 +177,7 @@ Public Class Page_Account
                 ' Mode0 skips the check. Each other mode returns with its own message before the
                 ' match check is reached.
                 Select Case Me.TermSettings.UserPasswordKomplexMode
-                    Case TermSettings.PasswordKomplexModes.Mode0
+                    Case TermSettings.PasswordKomplexModes.None
                         'No Test
                     Case TermSettings.PasswordKomplexModes.Mode1UpperLetter
                         'At least one UpperLetter

@@ -141,7 +141,7 @@ Public Class Page_Remote
             Try
                 Me.UserAuth.UserSetupID = CurrentLogonSetupID
                 If Not Me.TermSettings Is Nothing Then
-                    If ((Me.TermSettings.WebFlag And Webflags.DisallowPasswordChange) = Webflags.DisallowPasswordChange) Then
+                    If ((Me.TermSettings.WebFlag And TermSettings.WebFlags.DoNotAllowPasswordChange) = TermSettings.WebFlags.DoNotAllowPasswordChange) Then
                         Me.UserAuth.DisallowPasswordChange = True
                     Else
                         Me.UserAuth.DisallowPasswordChange = False
