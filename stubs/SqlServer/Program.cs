@@ -332,7 +332,7 @@ namespace SqlServer
             return prms.TryGetValue(Key(name), out v) && v != null ? v : DBNull.Value;
         }
 
-        // Statements end at ';' or, for INSERT ... VALUES (...) SELECT ..., before the SELECT.
+        // Statements end at ';' or, after INSERT ... VALUES (...), UPDATE or DELETE, before a SELECT.
         static IEnumerable<string> Split(string sql)
         {
             var cur = new StringBuilder();
@@ -354,7 +354,7 @@ namespace SqlServer
                 }
                 else if (depth == 0 && (i == 0 || !char.IsLetterOrDigit(sql[i - 1]) && sql[i - 1] != '_')
                     && string.Compare(sql, i, "SELECT", 0, 6, StringComparison.OrdinalIgnoreCase) == 0
-                    && Regex.IsMatch(cur.ToString(), @"^\s*INSERT\b.*\bVALUES\s*\(.*\)\s*$", RegexOptions.IgnoreCase | RegexOptions.Singleline))
+                    && Regex.IsMatch(cur.ToString(), @"^\s*(INSERT\b.*\bVALUES\s*\(.*\)|UPDATE\b.*|DELETE\b.*)\s*$", RegexOptions.IgnoreCase | RegexOptions.Singleline))
                 {
                     yield return cur.ToString();
                     cur.Clear();
