@@ -7,6 +7,7 @@ using System.Runtime.InteropServices;
 using System.Text;
 using System.Threading;
 using System.Timers;
+using Pcsmon;
 using TORBELIO.FSMonitoring.Service.Common;
 using TORBELIO.FSMonitoring.Service.LogWriter;
 
@@ -98,9 +99,8 @@ namespace TORBELIO.FSMonitoring.Service
                 {
                     bool includeResult = this.IsIncluded(path, true);
                     bool excludeResult = this.IsIncluded(path, false);
-                    // An event passes only when exactly one of the two lists matches. A path
-                    // matched by both the include list and the exclude list is dropped.
-                    if ((includeResult ^ excludeResult)) //XOR
+                    // An event passes when the include list matches and the exclude list does not.
+                    if (includeResult && !excludeResult)
                     {
                         if (_logType == LogType.All)
                             this.Loged(sender, e);
@@ -199,11 +199,10 @@ namespace TORBELIO.FSMonitoring.Service
 
         #endregion
 
-        [DllImport("kernel32.dll")]
-        private static extern uint GetLogicalDrives();
+        // No kernel32 on this machine: the drives come from the stand-in (stubs/Pcsmon).
+        private static uint GetLogicalDrives() { return Kernel32.GetLogicalDrives(); }
 
-        [DllImport("kernel32.dll")]
-        public static extern DriveType GetDriveType([MarshalAs(UnmanagedType.LPStr)] string lpRootPathName);
+        public static DriveType GetDriveType(string lpRootPathName) { return (DriveType)Kernel32.GetDriveType(lpRootPathName); }
 
         /// <summary>
         /// All drives
@@ -406,7 +405,7 @@ namespace TORBELIO.FSMonitoring.Service
             get { return _includeFilter; }
             set
             {
-                _includeFilter = value;
+                _includeFilter = value ?? string.Empty;
                 Settings.Instance.IncludeFilter = _includeFilter;
                 // Entries are separated by ';'. Empty entries are dropped, so "a;;b" gives two
                 // filters.
@@ -422,7 +421,7 @@ namespace TORBELIO.FSMonitoring.Service
             get { return _excludeFilter; }
             set
             {
-                _excludeFilter = value;
+                _excludeFilter = value ?? string.Empty;
                 Settings.Instance.ExcludeFilter = _excludeFilter;
                 _exclFilters = _excludeFilter.Split(new[] { ';' }, StringSplitOptions.RemoveEmptyEntries);
             }
@@ -518,9 +517,9 @@ namespace TORBELIO.FSMonitoring.Service
                                          ? keyValuePair.Key.ToString()
                                          : String.Empty;
 
-                // Watchers are created only when Delete is part of _logType and the drive's bit is
-                // set in _currDriveMask.
-                if (!string.IsNullOrEmpty(driveLetter) && (this._logType & LogType.Delete) == LogType.Delete)
+                // Watchers are created only when asked to, when Delete is part of _logType and the
+                // drive's bit is set in _currDriveMask.
+                if (create && !string.IsNullOrEmpty(driveLetter) && (this._logType & LogType.Delete) == LogType.Delete)
                 {
                     if (!_deleteWatchers.ContainsKey(driveLetter))
                     {
@@ -542,11 +541,11 @@ namespace TORBELIO.FSMonitoring.Service
         private void _watcher_Deleted(object sender, FileSystemEventArgs e)
         {
             string path = e.FullPath;
-            // Deletions go through the same include/exclude XOR rule as driver events, so only
+            // Deletions go through the same include/exclude rule as driver events, so only
             // deletes that could be logged are remembered.
             bool includeResult = this.IsIncluded(path, true);
             bool excludeResult = this.IsIncluded(path, false);
-            if ((includeResult ^ excludeResult)) //XOR
+            if (includeResult && !excludeResult)
             {
                 // Keeps the pending-delete set small: when it reaches 5 entries it is emptied
                 // before the new path is added.
@@ -978,6 +977,7 @@ namespace TORBELIO.FSMonitoring.Service
                                 sessionRecord.SetInfo(strSplit, _includeSid);
                             }
                         }
+                        else break; // a short trailing fragment ends the buffer
                     }
                     DateTime tcNow = DateTime.Now;
                     var span = TimeSpan.FromTicks(tcNow.Ticks - dwtcNow);

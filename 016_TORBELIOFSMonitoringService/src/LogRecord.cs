@@ -53,6 +53,8 @@ namespace TORBELIO.FSMonitoring.Service
             _logType = record.LogType;
             _sid = record._sid;
             _dateTime = record.DateTime;
+            _data = record._data;
+            _transactionStatus = record._transactionStatus;
 		}
 
         /// <summary>

@@ -35,7 +35,7 @@ namespace TORBELIO.FSMonitoring.Client.FSMonSheet
                     // name throws, so registration happens only once.
                     if (ChannelServices.GetChannel(CHANNEL_NAME) == null)
                     {                        
-                            _channel = new IpcClientChannel(CHANNEL_NAME, null);
+                            _channel = new IpcClientChannel(CHANNEL_NAME, new BinaryClientFormatterSinkProvider());
                             ChannelServices.RegisterChannel(_channel, false);
                             WellKnownClientTypeEntry[] remoteObjects = RemotingConfiguration.GetRegisteredWellKnownClientTypes();
                             // The well-known type is registered only when no client types are
@@ -65,18 +65,9 @@ namespace TORBELIO.FSMonitoring.Client.FSMonSheet
 
         private static bool IsServiceReady()
         {
-            ServiceController[] scServices;
-            scServices = ServiceController.GetServices();
-            foreach (ServiceController scTemp in scServices)
-            {
-                if (scTemp.ServiceName.Equals(SERVICE_NAME))
-                {
-                    // Returns on the first name match, so the answer is the status of that one
-                    // service; a stopped or paused service gives false.
-                    return scTemp.Status == ServiceControllerStatus.Running;
-                }
-            }
-            return false;
+            // Mono has no service list (ServiceController.GetServices): the service runs while its
+            // IPC port, ipc://FSMonitorSrv (a socket in the temp folder), is there.
+            return System.IO.File.Exists(System.IO.Path.Combine(System.IO.Path.GetTempPath(), "FSMonitorSrv"));
         }
 
         public bool IsChannelReady

@@ -161,9 +161,8 @@ namespace TORBELIO.FSMonitoring.Service.LogWriter
 			StreamWriter stw = null;
 			FileStream fs;
 
-			// The period goes through TranslatePeriodToHours, which scales by the delete-limit
-			// unit, not by any create-period unit.
-			if (_traceFileName == null || td_hours >= TranslatePeriodToHours(_fileCreatePeriod))
+			// The create period counts in hours, as the hourly file names do.
+			if (_traceFileName == null || td_hours >= _fileCreatePeriod)
 			{
 				DateTime dtNow = DateTime.Now;
                 // Truncated to the hour so the file name and the next rollover line up, e.g. 14:37
@@ -177,14 +176,13 @@ namespace TORBELIO.FSMonitoring.Service.LogWriter
 					_lastTimeFileCreate.Hour);
 			}
 
-            // Up to three pool threads run OnTrace at once; a thread that finds the flag set skips
-            // the write, so that message is not written to the file.
-            if (!flag)
+            // Up to three pool threads run OnTrace at once; they write one after another.
+            lock (_lock)
             {
                 flag = true;
                 try
                 {
-                    string strFileName = string.Format("{0}\\{1}", _tracePath, _traceFileName);
+                    string strFileName = Path.Combine(_tracePath, _traceFileName);
                     // Append creates the file if missing; FileShare.Read lets viewers open it
                     // while writing. The stream is opened and closed per message.
                     fs = new FileStream(strFileName, FileMode.Append, FileAccess.Write, FileShare.Read);
@@ -220,7 +218,7 @@ namespace TORBELIO.FSMonitoring.Service.LogWriter
 			DirectoryInfo di = new DirectoryInfo(_tracePath);
             FileInfo[] aFi = di.GetFiles(MASK_TRACEFILE_NAME);
 			DateTime dtLimit, dtCreate;
-            string strFileName = string.Format("{0}\\{1}", _tracePath, _traceFileName);
+            string strFileName = Path.Combine(_tracePath, _traceFileName);
 
 			// Age cleanup runs at most once an hour; the size check runs only in calls between
 			// those hourly passes.
@@ -308,8 +306,7 @@ namespace TORBELIO.FSMonitoring.Service.LogWriter
         {
             int retPeriod = 1;
 
-            // The unit comes from _filesDeleteLimitEn, whatever the argument means, so the create
-            // period and the delete limit share one unit.
+            // The unit comes from _filesDeleteLimitEn: this is the delete limit's unit.
             switch(_filesDeleteLimitEn)
             {
                 case (int)TORBELIO.FSMonitoring.FileDeleteEnum.Day:
