@@ -747,7 +747,7 @@ Public Class TerminalAllowServerUser
     Dim tmpDataTable As System.Data.DataTable = Nothing
     Dim DBData As New DataHandler
     Try
-      DBData.CommandText = "SELECT * FROM TerminalAllowServerUserComplete WHERE (AllowServerUser.UserID = @UserID)"
+      DBData.CommandText = "SELECT * FROM TerminalAllowServerUserComplete WHERE (UserID = @UserID)"
       DBData.Prarameter.Add("@UserID", ID)
       tmpDataTable = DBData.ExecuteReader
       If Not tmpDataTable Is Nothing Then

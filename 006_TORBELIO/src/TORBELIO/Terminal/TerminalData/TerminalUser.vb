@@ -1085,7 +1085,7 @@ Public Class TerminalUser
             End If
             db.Prarameter.Add("@SetupID", SetupID)
             db.Prarameter.Add("@NumberUser", NumberUser)
-            db.Prarameter.Add("@Password", Password)
+            db.Prarameter.Add("@Password", _password)
             db.Prarameter.Add("@Enabled", Enabled)
             db.Prarameter.Add("@Title", Title)
             db.Prarameter.Add("@Name", Name)
