@@ -40,7 +40,8 @@ CREATE TABLE TerminalUserProperty (ID INTEGER PRIMARY KEY AUTOINCREMENT, PropID 
 CREATE TABLE TerminalServer (
   ID INTEGER PRIMARY KEY AUTOINCREMENT, IPAddress nvarchar(255) COLLATE NOCASE NOT NULL DEFAULT '', IPWebAddress nvarchar(255) DEFAULT '', Port int DEFAULT 3389,
   DescriptionShort nvarchar(255) COLLATE NOCASE DEFAULT '', Description nvarchar(1000) DEFAULT '', IconName nvarchar(255) DEFAULT '', IconImage image,
-  Enabled bit DEFAULT 1, AccessKey uniqueidentifier, TrackingKey uniqueidentifier, PoolLogOffTimeOutMin int DEFAULT 0, Flags int DEFAULT 0,
+  Enabled bit DEFAULT 1, AccessKey uniqueidentifier,
+  TrackingKey uniqueidentifier DEFAULT (lower(hex(randomblob(4)) || '-' || hex(randomblob(2)) || '-4' || substr(hex(randomblob(2)), 2) || '-a' || substr(hex(randomblob(2)), 2) || '-' || hex(randomblob(6)))), PoolLogOffTimeOutMin int DEFAULT 0, Flags int DEFAULT 0,
   Created datetime, LastUpdate datetime, CreatedByUser nvarchar(100) DEFAULT '', LastUpdateByUser nvarchar(100) DEFAULT '');
 
 CREATE TABLE tblTerminalSessions (ID INTEGER PRIMARY KEY AUTOINCREMENT, SessionStart datetime, SessionServer int, SessionUser int,

@@ -1,0 +1,137 @@
+Imports System.Data.SqlClient
+Imports System.IO
+Imports TORBELIO.Terminal.TerminalData
+Imports Xunit
+
+''' <summary>
+''' Starts the SQL Server stand-in on a free loopback port with a new database file from 006's
+''' schema and points 006's Connection at it, as the programs do from their settings.
+''' </summary>
+Public NotInheritable Class StandIn
+    Implements IDisposable
+
+    Private ReadOnly _process As Process
+    Private ReadOnly _db As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".db")
+
+    Public Sub New()
+        Dim dir As String = AppDomain.CurrentDomain.BaseDirectory
+        Dim root As String = dir
+        While Not Directory.Exists(Path.Combine(root, "006_TORBELIO"))
+            root = Path.GetDirectoryName(root)
+        End While
+        Dim args As String = String.Format("""{0}"" --db ""{1}"" --schema ""{2}"" --listen 127.0.0.1:0",
+            Path.Combine(dir, "SqlServer.exe"), _db, Path.Combine(root, "006_TORBELIO", "data", "terminal.sql"))
+        _process = Process.Start(New ProcessStartInfo("mono", args) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim line As String = _process.StandardOutput.ReadLine()
+        Connection.DefaultConnectionString = "Data Source=127.0.0.1," & line.Substring(line.LastIndexOf(":"c) + 1) & ";User ID=sa;Password=x;Initial Catalog=terminal"
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _process.Kill()
+        _process.WaitForExit()
+        For Each f As String In {_db, _db & "-wal", _db & "-shm"}
+            File.Delete(f)
+        Next
+    End Sub
+End Class
+
+Public Class DataServerTests
+    Implements IClassFixture(Of StandIn)
+
+    Public Sub New(ByVal standIn As StandIn)
+    End Sub
+
+    Private Shared Function NewUser(ByVal name As String) As TerminalUser
+        Dim user As New TerminalUser()
+        user.NumberUser = name
+        user.Password = "secret"
+        user.Enabled = True
+        user.Save()
+        Return TerminalUser.GetByName(name)
+    End Function
+
+    <Fact>
+    Public Sub LogonUserAcceptsThePasswordRefusesAWrongOneAndLocksAfterMaxRetry()
+        Dim user As TerminalUser = NewUser("alice")
+        Assert.Equal("secret", user.Password)
+        Assert.Equal(TerminalUser.LogonReturns.OK, TerminalUser.LogonUser("alice", "secret", 2, 5, "127.0.0.1", "1.0"))
+        Assert.Equal(TerminalUser.LogonReturns.WrongUserOrPassword, TerminalUser.LogonUser("alice", "wrong", 2, 5, "127.0.0.1", "1.0"))
+        Assert.Equal(TerminalUser.LogonReturns.WrongUserOrPassword, TerminalUser.LogonUser("alice", "wrong", 2, 5, "127.0.0.1", "1.0"))
+        Assert.Equal(TerminalUser.LogonReturns.UserLocked, TerminalUser.LogonUser("alice", "secret", 2, 5, "127.0.0.1", "1.0"))
+        Assert.True(TerminalUser.GetByName("alice").UserIsLocked)
+    End Sub
+
+    <Fact>
+    Public Sub ServerIsSavedAndLoaded()
+        Dim server As New TerminalServer()
+        server.IPAddress = "10.1.2.3"
+        server.DescriptionShort = "ts1"
+        server.Description = "first"
+        server.Save()
+        Assert.True(server.ID > 0)
+        Assert.Equal("ts1", TerminalServer.GetByIPAddress("10.1.2.3").DescriptionShort)
+        Assert.Equal(server.ID, TerminalServer.GetByName("TS1").ID)
+    End Sub
+
+    <Fact>
+    Public Sub SessionIsOpenedAndClosed()
+        Dim session As New TerminalSession()
+        session.SessionUser = 7
+        session.SessionServer = 3
+        session.SessionLogonUser = "bob"
+        session.SessionClientIP = "10.0.0.9"
+        session.CurrentState = TerminalSession.SessionStates.Logon
+        session.Save()
+        Assert.Equal(session.ID, TerminalSession.GetLogonSessionID(3, "bob", "10.0.0.9").ID)
+        session.CurrentState = TerminalSession.SessionStates.Logoff
+        session.Save()
+        Assert.Equal(TerminalSession.SessionStates.Logoff, TerminalSession.Create(session.ID).CurrentState)
+        Assert.Equal(0, TerminalSession.GetListByUser(7, TerminalSession.SessionStates.Logon).Count)
+    End Sub
+
+    <Fact>
+    Public Sub LogIsWrittenAndRead()
+        Dim log As New TerminalLog()
+        log.UserID = 42
+        log.Message = "hello"
+        log.Save()
+        Assert.Equal("hello", TerminalLog.Create(log.LogID).Message)
+        Assert.Equal(1, TerminalLog.GetListByUserID(42).Count)
+    End Sub
+
+    <Fact>
+    Public Sub ObjectAndFieldExistenceComesFromTheSchema()
+        Assert.True(SQLUpdater.ObjectExists("TD_User", "Table"))
+        Assert.True(SQLUpdater.ObjectExists("dbo.spGetUserServerLogon2", "Procedure"))
+        Assert.False(SQLUpdater.ObjectExists("TD_User", "Procedure"))
+        Assert.True(SQLUpdater.FieldExists("TerminalServer", "ipaddress"))
+        Assert.False(SQLUpdater.FieldExists("TerminalServer", "SERVER"))
+    End Sub
+
+    <Fact>
+    Public Sub ServerLogonDataComesFromTheProcedure()
+        Dim user As TerminalUser = NewUser("carol")
+        Dim server As New TerminalServer()
+        server.IPAddress = "10.9.9.9"
+        server.DescriptionShort = "ts9"
+        server.Description = "ninth"
+        server.Enabled = True
+        server.Save()
+        Dim db As New DataHandler()
+        db.CommandText = "INSERT INTO TerminalAllowServerUser (UserID, ServerID, LogonUserName, LogonDomainName) VALUES (@UserID, @ServerID, 'ntcarol', 'DOM')"
+        db.Prarameter.Add("@UserID", user.ID)
+        db.Prarameter.Add("@ServerID", server.ID)
+        db.ExecuteNonQuery()
+        Dim data As DataTable = user.GetServerLogonData(Guid.NewGuid(), TerminalUser.LogonDataModes.WebLogon)
+        Assert.Equal(1, data.Rows.Count)
+        Assert.Equal("ntcarol", data.Rows(0)("NTUser"))
+        Assert.Equal(server.ID, data.Rows(0)("ServerID"))
+    End Sub
+
+    <Fact>
+    Public Sub BadStatementRaisesSqlException()
+        Dim db As New DataHandler()
+        db.CommandText = "SELECT * FROM NoSuchTable"
+        Assert.Throws(Of SqlException)(Function() db.ExecuteReader())
+    End Sub
+End Class
