@@ -1899,7 +1899,7 @@ Imports System.Web.UI.HtmlControls
                 _DataRepeater.DataSource = mydataSource
 
                 PageCount = mydataSource.PageCount
-                If Me.CurrentPage > PageCount Then Me.CurrentPage = PageCount
+                If Me.CurrentPage > PageCount Then Me.CurrentPage = PageCount : mydataSource.CurrentPageIndex = Me.CurrentPage - 1
                 ' Applies the identity match found above if it survived filtering. SelectIndex
                 ' then holds its position in the whole filtered, sorted list, not its position
                 ' within the page.

@@ -111,7 +111,7 @@ Public Class IXRORIOSplitter
             st.Append("function SplitterData(arg, context) {}")
             ' On resize the browser calls back with "size=<width>", for example "size=250", which
             ' RaiseCallbackEvent handles.
-            Dim callBackRef As String = cs.GetCallbackEventReference(Me, "sendarg", "SplitterData", "")
+            Dim callBackRef As String = cs.GetCallbackEventReference(Me, "sendarg", "SplitterData", "null")
 
             sb.AppendLine("resizecallback:function(arg){")
             sb.AppendLine("var sendarg='size='+arg;")
