@@ -310,11 +310,11 @@ namespace SqlServer
                         foreach (Match p in ParamRef.Matches(Regex.Replace(text, "'[^']*'", "''")))
                             if (!cmd.Parameters.Contains(p.Value))
                                 cmd.Parameters.Add(new SqliteParameter(p.Value, Lookup(prms, p.Value)));
+                        long before = TotalChanges();
                         using (var r = cmd.ExecuteReader())
-                        {
-                            if (r.FieldCount > 0) SendResult(r, done);
-                            else Done(done, 0x11, r.RecordsAffected < 0 ? 0 : r.RecordsAffected);
-                        }
+                            if (r.FieldCount > 0) { SendResult(r, done); continue; }
+                        // rows changed, counting those that INSTEAD OF triggers change for a view
+                        Done(done, 0x11, TotalChanges() - before);
                     }
                 }
                 catch (Exception e)
@@ -324,6 +324,11 @@ namespace SqlServer
                 }
             }
             return true;
+        }
+
+        long TotalChanges()
+        {
+            using (var cmd = new SqliteCommand("SELECT total_changes()", db)) return Convert.ToInt64(cmd.ExecuteScalar());
         }
 
         static object Lookup(Dictionary<string, object> prms, string name)
