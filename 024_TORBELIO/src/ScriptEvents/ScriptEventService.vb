@@ -90,7 +90,7 @@ Friend Class ScriptEventService
             If Not config.AppSettings.Settings(StringTable.GetString(8978)) Is Nothing Then _
             Boolean.TryParse(config.AppSettings.Settings(StringTable.GetString(8978)).Value, logStartupInfo)
 
-            If Not String.IsNullOrEmpty(config.AppSettings.Settings(StringTable.GetString(9019)).Value) Then _
+            If config.AppSettings.Settings(StringTable.GetString(9019)) IsNot Nothing AndAlso Not String.IsNullOrEmpty(config.AppSettings.Settings(StringTable.GetString(9019)).Value) Then _
                     dllBasePath = config.AppSettings.Settings(StringTable.GetString(9019)).Value
 
             ' With no base path configured, script DLL references resolve against the service
@@ -271,7 +271,7 @@ Friend Class ScriptEventService
                 mailDestination.Level = Diagnostics.TraceLevel.Warning
             End If
 
-            If Not String.IsNullOrEmpty(config.AppSettings.Settings(StringTable.GetString(9802)).Value) Then _
+            If config.AppSettings.Settings(StringTable.GetString(9802)) IsNot Nothing AndAlso Not String.IsNullOrEmpty(config.AppSettings.Settings(StringTable.GetString(9802)).Value) Then _
             mailDestination.AddSetting(StringTable.GetString(9847), config.AppSettings.Settings(StringTable.GetString(9802)).Value)
 
             If Not config.AppSettings.Settings(StringTable.GetString(9874)) Is Nothing Then
@@ -498,7 +498,7 @@ Friend Class ScriptEventService
                     'Running events that are too old are marked as failed.
                     Dim currentTime As Date = Date.Now()
                     Dim age As TimeSpan = currentTime.Subtract(runningEvent.CreatedDate)
-                    If age.Hours > 1 Then
+                    If age.TotalHours > 1 Then
 
                         runningEvent.State = TerminalScriptEvent.States.Error
                         runningEvent.Result = StringTable.GetString(10865)
@@ -570,6 +570,7 @@ Friend Class ScriptEventService
                             scriptEvent.State = TerminalScriptEvent.States.Error
                             scriptEvent.Result = StringTable.GetString(11116) & scriptFile.ToString & StringTable.GetString(11131)
                             ScriptLogger.SendError(StringTable.GetString(11116) & scriptFile.ToString & StringTable.GetString(11131), Diagnostics.TraceLevel.Error)
+                            Exit Try
                         End If
                     End If
 
@@ -587,6 +588,7 @@ Friend Class ScriptEventService
                     ' event Failed.
                     If executeResult <> 0 Then
                         scriptEvent.State = TerminalScriptEvent.States.Error
+                        scriptEvent.Result = StringTable.GetString(11221) & executeResult.ToString & StringTable.GetString(11238) & result
                         ScriptLogger.SendError(StringTable.GetString(11164) & scriptEvent.Result, Diagnostics.TraceLevel.Error)
                     Else
                         scriptEvent.State = TerminalScriptEvent.States.Finished
@@ -607,14 +609,14 @@ Friend Class ScriptEventService
                 ' this server, and -1002 calls SetRemoteApp for DataObjectID1, which must be
                 ' positive.
                 If scriptEvent.DataObjectID = -1001 _
-                    AndAlso scriptEvent.DataObjectType = TerminalScriptEvent.OjectTypes.Client Then
+                    AndAlso scriptEvent.DataObjectType = TerminalScriptEvent.OjectTypes.TerminalServer Then
                     Dim detector As New AppDetect(appDetectPath, appDetectArguments, appDetectFlag)
                     Dim detected As Boolean = detector.StartDetect(serverID)
                     scriptEvent.State = TerminalScriptEvent.States.Finished
                     scriptEvent.Result = StringTable.GetString(11366)
 
                 ElseIf scriptEvent.DataObjectID = -1002 _
-                   AndAlso scriptEvent.DataObjectType = TerminalScriptEvent.OjectTypes.Client _
+                   AndAlso scriptEvent.DataObjectType = TerminalScriptEvent.OjectTypes.TerminalServer _
                    AndAlso scriptEvent.DataObjectID1 > 0 Then
                     Dim detector As New AppDetect(appDetectPath, appDetectArguments, appDetectFlag)
                     Dim detected As Boolean = detector.SetRemoteApp(scriptEvent.DataObjectID1)
@@ -724,7 +726,7 @@ Friend Class ScriptEventService
             host.AddObject(StringTable.GetString(11866), userDataObject, GetType(IUserData))
 
             '*** Interface UserManager
-            Dim manager As New UserManager(ScriptName)
+            Dim manager As New UserManager(Nothing)
             ' The admin credentials are the values decrypted in LoadSettings.
             manager.AdminUserName = adminUserName
             manager.AdminPassword = adminPassword

@@ -437,7 +437,7 @@ Namespace TORBELIO.Terminal.ServerService
                     Dim appsPath() As String = rsk.GetSubKeyNames
                     rsk.Close()
 
-                    Dim applist As New Dictionary(Of String, AppInfo)
+                    Dim applist As New Dictionary(Of String, AppInfo)(StringComparer.OrdinalIgnoreCase)
 
                     For Each appkey In appsPath
 
@@ -475,7 +475,7 @@ Namespace TORBELIO.Terminal.ServerService
                         'search from registry for known installation registry
                         'list for uninstall in hklm
 
-                        rsk = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall", False)
+                        rsk = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion", False)
                         If rsk IsNot Nothing Then
 
                             Dim tmp_val As String = rsk.GetValue("ProgramFilesDir", "")
@@ -486,7 +486,7 @@ Namespace TORBELIO.Terminal.ServerService
 
                         End If
 
-                        ' The x86 folder is read only in a 64-bit process. rsk from the Uninstall
+                        ' The x86 folder is read only in a 64-bit process. rsk from the CurrentVersion
                         ' key is still open here and is closed below.
                         If IntPtr.Size = 8 Then
 
@@ -557,9 +557,8 @@ Namespace TORBELIO.Terminal.ServerService
                         Dim ta As TerminalAppsCollection = TerminalAppsBase.GetListByServerOnly(ServerID)
                         For Each item As TerminalAppsBase In ta
 
-                            ' The lookup is case-sensitive, so a catalogue path differing only in
-                            ' letter case is not matched and the program is inserted again below.
-                            ' AppState 1 marks the entry as already stored.
+                            ' The lookup ignores letter case. AppState 1 marks the entry as already
+                            ' stored.
                             If applist.ContainsKey(item.AppExecutePath) Then
                                 Dim tg_val As AppInfo = applist.Item(item.AppExecutePath)
                                 tg_val.AppState = 1

@@ -25,7 +25,7 @@ Public Class FormDebug
         Button1.PerformClick()
     End Sub
 
-    Private Sub FormDebug_MenuComplete(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.MenuComplete
+    Private Sub FormDebug_FormClosed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.FormClosed
         Button2.PerformClick()
     End Sub
 End Class
