@@ -19,7 +19,7 @@ Friend Class BrowserKeyMapper
         Dim pt As New List(Of Keypressseqs)
         If EventType = EventTypes.Press Then
             Select Case BrowserType
-                Case GlobalFunc.BrowserTypes.MozillaBrowser
+                Case GlobalFunc.BrowserTypes.FireFox
                     ' Each pair of codes becomes one down/up tap of a single key.
                     Select Case KeyData
                         Case 220, 252
@@ -141,7 +141,7 @@ Friend Class BrowserKeyMapper
     ''' </summary>
     Friend Shared Function GetKeyValue(ByVal BrowserType As GlobalFunc.BrowserTypes, ByVal KeyData As Integer) As Integer
         Select Case BrowserType
-            Case GlobalFunc.BrowserTypes.MozillaBrowser
+            Case GlobalFunc.BrowserTypes.FireFox
                 Select Case KeyData
                     Case 60
                         KeyData = 226

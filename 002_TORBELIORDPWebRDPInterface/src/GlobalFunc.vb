@@ -547,6 +547,11 @@ Friend Class GlobalFunc
         IEMobile = 800
 
         AppleSafari = 900
+
+        ClientBrowser = 1000
+        WebViewController = 1001
+        WindowAppBrowser = 1002
+        MobileAppBrowser = 1003
     End Enum
 
     ''' <summary>

@@ -1039,7 +1039,7 @@ Public Class RDPDropdownMenu
         ' Without a service, the service-time block and its closing start-up code are left
         ' out.
         If Me.ServiceObj Is Nothing = False Then
-            Dim ServiceTime As TimeSpan = ServiceObj.ServiceTime
+            Dim ServiceTime As TimeSpan = Date.Now - ServiceObj.ServiceTime
             SB.AppendLine("")
             SB.AppendLine("")
             SB.AppendLine("")

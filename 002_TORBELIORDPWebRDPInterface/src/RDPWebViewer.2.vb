@@ -919,6 +919,14 @@ Partial Public Class RDPWebViewer
         Return w.ToString
     End Function
 
+    ''' <summary>
+    ''' The touch part of GenerateScript. The viewer's script is held only as hidden strings, and no
+    ''' part holds this piece, so it adds nothing.
+    ''' </summary>
+    Private Function IPadScript() As String
+        Return String.Empty
+    End Function
+
 #End Region
 
 End Class

@@ -37,6 +37,7 @@ Friend Class ServiceItem
     Public Enum ConnectStates
         Disconnected
         Connected
+        FatalError
     End Enum
     Public Enum ConnectStateActor
         User
@@ -270,7 +271,7 @@ Friend Class ServiceItem
                         ' Releasing Ctrl (17) in Internet Explorer while AltGr (&H138) is
                         ' still recorded as down first sends key 18 up. The AltGr press is
                         ' then not left hanging after Ctrl goes up.
-                        If BrowserType = BrowserTypes.Internet_Explorer AndAlso KeyCode = 17 Then
+                        If BrowserType = BrowserTypes.MSIE AndAlso KeyCode = 17 Then
                             If _KeyDownlist.ContainsKey(&H138) Then
                                 Centraltrace("Part Down not as Up")
                                 ExecKeyEvent(18, False, 0, False, False, 0)

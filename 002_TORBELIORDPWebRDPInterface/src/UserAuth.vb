@@ -1213,8 +1213,8 @@ Public Class UserAuth
 			Dim SMTPServer As String = VELDATECMasterPage.TermSettings.SmtpServer
 			Dim TemplateName As String = VELDATECMasterPage.TermSettings.TokenTemplate
 
-			If File.Exists(Path.Combine(Path.Combine(TemplateFolder, Globalization.CultureInfo.CurrentCulture.LCID), TemplateName)) Then
-				TemplateFolder = Path.Combine(TemplateFolder, Globalization.CultureInfo.CurrentCulture.LCID)
+			If File.Exists(Path.Combine(Path.Combine(TemplateFolder, System.Globalization.CultureInfo.CurrentCulture.LCID), TemplateName)) Then
+				TemplateFolder = Path.Combine(TemplateFolder, System.Globalization.CultureInfo.CurrentCulture.LCID)
 			End If
 
 			If Directory.Exists(TemplateFolder) Then

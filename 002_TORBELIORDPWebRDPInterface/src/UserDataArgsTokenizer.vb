@@ -180,3 +180,10 @@ Friend Class UserDataArgsTokenizer
 
 
 End Class
+
+''' <summary>
+''' The token of a start program's arguments that takes the id of the access entry (ServiceItem).
+''' </summary>
+Friend NotInheritable Class UserDataArgsTokenizerSAAS
+    Friend Const cSaaSIDInCall As String = "%SAASID%"
+End Class

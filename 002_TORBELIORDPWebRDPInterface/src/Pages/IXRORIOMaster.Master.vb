@@ -240,7 +240,7 @@ Public Partial Class VELDATECMasterPage
 
    Public Function ShowPasswordSend() As Boolean
       Dim result As Boolean
-      result = TermSettings.WebFlag And TermSettings.WebFlags.ShowPasswordSendPage
+      result = TermSettings.WebFlag And TermSettings.WebFlags.DoNotAllowPasswordSend
       result = False
       Return result
    End Function

@@ -7,7 +7,7 @@ Imports System.IO
 
 Namespace Pages
 Public Class Page_Help
-    Inherits TORBELIO.RDPWeb.RDPInterface.IXRORIOPage
+    Inherits TORBELIO.RDPWeb.RDPInterface.Pages.IXRORIOPage
 
     Public Overrides Sub LanguageChanged(LCID As Integer)
 

@@ -28,6 +28,7 @@ Public Class Page_Login
     Protected WithEvents TokenWebControl As Terminal.IdentyInterface.IdentyWebControl
     Protected WithEvents TxtCtrlTxtToken As TxtCtrl
 
+    Private ReadOnly SectionName As String = SR.GetString("SD_ITokenValidation_TokenSetting_Prefix")
     Private _IsTokenSystem As Boolean = False
     Private TokenWebData As TokenWeb = Nothing
 
@@ -69,7 +70,7 @@ Public Class Page_Login
         End Set
     End Property
 
-    Public Overrides Sub LanguageChanged(Optional ByVal LCID As Integer = -1)
+    Public Overrides Sub LanguageChanged(ByVal LCID As Integer)
 
         If IsMasterPage Then
             MasterPage.PageTitle = SR.GetString("LoginTitle") & " " & TermSettings.AppName
@@ -128,7 +129,7 @@ Public Class Page_Login
         If TokenWebData.TokenWebControl.UserID > 0 Then
             TokenWebData.TokenWebControl.UserProperty = New UserAuth.UserPropertyMapper(Terminal.TerminalData.TerminalUser.Create(TokenWebData.TokenWebControl.UserID))
         End If
-        TokenWebData.DB = New DataHandlerMapper
+        TokenWebData.DB = New UserAuth.DataHandlerMapper
         TokenWebData.TokenWebControl.DB = TokenWebData.DB
         Return True
     End Function
@@ -324,7 +325,7 @@ Public Class Page_Login
         Public TokenPlugin As Terminal.IdentyInterface.ITerminalTokenValidation = Nothing
         Public TokenWebControl As Terminal.IdentyInterface.IdentyWebControl = Nothing
         Public Index As Integer
-        Public DB As DataHandlerMapper
+        Public DB As UserAuth.DataHandlerMapper
     End Class
 
 

@@ -73,7 +73,7 @@ Public Class Page_Plugin
             ' LCID follow the session language.
             Dim ContextLCID As Integer = CurrentSession.LCID
             If ContextLCID <> Threading.Thread.CurrentThread.CurrentCulture.LCID Then
-                Dim m As Globalization.CultureInfo = Globalization.CultureInfo.GetCultureInfo(ContextLCID)
+                Dim m As System.Globalization.CultureInfo = System.Globalization.CultureInfo.GetCultureInfo(ContextLCID)
                 Threading.Thread.CurrentThread.CurrentCulture = m
                 Threading.Thread.CurrentThread.CurrentUICulture = m
 
@@ -85,7 +85,7 @@ Public Class Page_Plugin
                 UserAuth.UserSetupID = CurrentLogonSetupID
                 ' Mask test: true only when the NoChangePasswordOnExpired bit is set, whatever
                 ' other bits WebFlag holds.
-                If (TermSettings.WebFlag And TerminalWebFlag.NoChangePasswordOnExpired) = TerminalWebFlag.NoChangePasswordOnExpired Then
+                If (TermSettings.WebFlag And TermSettings.WebFlags.DoNotAllowPasswordChange) = TermSettings.WebFlags.DoNotAllowPasswordChange Then
                     UserAuth.DisallowPasswordChange = True
                 Else
                     UserAuth.DisallowPasswordChange = False
