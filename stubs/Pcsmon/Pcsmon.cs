@@ -109,9 +109,9 @@ namespace Pcsmon
                         Watch();
                         return true;
                     case 6:
-                        // FILTER: 128 UTF-16 chars include filter, 128 exclude filter, logreads, logwrites.
-                        _include = Marshal.PtrToStringUni(inBuffer, 128).TrimEnd('\0');
-                        _exclude = Marshal.PtrToStringUni(inBuffer + 256, 128).TrimEnd('\0');
+                        // FILTER: 256 bytes include filter, 256 exclude filter, logreads, logwrites.
+                        _include = FilterText(inBuffer);
+                        _exclude = FilterText(inBuffer + 256);
                         Watch();
                         return true;
                     case 10:
@@ -120,6 +120,17 @@ namespace Pcsmon
                 }
             }
             return false;
+        }
+
+        /// <summary>
+        /// A 128-char filter slot: .NET's marshaller writes UTF-16 there, Mono's 8-bit chars.
+        /// </summary>
+        private static string FilterText(IntPtr slot)
+        {
+            byte[] bytes = new byte[256];
+            Marshal.Copy(slot, bytes, 0, bytes.Length);
+            string text = (bytes[1] == 0 ? Encoding.Unicode : Encoding.UTF8).GetString(bytes);
+            return text.IndexOf('\0') < 0 ? text : text.Substring(0, text.IndexOf('\0'));
         }
 
         private static uint Read(IntPtr outBuffer, int outSize)

@@ -12,6 +12,7 @@ using System.Runtime.Remoting.Channels.Ipc;
 
 using TORBELIO.FSMonitoring.Service.Common;
 using TORBELIO.Licensing.Runtime;
+using License = TORBELIO.Licensing.Runtime.License;
 using TORBELIO.FSMonitoring.Service.LogWriter;
 
 namespace TORBELIO.FSMonitoring.Service.Implementation
