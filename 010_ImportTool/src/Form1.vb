@@ -229,6 +229,7 @@ Public Class Form1
                                     _usercopy.FirstName = importRow.Firstname
                                     _usercopy.Name = importRow.Lastname
                                     _usercopy.Company = importRow.Company
+                                    _usercopy.Phone = importRow.Phone
                                     _usercopy.Title = importRow.Title
                                     _usercopy.Email = importRow.Email
                                     _usercopy.Enabled = importRow.Active
