@@ -110,7 +110,7 @@ INSERT INTO StoredProcedures VALUES ('spTerminalServerGetByName', '@Name',
   'SELECT * FROM TerminalServer WHERE DescriptionShort = @Name OR IPAddress = @Name');
 INSERT INTO StoredProcedures VALUES ('spGetUserServerLogon2', '@userID, @WTS_ID_String',
   'SELECT a.ID AS AllowServerUserID, a.UserID AS TerminalUserID, s.ID AS ServerID, s.IPAddress, s.IPWebAddress, s.Port, s.DescriptionShort, s.Description, s.IconName,
-     a.LogonUserName AS NTUser, a.LogonDomainName AS NTDomain, a.LogonPasswort AS NTPassword, a.UseUserPool AS UsePool, 0 AS UseOwnPool, a.LoginParameter,
+     a.LogonUserName AS NTUser, a.LogonDomainName AS NTDomain, a.LogonPasswort AS NTPassword, CAST(a.UseUserPool AS int) AS UsePool, 0 AS UseOwnPool, a.LoginParameter,
      a.TSGServer, a.TSGServerUser, a.TSGActiveProfile, a.NoOptions, a.AllowDriveMap, a.AllowDevicesMap, a.AllowPrinterMap, a.AllowSmartCardsMap,
      a.AllowPortsMap, a.AllowPOSDevicesMap, a.AllowClipBoardMap, a.CollorDepth, a.PerformanceFlags, a.AudioMap, a.DesktopSizeMode, a.ScreenMode,
      a.ToConsole, a.TransParentMode, a.TransParentModeColor, a.UseAppMode, a.AppPrefix, a.AppProgGroup, a.AppAddProgGroup, a.AppAddDesktop,

@@ -416,7 +416,7 @@ namespace SqlServer
             w.Write((byte)0x81); w.Write((ushort)n);
             for (int i = 0; i < n; i++)
             {
-                w.Write(0); w.Write((ushort)1);
+                w.Write(0); w.Write((ushort)9); // nullable, updatable
                 switch (kinds[i])
                 {
                     case Kind.Int: w.Write((byte)0x26); w.Write((byte)(wide[i] ? 8 : 4)); break;

@@ -110,24 +110,43 @@ Public Class DataServerTests
         Assert.False(SQLUpdater.FieldExists("TerminalServer", "SERVER"))
     End Sub
 
-    <Fact>
-    Public Sub ServerLogonDataComesFromTheProcedure()
-        Dim user As TerminalUser = NewUser("carol")
+    Private Shared Function NewAccess(ByVal userName As String, ByVal address As String, ByVal usePool As Boolean) As TerminalUser
+        Dim user As TerminalUser = NewUser(userName)
         Dim server As New TerminalServer()
-        server.IPAddress = "10.9.9.9"
-        server.DescriptionShort = "ts9"
-        server.Description = "ninth"
+        server.IPAddress = address
+        server.DescriptionShort = address
+        server.Description = ""
         server.Enabled = True
         server.Save()
         Dim db As New DataHandler()
-        db.CommandText = "INSERT INTO TerminalAllowServerUser (UserID, ServerID, LogonUserName, LogonDomainName) VALUES (@UserID, @ServerID, 'ntcarol', 'DOM')"
+        db.CommandText = "INSERT INTO TerminalAllowServerUser (UserID, ServerID, LogonUserName, UseUserPool) VALUES (@UserID, @ServerID, @Logon, @UsePool)"
         db.Prarameter.Add("@UserID", user.ID)
         db.Prarameter.Add("@ServerID", server.ID)
+        db.Prarameter.Add("@Logon", "nt" & userName)
+        db.Prarameter.Add("@UsePool", usePool)
         db.ExecuteNonQuery()
+        Return user
+    End Function
+
+    <Fact>
+    Public Sub ServerLogonDataComesFromTheProcedure()
+        Dim user As TerminalUser = NewAccess("carol", "10.9.9.9", False)
         Dim data As DataTable = user.GetServerLogonData(Guid.NewGuid(), TerminalUser.LogonDataModes.WebLogon)
         Assert.Equal(1, data.Rows.Count)
         Assert.Equal("ntcarol", data.Rows(0)("NTUser"))
-        Assert.Equal(server.ID, data.Rows(0)("ServerID"))
+        Assert.Equal(TerminalServer.GetByIPAddress("10.9.9.9").ID, data.Rows(0)("ServerID"))
+    End Sub
+
+    <Fact>
+    Public Sub ClientLogonTakesAFreePoolUser()
+        Dim user As TerminalUser = NewAccess("dave", "10.8.8.8", True)
+        Dim pool As New TerminalUserPool()
+        pool.ServerID = TerminalServer.GetByIPAddress("10.8.8.8").ID
+        pool.LogonUser = "pooluser"
+        pool.Save()
+        Dim data As DataTable = user.GetServerLogonData(Guid.NewGuid(), TerminalUser.LogonDataModes.ClientLogon)
+        Assert.Equal(pool.User, data.Rows(0)("NTUser"))
+        Assert.Equal(1, TerminalUserPool.Create(pool.ID).Counter)
     End Sub
 
     <Fact>
