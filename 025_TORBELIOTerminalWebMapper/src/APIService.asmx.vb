@@ -249,7 +249,7 @@ Public Class APIService
                     If Licensing.Runtime.License.IsLicense() Then
                         _Licensed = Licensing.Runtime.License.CountLicense
                     End If
-                    If _Count > _Licensed Then Return 1
+                    If _Count >= _Licensed Then Return 1
                 End If
 
                 Dim _User As TORBELIO.Terminal.TerminalData.TerminalUser = TORBELIO.Terminal.TerminalData.TerminalUser.GetByName(UserName)
@@ -280,7 +280,7 @@ Public Class APIService
     Public Function TermSrvGetProperty(APIKey As String, ServerName As String, PropertyName As String) As String
         TermSrvGetProperty = String.Empty
         If checkAPIKey(APIKey) Then
-            If String.IsNullOrEmpty(ServerName) Then Throw New ArgumentException("Missing ServerName", "UserName")
+            If String.IsNullOrEmpty(ServerName) Then Throw New ArgumentException("Missing ServerName", "ServerName")
             If String.IsNullOrEmpty(PropertyName) Then Throw New ArgumentException("Missing PropertyName", "PropertyName")
             InitialiseEmpty()
             Try
@@ -360,7 +360,7 @@ Public Class APIService
     Public Function TermSrvExists(APIKey As String, ServerName As String) As Integer
         Dim _RN As ReturnResults = ReturnResults.None
         If checkAPIKey(APIKey) Then
-            If String.IsNullOrEmpty(ServerName) Then Throw New ArgumentException("Missing UserName", "ServerName")
+            If String.IsNullOrEmpty(ServerName) Then Throw New ArgumentException("Missing ServerName", "ServerName")
             InitialiseEmpty()
             Try
                 Dim _Server As TORBELIO.Terminal.TerminalData.TerminalServer = TORBELIO.Terminal.TerminalData.TerminalServer.GetByName(ServerName)
@@ -409,8 +409,8 @@ Public Class APIService
         Dim _RN As ReturnResults = ReturnResults.None
         If checkAPIKey(APIKey) Then
             If String.IsNullOrEmpty(ServerName) Then Throw New ArgumentException("Missing ServerName", "ServerName")
-            If String.IsNullOrEmpty(IPorHost) Then Throw New ArgumentException("Missing UserName", "IPorHost")
-            If Port < 1 Or Port > 65000 Then Throw New ArgumentException("Missing UserName", "Port")
+            If String.IsNullOrEmpty(IPorHost) Then Throw New ArgumentException("Missing IPorHost", "IPorHost")
+            If Port < 1 Or Port > 65000 Then Throw New ArgumentException("Missing Port", "Port")
             InitialiseEmpty()
             Try
                 Dim _Server As TORBELIO.Terminal.TerminalData.TerminalServer = TORBELIO.Terminal.TerminalData.TerminalServer.GetByName(ServerName)
@@ -444,7 +444,7 @@ Public Class APIService
         AccessRuleGetProperty = String.Empty
         If checkAPIKey(APIKey) Then
             If String.IsNullOrEmpty(UserName) Then Throw New ArgumentException("Missing UserName", "UserName")
-            If String.IsNullOrEmpty(ServerName) Then Throw New ArgumentException("Missing ServerName", "UserName")
+            If String.IsNullOrEmpty(ServerName) Then Throw New ArgumentException("Missing ServerName", "ServerName")
             If String.IsNullOrEmpty(PropertyName) Then Throw New ArgumentException("Missing PropertyName", "PropertyName")
             InitialiseEmpty()
             Try
@@ -614,7 +614,7 @@ Public Class APIService
         If checkAPIKey(APIKey) Then
             If String.IsNullOrEmpty(UserName) Then Throw New ArgumentException("Missing UserName", "UserName")
             If String.IsNullOrEmpty(ServerName) Then Throw New ArgumentException("Missing ServerName", "ServerName")
-            If String.IsNullOrEmpty(AppName) Then Throw New ArgumentException("Missing UserName", "AppName")
+            If String.IsNullOrEmpty(AppName) Then Throw New ArgumentException("Missing AppName", "AppName")
             InitialiseEmpty()
             Try
                 Dim _AccessRule As TORBELIO.Terminal.TerminalData.TerminalAllowServerUser = TORBELIO.Terminal.TerminalData.TerminalAllowServerUser.GetByUserAndServer(UserName, ServerName)
@@ -674,7 +674,7 @@ Public Class APIService
         If checkAPIKey(APIKey) Then
             If String.IsNullOrEmpty(UserName) Then Throw New ArgumentException("Missing UserName", "UserName")
             If String.IsNullOrEmpty(ServerName) Then Throw New ArgumentException("Missing ServerName", "ServerName")
-            If String.IsNullOrEmpty(AppName) Then Throw New ArgumentException("Missing UserName", "AppName")
+            If String.IsNullOrEmpty(AppName) Then Throw New ArgumentException("Missing AppName", "AppName")
             InitialiseEmpty()
             Try
                 Dim _AccessRule As TORBELIO.Terminal.TerminalData.TerminalAllowServerUser = TORBELIO.Terminal.TerminalData.TerminalAllowServerUser.GetByUserAndServer(UserName, ServerName)
@@ -720,7 +720,7 @@ Public Class APIService
         AppsAvailableApps = New String() {}
         If checkAPIKey(APIKey) Then
             writeLOG("IAM-APII: API delete user API:")
-            If String.IsNullOrEmpty(ServerName) Then Throw New ArgumentException("Missing ServerName", "UserName")
+            If String.IsNullOrEmpty(ServerName) Then Throw New ArgumentException("Missing ServerName", "ServerName")
             InitialiseEmpty()
             Try
                 Dim _Server As TORBELIO.Terminal.TerminalData.TerminalServer = TORBELIO.Terminal.TerminalData.TerminalServer.GetByName(ServerName)

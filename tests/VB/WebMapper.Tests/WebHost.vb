@@ -1,0 +1,79 @@
+Imports System.IO
+Imports System.Net
+Imports System.Xml.Linq
+Imports TORBELIO.Terminal.TerminalData
+
+''' <summary>
+''' Starts the SQL Server stand-in and stubs/web/serve on free loopback ports, with the WebMapper
+''' site's settings file pointing at that database and holding a known API key.
+''' </summary>
+Public NotInheritable Class WebHost
+    Implements IDisposable
+
+    Public Const ApiKey As String = "test-api-key"
+    Public Shared ReadOnly ServiceKey As New Guid("D5DC9FC6-402F-47D6-ABFE-665332680A3C")
+    Public ReadOnly Url As String
+    Private ReadOnly _sql As Process
+    Private ReadOnly _web As Process
+    Private ReadOnly _db As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".db")
+
+    Public Sub New()
+        Dim root As String = AppDomain.CurrentDomain.BaseDirectory
+        While Not Directory.Exists(Path.Combine(root, "006_TORBELIO"))
+            root = Path.GetDirectoryName(root)
+        End While
+        _sql = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" --db ""{1}"" --schema ""{2}"" --listen 127.0.0.1:0",
+            Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SqlServer.exe"), _db, Path.Combine(root, "006_TORBELIO", "data", "terminal.sql"))) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim line As String = _sql.StandardOutput.ReadLine()
+        File.WriteAllText(Path.Combine(root, "025_TORBELIOTerminalWebMapper", "site", "bin", "terminal.config"),
+            "APIKey=" & ApiKey & vbLf & "[Database]" & vbLf & "ConnectString=Data Source=127.0.0.1," & line.Substring(line.LastIndexOf(":"c) + 1) & ";User ID=sa;Password=x;Initial Catalog=terminal" & vbLf)
+        Dim listener As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
+        listener.Stop()
+        Dim psi As New ProcessStartInfo("bash", String.Format("""{0}"" {1}", Path.Combine(root, "stubs", "web", "serve"), port)) With {.UseShellExecute = False}
+        psi.EnvironmentVariables("WEB_RUN_DIR") = Path.Combine(Path.GetTempPath(), "webmapper-tests-" & port)
+        _web = Process.Start(psi)
+        Url = "http://127.0.0.1:" & port & "/webmapper/"
+        For i As Integer = 1 To 120
+            Try
+                Using wc As New WebClient()
+                    wc.DownloadString(Url & "APIService.asmx")
+                    Exit For
+                End Using
+            Catch ex As WebException
+                Threading.Thread.Sleep(1000)
+            End Try
+        Next
+    End Sub
+
+    ''' <summary>Calls a SOAP 1.1 web method with (name, value) pairs and returns its result element.</summary>
+    Public Function Soap(ByVal service As String, ByVal ns As String, ByVal method As String, ByVal ParamArray args() As Object) As XElement
+        Dim call1 As New XElement(XName.Get(method, ns))
+        For i As Integer = 0 To args.Length - 1 Step 2
+            call1.Add(New XElement(XName.Get(CStr(args(i)), ns), args(i + 1)))
+        Next
+        Dim soapNs As XNamespace = "http://schemas.xmlsoap.org/soap/envelope/"
+        Dim envelope As New XElement(soapNs + "Envelope", New XElement(soapNs + "Body", call1))
+        Using wc As New WebClient()
+            wc.Headers("Content-Type") = "text/xml; charset=utf-8"
+            wc.Headers("SOAPAction") = """" & ns & method & """"
+            Return XDocument.Parse(wc.UploadString(Url & service, envelope.ToString())).Descendants(XName.Get(method & "Result", ns)).Single()
+        End Using
+    End Function
+
+    ''' <summary>Points 006's Connection at the site's TermSqlService, as a program in web-service mode.</summary>
+    Public Sub UseWebService(ByVal key As Guid)
+        Connection.AccessKey = key
+        Connection.ConnectStringIsWebService = True
+        Connection.DefaultConnectionString = Url & "TermSqlService.asmx"
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Process.Start("kill", "-TERM " & _web.Id).WaitForExit()
+        _web.WaitForExit(10000)
+        _sql.Kill()
+        _sql.WaitForExit()
+        File.Delete(_db)
+    End Sub
+End Class
