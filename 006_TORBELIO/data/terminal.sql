@@ -91,7 +91,7 @@ CREATE TABLE AGTERM_SCRIPTEVENTS (ID INTEGER PRIMARY KEY AUTOINCREMENT, CreatedD
   TServerID int DEFAULT 0, ScriptID int DEFAULT 0, DataObjectType int DEFAULT 0, DataObjectID int DEFAULT 0, DataObjectType1 int DEFAULT 0,
   DataObjectID1 int DEFAULT 0, Result ntext DEFAULT '');
 
-CREATE TABLE ttec_rc_isis_terminal (ObjectID uniqueidentifier, SubID int, Data image, PRIMARY KEY (ObjectID, SubID));
+CREATE TABLE ttec_rc_isis_terminal (ObjectID uniqueidentifier, SubID uniqueidentifier, Data image, PRIMARY KEY (ObjectID, SubID));
 
 CREATE TABLE TerminalTSGServer (ID INTEGER PRIMARY KEY AUTOINCREMENT, TSGServerName nvarchar(255) COLLATE NOCASE DEFAULT '',
   TSGAddress nvarchar(255) COLLATE NOCASE DEFAULT '', TSGDescription nvarchar(1000) DEFAULT '', TSGType int DEFAULT 0, TSGCertFile nvarchar(255) DEFAULT '', Enabled bit DEFAULT 1);

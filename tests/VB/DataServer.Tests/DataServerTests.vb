@@ -150,6 +150,15 @@ Public Class DataServerTests
     End Sub
 
     <Fact>
+    Public Sub BlobIsStoredAndRead()
+        Dim blob As New TerminalCom()
+        blob.SubiD = Guid.NewGuid()
+        blob.Data = New Byte() {1, 2, 3}
+        blob.Save()
+        Assert.Equal(blob.Data, TerminalCom.Create(blob.ObjectiD, blob.SubiD).Data)
+    End Sub
+
+    <Fact>
     Public Sub BadStatementRaisesSqlException()
         Dim db As New DataHandler()
         db.CommandText = "SELECT * FROM NoSuchTable"
