@@ -252,8 +252,9 @@ Public Class AppRun
                     v.PrinterPort = ApsPrinterInfo.PrinterPort
                     v.NotFound = False
                     SuccsesInCopying = True
-                    WriteLog(String.Concat("Printerprofile is started for printer ", v.AppId.ToString, ", Printer port is ", FoundAps, My.Resources.LogEndOfLine))
                     FoundAps = ApsPrinterInfo.PrinterServer
+                    WriteLog(String.Concat("Printerprofile is started for printer ", v.AppId.ToString, ", Printer port is ", FoundAps, My.Resources.LogEndOfLine))
+                    Exit For
                 End If
             Next
 
@@ -275,7 +276,7 @@ Public Class AppRun
 
                 Dim Dst As String = ""
                 If String.IsNullOrEmpty(u.MappedToIni) Then
-                    u.MappedToIni = m_CopyPrinterProfile & "APS_INI\Ansv1.ini"
+                    u.MappedToIni = IO.Path.Combine(m_CopyPrinterProfile, "APS_INI", "Ansv1.ini")
                 End If
                 ' Updating the printer info in the appserver profile
                 Dim FileName As String = u.MappedToIni
@@ -304,13 +305,7 @@ Public Class AppRun
 
                             End If
 
-                            ' In time mode (m_ShowMainForm) the changes are only logged and the
-                            ' file is left unsaved.
-                            If m_ShowMainForm = False Then
-                                appDstData.Save()
-                            Else
-                                WriteLog("Required application configuration file updating is not implemented yet")
-                            End If
+                            appDstData.Save()
                         Else
                             WriteLog(String.Concat("Error for appid = '", u.AppId.ToString, "' mapped to '", Dst, "' but the file has no printer section"))
                         End If
@@ -429,9 +424,9 @@ Public Class AppRun
         m_iniData = IniData.Load(m_ProfileFileDirectory)
         m_CopyPrinterDirectory = m_iniData.Global("CopyPrinterDirectory", "")
         m_LogPath = m_iniData.Global(My.Resources.GlobalLogFile, "")
-        ' The logging switch comes from the GlobalTSProfile key. A value that does not parse turns
+        ' The logging switch comes from the UseLogFile key. A value that does not parse turns
         ' logging on (1), and only an explicit 0 turns it off.
-        If Integer.TryParse(m_iniData.Global(My.Resources.GlobalTSProfile, "0"), UseLogFile) = False Then
+        If Integer.TryParse(m_iniData.Global("UseLogFile", "0"), UseLogFile) = False Then
             UseLogFile = 1
         End If
         If UseLogFile = 0 Then
