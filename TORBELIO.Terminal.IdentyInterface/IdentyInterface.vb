@@ -110,8 +110,8 @@ Public Delegate Function ProcessLogonToken(ByVal Sender As Object, ByVal Token A
 Public MustInherit Class IdentyWebControl
     Inherits System.Web.UI.Control
 
-    Public Sub New(ByVal TokenValidation As ITerminalTokenValidation)
-        Tokenvalidation = TokenValidation
+    Public Sub New(ByVal TerminalToken As ITerminalTokenValidation)
+        Tokenvalidation = TerminalToken
     End Sub
 
     Public ReadOnly Property Tokenvalidation() As ITerminalTokenValidation

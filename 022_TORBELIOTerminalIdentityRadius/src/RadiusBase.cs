@@ -62,7 +62,8 @@ namespace TORBELIO.Terminal.IdentityRadius
                 for (count = 0; count < retryauth; count++)
                 {
                     retValue = InternalValidateUser(UserProperty, Username, Password, UserData, Session_ID, Token);
-                    if (retValue == IdentyRetrunvals.NotSupported || retValue == IdentyRetrunvals.ResultError || retValue == IdentyRetrunvals.ResultSuccessful)
+                    // A definite answer ends the retries; an error or timeout tries again.
+                    if (retValue == IdentyRetrunvals.NotSupported || retValue == IdentyRetrunvals.ResultFail || retValue == IdentyRetrunvals.ResultSuccessful)
                     {
                         if (_DoLog)
                         {
@@ -602,7 +603,8 @@ namespace TORBELIO.Terminal.IdentityRadius
                                         this.LogError("!! Warning: Unkown Keyword: " + value);
                                         break;
                                 }
-                                retvalue = retvalue.Replace(item, computername);
+                                // Replaced in any case, as it was found.
+                                retvalue = System.Text.RegularExpressions.Regex.Replace(retvalue, System.Text.RegularExpressions.Regex.Escape(item), m => computername, System.Text.RegularExpressions.RegexOptions.IgnoreCase);
                             }
                         }
                     }
@@ -669,7 +671,7 @@ namespace TORBELIO.Terminal.IdentityRadius
                         }
                     }
 
-                  if (!int.TryParse(_base.get_Setting("RadiusRetryWaitTime", "0"), out retrywaittime))
+                  if (!int.TryParse(_base.get_Setting("RadiusRetryWaitTime", retrywaittime.ToString()), out retrywaittime))
                     {
                         _DoLog = false;
                         LogError("RadiusRetryWaitTime error Parameter");

@@ -151,7 +151,7 @@ namespace TORBELIO.Terminal.IdentityRadius
                 case IdentyRetrunvals.ResultToken:
                     return TokenRetrunvals.ResultToken;
                 case IdentyRetrunvals.ResultFail:
-                    return TokenRetrunvals.ResultToken;
+                    return TokenRetrunvals.ResultFail;
                 default:
                     return TokenRetrunvals.ResultError;
             }

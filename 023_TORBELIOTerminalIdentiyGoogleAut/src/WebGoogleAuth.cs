@@ -255,7 +255,7 @@ namespace TORBELIO.Terminal.IdentiyGoogleAuth
         /// <summary>
         /// Builds client-side script that shows the empty-input message while typing. It relies on
         /// jQuery being present on the page. The message text is put inside a single-quoted JS
-        /// string as is.
+        /// string, escaped.
         /// </summary>
         private void GenerateScriptBlock(GoogleAuthToken GoogleAuthTokenbase)
         {
@@ -267,7 +267,7 @@ namespace TORBELIO.Terminal.IdentiyGoogleAuth
             scr.AppendLine("            var boxval = this.value;");
             scr.AppendLine("            var errel =  document.getElementById(\"" + ContainerError.ClientID + "\");");
             scr.AppendLine("            if (boxval.length == 0) {");
-            scr.AppendLine("               errel.innerText = '" + GoogleAuthTokenbase.TokenText(this.SessionID, ITerminalTokenValidation.TokenTexts.InputEmptyText, this.LCID) + " ';");
+            scr.AppendLine("               errel.innerText = '" + HttpUtility.JavaScriptStringEncode(GoogleAuthTokenbase.TokenText(this.SessionID, ITerminalTokenValidation.TokenTexts.InputEmptyText, this.LCID)) + " ';");
             scr.AppendLine("               errel.className = 'reqTrue';");
             scr.AppendLine("            } else {");
             scr.AppendLine("               errel.className = 'req';");

@@ -29,28 +29,25 @@ namespace TORBELIO.Terminal.IdentityRadius.Attributes
             
             int index = 0;
             MD5CryptoServiceProvider md5 = new MD5CryptoServiceProvider();
+            byte[] secret = Encoding.UTF8.GetBytes(Secret);
+            byte[] password = Encoding.UTF8.GetBytes(this.Value);
 
-            // The first block is masked with a hash of the secret plus the request authenticator.
-            string b = Secret + Encoding.Default.GetString(RequestAuthenticator);
-            string md5Result = BitConverter.ToString(md5.ComputeHash(Encoding.ASCII.GetBytes(b))).Replace("-", string.Empty);
-            // Rounds up to whole 16-byte blocks. For example, 20 characters give 2 blocks and 32
-            // output bytes.
-            int passwordLength = (int)Math.Ceiling((double)this.Value.Length / 16.0);
+            // The first block is masked with a hash of the secret plus the request authenticator,
+            // both taken as bytes.
+            byte[] md5Result = md5.ComputeHash(Concat(secret, RequestAuthenticator));
+            // Rounds up to whole 16-byte blocks, at least one. For example, 20 bytes give 2 blocks
+            // and 32 output bytes.
+            int passwordLength = Math.Max(1, (password.Length + 15) / 16);
             byte[] passwordShifted = new byte[passwordLength * 16];
 
 
             for (int k = 0; k < passwordLength; k++)
             {
-                string passwordSegment = this.Value.Length < (k + 1) * 16 ?
-                    this.Value.Substring(k * 16, this.Value.Length - k * 16) : this.Value.Substring(k * 16, 16);
-
                 for (int i = 0; i <= 15; i++)
                 {
-                    int w = (2 * i > md5Result.Length ? 0 : Convert.ToInt32(md5Result.Substring(2 * i, 2), 16));
                     // A short final segment is padded with zeros before masking.
-                    int p = (i < passwordSegment.Length ? passwordSegment[i] : 0);
-                    int x = w ^ p;
-                    passwordShifted[index] = (byte)x;
+                    int p = (k * 16 + i < password.Length ? password[k * 16 + i] : 0);
+                    passwordShifted[index] = (byte)(md5Result[i] ^ p);
                     index++;
                 }
 
@@ -58,17 +55,23 @@ namespace TORBELIO.Terminal.IdentityRadius.Attributes
                 Array.Copy(passwordShifted, k * 16, tempArray, 0, 16);
                 // Each later block's mask hashes the secret plus the previous output block, so
                 // blocks must be produced in order.
-                string tempMd5Base = this.Secret + Encoding.Default.GetString(tempArray);
-
-                MD5CryptoServiceProvider newCrypto = new MD5CryptoServiceProvider();
-                md5Result = BitConverter.ToString(newCrypto.ComputeHash(Encoding.Default.GetBytes(tempMd5Base))).Replace("-", string.Empty);
+                md5Result = md5.ComputeHash(Concat(secret, tempArray));
             }
             return passwordShifted;
         }
 
+        private static byte[] Concat(byte[] first, byte[] second)
+        {
+            byte[] both = new byte[first.Length + second.Length];
+            first.CopyTo(both, 0);
+            second.CopyTo(both, first.Length);
+            return both;
+        }
+
+        // The password itself never goes into the debug log.
         public override string ToString()
         {
-            return Value.ToString();
+            return "********";
         }
     }
 }
