@@ -16,7 +16,7 @@ Partial Public Class WebMapper
             Dim Ret As IdentyInterface.ITerminalIdenty.IdentyRetrunvals = IdentyInterface.ITerminalIdenty.IdentyRetrunvals.ResultFail
             ' A null list throws here and is caught below, giving LoginFailure. With no entry
             ' of the requested name, LoginFailure is returned as well.
-            For Each aut In __TokenAuth
+            For Each aut In _IdentyConnectivity
                 If aut.Worker Is Nothing Then Continue For
                 ' If several entries share this name, each is tried in list order until one
                 ' succeeds. Ret keeps the result of the last one tried.

@@ -105,7 +105,7 @@ Partial Public Class WebMapper
                                     LogonText.Data = ComUserData.GetStreamData
                                     LogonText.Save()
                                 End If
-                                If SysConfig.SystemID <> SysConfig.SystemID OrElse Not ComUserData.IsRunning Then
+                                If ComUserData.SystemID <> SysConfig.SystemID OrElse Not ComUserData.IsRunning Then
                                     Logger("Code1001", "Denied")
                                     Logger("Code1094", DeniedText_NovalidateLicense & "(Code:ACC07)")
                                     Exit Sub
@@ -281,7 +281,7 @@ Partial Public Class WebMapper
                                     Logger("Code1001", "Denied")
                                     Logger("Code1094", String.Format(DeniedText_max_logon, tmpUser.MaxLogonCount.ToString))
                                     ResultUserLogon(User, tmpUser.ID, 4)
-                                    tmpUser.Enabled = False
+                                    tmpUser.Enabled = False : tmpUser.Save()
                                     Exit Sub
 
                                 ElseIf tmpUser.StartAtDate >= Date.Now Then
@@ -296,7 +296,7 @@ Partial Public Class WebMapper
                                     Logger("Code1001", "Denied")
                                     Logger("Code1094", String.Format(DeniedText_timeout, tmpUser.EndAtDate.ToShortDateString))
                                     ResultUserLogon(User, tmpUser.ID, 6)
-                                    tmpUser.Enabled = False
+                                    tmpUser.Enabled = False : tmpUser.Save()
                                     Exit Sub
 
                                 ElseIf New TimeSpan(tmpUser.DayStartHour, tmpUser.DayStartMinute, 0) >= Date.Now.TimeOfDay Then

@@ -149,8 +149,8 @@ Partial Public Class WebMapper
         Call JsAdd(My.Resources.ChangePasswordAllowed, mcEasySettings.UserPasswordChange.ToString)
         Call JsAdd(My.Resources.SendPasswordAllowed, mcEasySettings.UserPasswordRequest.ToString)
 
-        Call JsAdd(My.Resources.ChangePasswordUrl, GetPasswordUrl(PasswordURLs.PasswordSend))
-        Call JsAdd(My.Resources.ResetPasswordUrl, GetPasswordUrl(PasswordURLs.PasswordChange))
+        Call JsAdd(My.Resources.ChangePasswordUrl, GetPasswordUrl(PasswordURLs.PasswordChange))
+        Call JsAdd(My.Resources.ResetPasswordUrl, GetPasswordUrl(PasswordURLs.PasswordSend))
 
         If mcEasySettings.IsIAM AndAlso Not License.IsLicense AndAlso mcEasySettings.IsComedition Then
             Call JsAdd(My.Resources.ClientEditionLoadInfoText, My.Resources.ClientComEditionText)

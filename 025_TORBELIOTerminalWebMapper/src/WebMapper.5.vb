@@ -44,6 +44,7 @@ Partial Public Class WebMapper
         Dim sessionId As Guid = Guid.Empty
         Dim idValue As Integer = 0
         dt = New DataTable("")
+        _LoadingTable = dt
         dt.Columns.Add("", GetType(String))
         dt.Columns.Add("", GetType(String))
         Dim lcid As Integer = Thread.CurrentThread.CurrentCulture.LCID
@@ -145,32 +146,33 @@ Partial Public Class WebMapper
         End Try
         If Not String.IsNullOrEmpty(command) Then
           ds = New DataSet()
+          _Loading = ds
           Dim resultTable As DataTable = ds.Tables.Add("")
           resultTable.Columns.Add("", GetType(String))
           resultTable.Columns.Add("")
           Select Case command.ToLower()
             Case ""
               sessionId = Guid.NewGuid()
-              Dim com As TerminalCom = TerminalCom.Create(WebMapperSiteManager.ConnectionString, Settings.SystemID_Guid)
+              Dim com As TerminalCom = TerminalCom.Create(WebMapperLoader.StateID, Settings.SystemID_Guid)
               If com Is Nothing Then
-                CreateSession(sessionId, context, clientVersion, lcid, userValue)
+                CommitUserLogon(sessionId, context, clientVersion, lcid, userValue)
               Else
-                CreateSessionWithTerminal(sessionId, context, clientVersion, lcid, userValue, com)
+                LoadSaaSParameters(sessionId, context, clientVersion, lcid, userValue, com)
               End If
             Case "", ""
-              ProcessSessionCommand(sessionId, context, clientVersion, lcid, userValue)
+              LoadSaaSLogin(sessionId, context, clientVersion, lcid, userValue)
             Case ""
-              ProcessIdCommand1(sessionId, idValue, context, clientVersion, lcid, userValue)
+              ChangePassword(sessionId, idValue, context, clientVersion, lcid, userValue)
             Case ""
-              ProcessIdCommand2(sessionId, idValue, context, clientVersion, lcid, userValue)
+              Heartbeat(sessionId, idValue, context, clientVersion, lcid, userValue)
             Case ""
-              ProcessIdCommand3(sessionId, idValue, context, clientVersion, lcid, userValue)
+              ValidateLogin(sessionId, idValue, context, clientVersion, lcid, userValue)
             Case ""
-              ProcessIdCommand4(sessionId, idValue, context, clientVersion, lcid, userValue)
+              CloseSession(sessionId, idValue, context, clientVersion, lcid, userValue)
             Case ""
-              ProcessIdCommand5(sessionId, idValue, context, clientVersion, lcid, userValue)
+              UserLogoff(sessionId, idValue, context, clientVersion, lcid, userValue)
             Case ""
-              ProcessIdCommand6(sessionId, idValue, context, clientVersion, lcid, userValue)
+              SaveClientLog(sessionId, idValue, context, clientVersion, lcid, userValue)
           End Select
           AddResultValue("", sessionId.ToString(""))
           If idValue > 0 Then
@@ -195,7 +197,7 @@ Partial Public Class WebMapper
         End If
         dt.Dispose()
       ElseIf context.Request.UserAgent.StartsWith("PTSiteManager") Then 'site manager
-        Dim sm As WebMapperSiteManager = New WebMapperSiteManager()
+        Dim sm As WebMapperLoader = New WebMapperLoader()
         sm.ProcessRequest(context)
       End If
     Catch ex As Exception

@@ -63,6 +63,8 @@ Partial Public Class WebMapper
             End If
         End If
         _ServerName = Environment.MachineName
+        Settings = _Settings : mcEasySettings = _Settings : c7c72e6d860585e220cb283adbe99f6e0 = _Settings
+        __SaaSServer = _ServerName : SaaSServer = _ServerName : c66451258b53c9ae3a8e2e7e31e2b1d3a = _ServerName
     End Sub
 
 #End Region
@@ -113,7 +115,7 @@ Partial Public Class WebMapper
 
                             errstring = TSUser.OrginLastLogonDomain
 
-                            Dim id = New TerminalUserProperty(TSUser)
+                            Dim id = New UserProperty(TSUser)
 
 
                             Select Case ChangeUserPassword(id, TSUser.OrginLastLogonUser, Username, NewPass, TSUser.UseDirectAuthTemplate, HASH, errstring)
@@ -237,10 +239,10 @@ Partial Public Class WebMapper
                                 SESSION.Save()
                             End If
                             If (TSUser.UsePoolUser OrElse MustExternalValidate) AndAlso IsExternalValidate() Then
-                                For Each si As ServicePlugInInfo In _Si
+                                For Each si As ServicePlugInInfo In _IdentyConnectivity
                                     If si Is Nothing Then Continue For
                                     Dim TERM = TryCast(si.Worker, IdentyInterface.ITerminalIdenty) : If TERM Is Nothing Then Continue For
-                                    Dim Val As TerminalUserProperty = New TerminalUserProperty(TSUser)
+                                    Dim Val As UserProperty = New UserProperty(TSUser)
                                     si.Worker.UserSessionStarts(Val, TSUser.ID, id, HASH)
                                     Val = Nothing
                                 Next

@@ -50,7 +50,7 @@ Friend Class WebMapperLoader
                 Dim CurrLCID As Int32 = System.Threading.Thread.CurrentThread.CurrentCulture.LCID
                 CurrLCID = CType(GetValue(RequestData, "LCID", CurrLCID), Int32)
                 If System.Threading.Thread.CurrentThread.CurrentCulture.LCID <> CurrLCID Then
-                    System.Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo(CurrLCID)
+                    System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo(CurrLCID)
                     System.Threading.Thread.CurrentThread.CurrentUICulture = System.Threading.Thread.CurrentThread.CurrentCulture
                 End If
 
