@@ -527,7 +527,6 @@ Public Class TerminalUser
         Return retVal
     End Function
     Public Shared Function GetByName(ByVal Name As String) As TerminalUser
-        Name = Name.Replace(".", "")
         Dim retVal As TerminalUser = Nothing
         Dim Data As DataTable = Nothing
         Dim db As New DataHandler
