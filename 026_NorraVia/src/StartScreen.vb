@@ -181,7 +181,7 @@ Imports System.Globalization
             ' read one by one at its offset.
             For iCount As Integer = 0 To plCount - 1 Step 1
                 pInfo = CType(Marshal.PtrToStructure( _
-                    New IntPtr(ppSessionInfo.ToInt32() + iCount * iIncrementSize) _
+                    New IntPtr(ppSessionInfo.ToInt64() + iCount * iIncrementSize) _
                     , GetType(WTS_SESSION_INFO)), WTS_SESSION_INFO)
                 If pInfo.pWinStationName.Equals(IntPtr.Zero) Then
                     Continue For
@@ -394,7 +394,7 @@ Imports System.Globalization
             If iTestServer <= 0 Then
                 iTestServer = System.Convert.ToInt32(iniExternalApplications.IniReadValue("Start", "LogOnIdServer", "0"))
             End If
-            sHelpFilesDirectory = iniExternalApplications.IniReadValue("Start", "LogonDisplayName", "")
+            sHelpFilesDirectory = iniExternalApplications.IniReadValue("Start", "HelpFilesDirectory", "")
             ' Substring(2) drops the first two characters, so the path prefix is expected to be
             ' two characters long. The rest is taken relative to the assembly's folder.
             If sHelpFilesDirectory.StartsWith(Constants.sPathVariable) Then
@@ -405,6 +405,7 @@ Imports System.Globalization
             ' With LockAtStart the shell processes are killed before the user is looked up, so
             ' they are gone even if the lookup fails.
             If bLockAtStart Then
+                oStartUser = New StartUser()
                 CloseUserDesktop()
             End If
 
@@ -691,7 +692,7 @@ Imports System.Globalization
         If String.IsNullOrEmpty(Url) Then
             Exit Sub
         End If
-        Dim sStartScreen As New StartScreen(CInt(Url))
+        Dim sStartScreen As New StartScreen(Url, Thread.CurrentThread.CurrentCulture.LCID)
         sStartScreen.Show()
     End Sub
 
@@ -926,21 +927,21 @@ Imports System.Globalization
             Do
                 sDone = cRet.IndexOf("%USERNAME%", StringComparison.InvariantCultureIgnoreCase)
                 If sDone > -1 Then
-                    cRet = cRet.Remove(sDone, 6)
+                    cRet = cRet.Remove(sDone, 10)
                     cRet = cRet.Insert(sDone, System.Environment.UserName)
                     Continue Do
                 End If
 
                 sDone = cRet.IndexOf("%COMPUTERNAME%", StringComparison.InvariantCultureIgnoreCase)
                 If sDone > -1 Then
-                    cRet = cRet.Remove(sDone, 10)
+                    cRet = cRet.Remove(sDone, 14)
                     cRet = cRet.Insert(sDone, System.Environment.MachineName)
                     Continue Do
                 End If
 
                 sDone = cRet.IndexOf("%USERDOMAIN%", StringComparison.InvariantCultureIgnoreCase)
                 If sDone > -1 Then
-                    cRet = cRet.Remove(sDone, 8)
+                    cRet = cRet.Remove(sDone, 12)
                     cRet = cRet.Insert(sDone, System.Environment.UserDomainName)
                     Continue Do
                 End If
@@ -949,13 +950,13 @@ Imports System.Globalization
                 ' Until test still runs another pass.
                 sDone = cRet.IndexOf("%SESSIONNAME%", StringComparison.InvariantCultureIgnoreCase)
                 If sDone > -1 Then
-                    cRet = cRet.Remove(sDone, 8)
+                    cRet = cRet.Remove(sDone, 13)
                     cRet = cRet.Insert(sDone, Process.GetCurrentProcess().SessionId.ToString())
                 End If
 
             Loop Until sDone = -1
             If Not oUser Is Nothing Then
-                cRet = CStr(cDataSocketEx.SetArgsData(cRet, oUser))
+                cRet = CStr(TORBELIO.RDPWeb.RDPInterface.UserDataArgsTokenizer.SetArgsData(cRet, oUser))
             End If
         End If
         Return cRet
@@ -1121,7 +1122,7 @@ Imports System.Globalization
                     ' numeric.
                     app.AppendLine("<td><a href=""javascript:window.external.StartApp('" & oApp.AppData.AppName & "');"" >" & oApp.AppData.AppNameDescription & "</a></td>")
                     If Not String.IsNullOrEmpty(oApp.AppData.AppHelpFile) Then
-                        app.AppendLine("<td><img src=""imagenes/help.gif"" onClick=""javascript:window.external.ShowHelp('" & (sHelpFilesDirectory & oApp.AppData.AppHelpFile).Replace(Constants.sPathVariable, Constants.sPathVariable) & "','" & oApp.AppData.AppName & ml_string(14, "&sa=What is the rule of this PI the PI of the User Logon Send ahninak ahnimanak ahnihamo ahocamah"))
+                        app.AppendLine("<td><img src=""imagenes/help.gif"" onClick=""javascript:window.external.ShowHelp('" & (sHelpFilesDirectory & oApp.AppData.AppHelpFile).Replace(Constants.sPathVariable, Constants.sPathVariable) & "','" & oApp.AppData.AppName & "')"" title=""" & ml_string(14, "&sa=What is the rule of this PI the PI of the User Logon Send ahninak ahnimanak ahnihamo ahocamah") & """ /></td>")
                     End If
                     app.AppendLine("</tr>")
                 Next
