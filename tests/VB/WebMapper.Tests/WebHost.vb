@@ -27,12 +27,10 @@ Public NotInheritable Class WebHost
         Dim line As String = _sql.StandardOutput.ReadLine()
         File.WriteAllText(Path.Combine(root, "025_TORBELIOTerminalWebMapper", "site", "bin", "terminal.config"),
             "APIKey=" & ApiKey & vbLf & "[Database]" & vbLf & "ConnectString=Data Source=127.0.0.1," & line.Substring(line.LastIndexOf(":"c) + 1) & ";User ID=sa;Password=x;Initial Catalog=terminal" & vbLf)
-        Dim listener As New Sockets.TcpListener(IPAddress.Loopback, 0)
-        listener.Start()
-        Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
-        listener.Stop()
+        Dim port As Integer = FreePort()
         Dim psi As New ProcessStartInfo("bash", String.Format("""{0}"" {1}", Path.Combine(root, "stubs", "web", "serve"), port)) With {.UseShellExecute = False}
         psi.EnvironmentVariables("WEB_RUN_DIR") = Path.Combine(Path.GetTempPath(), "webmapper-tests-" & port)
+        psi.EnvironmentVariables("SQL_PORT") = FreePort().ToString()
         _web = Process.Start(psi)
         Url = "http://127.0.0.1:" & port & "/webmapper/"
         For i As Integer = 1 To 120
@@ -46,6 +44,13 @@ Public NotInheritable Class WebHost
             End Try
         Next
     End Sub
+
+    Private Shared Function FreePort() As Integer
+        Dim listener As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        FreePort = CType(listener.LocalEndpoint, IPEndPoint).Port
+        listener.Stop()
+    End Function
 
     ''' <summary>Calls a SOAP 1.1 web method with (name, value) pairs and returns its result element.</summary>
     Public Function Soap(ByVal service As String, ByVal ns As String, ByVal method As String, ByVal ParamArray args() As Object) As XElement

@@ -54,6 +54,14 @@ Public Class WebMapperTests
     End Sub
 
     <Fact>
+    Public Sub MissingArgumentIsReportedUnderItsParameterName()
+        Dim ex As Net.WebException = Assert.Throws(Of Net.WebException)(Function() Api("TermSrvGetProperty", "ServerName", "", "PropertyName", "Port"))
+        Using reader As New IO.StreamReader(ex.Response.GetResponseStream())
+            Assert.Contains("Parameter name: ServerName", reader.ReadToEnd())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TerminalServerIsCreatedReadWrittenListsItsAppsAndIsDeleted()
         Assert.Equal("20", Api("TermSrvCreate", "ServerName", "ts1", "IPorHost", "ts1.local", "Port", 3389))
         Assert.Equal("21", Api("TermSrvCreate", "ServerName", "ts1", "IPorHost", "ts1.local", "Port", 3389))
