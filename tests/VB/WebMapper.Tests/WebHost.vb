@@ -16,6 +16,8 @@ Public NotInheritable Class WebHost
     Private ReadOnly _sql As Process
     Private ReadOnly _web As Process
     Private ReadOnly _db As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".db")
+    Private ReadOnly _config As String
+    Private ReadOnly _shipped As String
 
     Public Sub New()
         Dim root As String = AppDomain.CurrentDomain.BaseDirectory
@@ -25,12 +27,15 @@ Public NotInheritable Class WebHost
         _sql = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" --db ""{1}"" --schema ""{2}"" --listen 127.0.0.1:0",
             Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SqlServer.exe"), _db, Path.Combine(root, "006_TORBELIO", "data", "terminal.sql"))) With {.UseShellExecute = False, .RedirectStandardOutput = True})
         Dim line As String = _sql.StandardOutput.ReadLine()
-        File.WriteAllText(Path.Combine(root, "025_TORBELIOTerminalWebMapper", "site", "bin", "terminal.config"),
+        _config = Path.Combine(root, "025_TORBELIOTerminalWebMapper", "site", "bin", "terminal.config")
+        _shipped = File.ReadAllText(_config)
+        File.WriteAllText(_config,
             "APIKey=" & ApiKey & vbLf & "[Database]" & vbLf & "ConnectString=Data Source=127.0.0.1," & line.Substring(line.LastIndexOf(":"c) + 1) & ";User ID=sa;Password=x;Initial Catalog=terminal" & vbLf)
         Dim port As Integer = FreePort()
         Dim psi As New ProcessStartInfo("bash", String.Format("""{0}"" {1}", Path.Combine(root, "stubs", "web", "serve"), port)) With {.UseShellExecute = False}
         psi.EnvironmentVariables("WEB_RUN_DIR") = Path.Combine(Path.GetTempPath(), "webmapper-tests-" & port)
         psi.EnvironmentVariables("SQL_PORT") = FreePort().ToString()
+        psi.EnvironmentVariables("WEB_FASTCGI_PORT") = FreePort().ToString()
         _web = Process.Start(psi)
         Url = "http://127.0.0.1:" & port & "/webmapper/"
         For i As Integer = 1 To 120
@@ -80,5 +85,6 @@ Public NotInheritable Class WebHost
         _sql.Kill()
         _sql.WaitForExit()
         File.Delete(_db)
+        File.WriteAllText(_config, _shipped)
     End Sub
 End Class
