@@ -18,6 +18,7 @@ Public NotInheritable Class WebHost
     Private ReadOnly _db As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".db")
     Private ReadOnly _config As String
     Private ReadOnly _shipped As String
+    Private ReadOnly _run As String
 
     Public Sub New()
         Dim root As String = AppDomain.CurrentDomain.BaseDirectory
@@ -33,7 +34,8 @@ Public NotInheritable Class WebHost
             "APIKey=" & ApiKey & vbLf & "[Database]" & vbLf & "ConnectString=Data Source=127.0.0.1," & line.Substring(line.LastIndexOf(":"c) + 1) & ";User ID=sa;Password=x;Initial Catalog=terminal" & vbLf)
         Dim port As Integer = FreePort()
         Dim psi As New ProcessStartInfo("bash", String.Format("""{0}"" {1}", Path.Combine(root, "stubs", "web", "serve"), port)) With {.UseShellExecute = False}
-        psi.EnvironmentVariables("WEB_RUN_DIR") = Path.Combine(Path.GetTempPath(), "webmapper-tests-" & port)
+        _run = Path.Combine(Path.GetTempPath(), "webmapper-tests-" & port)
+        psi.EnvironmentVariables("WEB_RUN_DIR") = _run
         psi.EnvironmentVariables("SQL_PORT") = FreePort().ToString()
         psi.EnvironmentVariables("WEB_FASTCGI_PORT") = FreePort().ToString()
         _web = Process.Start(psi)
@@ -86,5 +88,6 @@ Public NotInheritable Class WebHost
         _sql.WaitForExit()
         File.Delete(_db)
         File.WriteAllText(_config, _shipped)
+        Directory.Delete(_run, True)
     End Sub
 End Class
