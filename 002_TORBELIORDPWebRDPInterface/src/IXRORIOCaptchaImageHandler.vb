@@ -25,12 +25,12 @@ Public Class IXRORIOCaptchaImageHandler
         ' A missing query value reads as Nothing, and VB treats Nothing as equal to "", so no
         ' lookup is made.
         If (CaptchaId <> "") Then
-            ' Without "Delete" the image comes from the application cache; with it, from the
-            ' session.
+            ' Without "Delete" the image comes from the session; with it, from the application
+            ' cache.
             If (String.IsNullOrEmpty(app.Request.QueryString("Delete"))) Then
-                Captcha = HttpRuntime.Cache.Get(CaptchaId)
-            Else
                 Captcha = HttpContext.Current.Session(CaptchaId)
+            Else
+                Captcha = HttpRuntime.Cache.Get(CaptchaId)
             End If
         End If
 

@@ -566,7 +566,7 @@ Public Class UserAuth
 					Return False
 				End If
 
-				If (CurrentUser.UserFlag And TerminalUser.UserFlags.UserNoCredentials) <> TerminalUser.UserFlags.UserNoCredentials AndAlso (DisallowPasswordChange = True OrElse (CurrentUser.UserFlag And TerminalUser.UserFlags.DisallowPasswordChange) = TerminalUser.UserFlags.DisallowPasswordChange) Then
+				If (CurrentUser.UserFlag And TerminalUser.UserFlags.UserNoCredentials) = TerminalUser.UserFlags.UserNoCredentials AndAlso (DisallowPasswordChange = True OrElse (CurrentUser.UserFlag And TerminalUser.UserFlags.DisallowPasswordChange) = TerminalUser.UserFlags.DisallowPasswordChange) Then
 					LogonDeniedText = SR.GetString("ALogin_LoginFailed_Info3")
 					LogonDeniedCode = 11
 
@@ -666,6 +666,7 @@ Public Class UserAuth
 
 								LogonDeniedText = SR.GetString("ALogin_LoginFailed_Info")
 								LogonDeniedCode = 12
+								Return False
 							End If
 
 							mapper = Nothing
@@ -682,6 +683,7 @@ Public Class UserAuth
 
 							LogonDeniedText = SR.GetString("ALogin_LoginFailed_Info")
 							LogonDeniedCode = 12
+							Return False
 						End If
 
 					Else
@@ -1245,7 +1247,7 @@ Public Class UserAuth
 					Mail.From = VELDATECMasterPage.TermSettings.DefaultMailSender
 				End If
 
-				Dim mp As New TORBELIO.MailTemplate.EmailProcessor(SMTPServer)
+				Dim mp As New TORBELIO.MailTemplate.EmailProcessor(SMTPServer, VELDATECMasterPage.TermSettings.SmtpServerPort)
 
 				mp.SendEmail(Mail)
 
@@ -1273,9 +1275,9 @@ Public Class UserAuth
 	Public Function IsWebLoginAllowed() As Boolean
 		If LogonUserData IsNot Nothing AndAlso ((LogonUserData.UserFlag And TerminalUser.UserFlags.UserNoCredentials) = TerminalUser.UserFlags.UserNoCredentials) Then
 			'Erlaubt nicht mehr anmelden
-			Return True
-		Else
 			Return False
+		Else
+			Return True
 		End If
 	End Function
 

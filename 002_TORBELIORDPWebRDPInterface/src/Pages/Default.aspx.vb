@@ -258,7 +258,7 @@ Partial Public Class Page_Default
                         d.IsRemoteApp = True
                     End If
 
-                    d.PostbackUrl = "javascript:__doPostBack('" + Page.ClientScript.GetPostBackEventReference(Me, "resID_" + d.ID.ToString())
+                    d.PostbackUrl = "javascript:" + Page.ClientScript.GetPostBackEventReference(Me, "resID_" + d.ID.ToString())
 
                     ' With no stored selection, the first listed resource becomes the selection.
                     ' Because SelectItem is set here, later rows can only match the ElseIf branch

@@ -202,7 +202,7 @@ Public Partial Class VELDATECMasterPage
                   Test <> "login.aspx" AndAlso _
                   Test <> "logout.aspx" AndAlso _
                   Test <> "passwordforgot.aspx" Then
-                     Response.Redirect("Login.aspx", True)
+                     Response.Redirect("login.aspx", True)
                   End If
                End If
             End If

@@ -12,7 +12,7 @@ Public Class Page_Logoff
         Dim c As New Session.CookieRealData(Context)
         c.Load()
 
-        c.Data.UserID = Guid.Empty.ToString("UserID")
+        c.Data.UserID = Guid.Empty.ToString("N")
         c.Data.CookieLiveTime = 0
         c.Save()
 
@@ -26,7 +26,7 @@ Public Class Page_Logoff
         End If
 
         ' Redirect comes last because it ends the response.
-        Response.Redirect("~/Default.aspx")
+        Response.Redirect("~/default.aspx")
 
     End Sub
 

@@ -124,7 +124,7 @@ Public Class Page_Account
                 ' for them.
                 If Me.MasterPage.UserAuth.IsPasswordChangeAllowed = False OrElse (CType(Me.MasterPage.UserAuth.LogonUserData.UserFlag, TerminalData.TerminalUser.UserFlags) And TerminalData.TerminalUser.UserFlags.PasswordAlreadyChanged) = TerminalData.TerminalUser.UserFlags.PasswordAlreadyChanged Then
                     'Das Kennwort wurde bereits einmal geändert. Und oder es ist nicht erlaubt das Benutzer ein Password ändern kann
-                    Response.Redirect("Home.aspx", True)
+                    Response.Redirect("default.aspx", True)
                 End If
                 ' The inner Trim drops the gap when FirstName or Name is empty, and the outer one
                 ' drops it when Title is empty. Example: Title "", FirstName "A", Name "B" gives
@@ -146,7 +146,7 @@ Public Class Page_Account
             End If
         End If
         ' Reached when nobody is logged on or there is no user data to show.
-        Response.Redirect("Home.aspx", True)
+        Response.Redirect("default.aspx", True)
     End Sub
 #End Region
 

@@ -28,7 +28,7 @@ Public Class Page_RDPWorkerScript
             m.AppendLine("  document.addEventListener('DOMContentLoaded', function() {")
             m.AppendLine("        location.href = '" & ClientScript & "/AppWelcome.aspx';")
             m.AppendLine("  }, false);")
-            m.AppendLine(" } else {")
+            m.AppendLine(" } else if (location.pathname.toLowerCase().indexOf('/default.aspx') < 0) {")
             m.AppendLine("  document.addEventListener('DOMContentLoaded', function() {")
             m.AppendLine("        location.href = '" & urlroot & "/default.aspx';")
             m.AppendLine("  }, false);")

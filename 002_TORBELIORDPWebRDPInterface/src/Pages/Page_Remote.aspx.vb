@@ -155,7 +155,7 @@ Public Class Page_Remote
                     ' Response.Redirect with True ends the request by aborting the thread. The
                     ' empty Catch below does not stop it, because ThreadAbortException is raised
                     ' again when the Catch block ends.
-                    Me.Response.Redirect("~/forms/Login.aspx", True)
+                    Me.Response.Redirect("~/login.aspx", True)
                 End If
             Catch ex As Exception
 

@@ -85,7 +85,7 @@ Public Class Page_SendPass
     Private Sub LoadData()
 
         If (MasterPage.UserAuth.IsLogOn OrElse Not Me.TermSettings.UserPasswordRequest) Then
-            Response.Redirect("./Default.aspx", True)
+            Response.Redirect("./default.aspx", True)
         End If
 
     End Sub
@@ -216,7 +216,7 @@ Public Class Page_SendPass
             et.From = VELDATECMasterPage.TermSettings.DefaultMailSender
         End If
 
-        Dim ep As New EmailProcessor(smtp)
+        Dim ep As New EmailProcessor(smtp, VELDATECMasterPage.TermSettings.SmtpServerPort)
         ep.SendEmail(et)
         et = Nothing
 

@@ -92,7 +92,7 @@ Public Class Page_Plugin
                 End If
                 UserAuth.Waittoken = CurrentSession.WaitForToken
                 If UserAuth.IsLogOn() = False Then
-                    Response.Redirect("~/Default.aspx", True)
+                    Response.Redirect("~/default.aspx", True)
                 End If
             Catch ex As Exception
             End Try

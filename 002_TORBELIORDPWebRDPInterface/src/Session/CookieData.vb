@@ -219,7 +219,7 @@ Public Class CookieRealData
 
                 newCMdata.Value = Convert.ToBase64String(Buffer)
                 With newCMdata
-                    .Path &= "/"
+                    .Path = "/"
                     _Context.Response.Cookies.Add(newCMdata)
                 End With
 
