@@ -182,9 +182,9 @@ Public Class PlugInAdmin
     Public Overrides Function SaveData() As Boolean
 
         If String.IsNullOrEmpty(_TxtUsername.Text) Then
-            ' Any LCID other than 1031 takes the Case Else text.
+            ' LCID 1031 (German) takes the German Case Else text, every other LCID the English one.
             Select Case LCID
-                Case 1031
+                Case Is <> 1031
                     mstrError = "No username entered."
                 Case Else
                     mstrError = "Kein Name eingegeben."
@@ -192,7 +192,7 @@ Public Class PlugInAdmin
             Return False
         ElseIf String.IsNullOrEmpty(_TxtOwaUrl.Text) Then
             Select Case LCID
-                Case 1031
+                Case Is <> 1031
                     mstrError = "No owa url entered."
                 Case Else
                     mstrError = "Keine owa url eingegeben."
@@ -249,7 +249,7 @@ Public Class PlugInAdmin
     Public Overrides ReadOnly Property NewDataDescription() As String
         Get
             Select Case LCID
-                Case 1031
+                Case Is <> 1031
                     Return "Please insert your owa username."
                 Case Else
                     Return "Bitte Ihren owa Namen eingeben."
@@ -268,7 +268,7 @@ Public Class PlugInAdmin
     Public Overrides ReadOnly Property NewDataTitle() As String
         Get
             Select Case LCID
-                Case 1031
+                Case Is <> 1031
                     Return "Enter server name"
                 Case Else
                     Return "Bitte Servernamen eingeben."

@@ -32,7 +32,7 @@ Public Class PlugInClient
                     sb.AppendLine("        url.UrlDataInt1 = " & item.UrlDataInt1.ToString)
                     sb.AppendLine("        url.UrlDataInt2 = " & item.UrlDataInt2.ToString)
                     sb.AppendLine("")
-                    sb.AppendLine("        Return " & ToVbStringLiteral(item.UrlUrl) & ")")
+                    sb.AppendLine("        Return " & ToVbStringLiteral(item.UrlUrl))
                     sb.AppendLine("")
 
                 End If
