@@ -1,0 +1,108 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Web
+Imports TORBELIO.RDPWeb.RDPInterface
+Imports TORBELIO.RDPWeb.RDPInterface.Pages
+Imports TORBELIO.Terminal.TerminalData
+Imports Xunit
+
+<CollectionDefinition("Portal")>
+Public Class PortalCollection
+    Implements ICollectionFixture(Of PortalHost)
+End Class
+
+<Collection("Portal")>
+Public Class PortalTests
+    Private ReadOnly _Host As PortalHost
+
+    Public Sub New(ByVal host As PortalHost)
+        _Host = host
+    End Sub
+
+    Private Shared Function LogOn(ByVal name As String, ByVal password As String, Optional ByVal store As Boolean = False) As UserAuth
+        HttpContext.Current = Nothing
+        Dim auth As New UserAuth()
+        auth.LogOn(PortalHost.NewRequest("login.aspx"), name, password, store, 3, 5)
+        Return auth
+    End Function
+
+    <Fact>
+    Public Sub LogOnAcceptsTheRightPasswordAndRefusesAWrongOne()
+        PortalHost.NewUser("anna", "secret")
+        Dim auth As UserAuth = LogOn("anna", "secret")
+        Assert.Equal(0, auth.LogonDeniedCode)
+        Assert.Equal("anna", auth.LogonUserData.NumberUser)
+        Assert.False(String.IsNullOrEmpty(auth.CurrentSession.InternalSessionID))
+        Assert.Equal(2, LogOn("anna", "wrong").LogonDeniedCode)
+        Assert.Equal(1, LogOn("nobody", "secret").LogonDeniedCode)
+    End Sub
+
+    <Fact>
+    Public Sub LogOnRefusesLockedAndDisabledUsersAndOutsideTheAllowedTimes()
+        Dim user As TerminalUser = PortalHost.NewUser("bert", "secret")
+        For i As Integer = 1 To 3
+            LogOn("bert", "wrong")
+        Next
+        Assert.Equal(10, LogOn("bert", "secret").LogonDeniedCode)
+        user = PortalHost.NewUser("carl", "secret")
+        user.Enabled = False
+        user.Save()
+        Assert.Equal(3, LogOn("carl", "secret").LogonDeniedCode)
+        user = PortalHost.NewUser("dora", "secret")
+        user.EndAtDate = Date.Today.AddDays(-1)
+        user.Save()
+        Assert.Equal(6, LogOn("dora", "secret").LogonDeniedCode)
+        user = PortalHost.NewUser("emil", "secret")
+        user.DayStartHour = 23
+        user.DayStartMinute = 59
+        user.Save()
+        Assert.Equal(7, LogOn("emil", "secret").LogonDeniedCode)
+    End Sub
+
+    <Fact>
+    Public Sub RememberMeCookieLogsOnAgainAndLogoffClearsIt()
+        PortalHost.NewUser("fritz", "secret")
+        HttpContext.Current = Nothing
+        Dim auth As New UserAuth()
+        Dim first As HttpContext = PortalHost.NewRequest("login.aspx")
+        Assert.True(auth.LogOn(first, "fritz", "secret", True, 3, 5))
+        Dim cookie As HttpCookie = first.Response.Cookies(0)
+        Assert.Equal("/", cookie.Path)
+        Assert.True(cookie.Expires > Date.Now.AddDays(1))
+
+        HttpContext.Current = Nothing
+        Dim later As New UserAuth()
+        Dim again As HttpContext = PortalHost.NewRequest("default.aspx", cookie)
+        later.UserSetupID = New VELDATECMasterPage().CurrentLogonSetupID
+        Assert.True(later.IsLogOn())
+        Assert.Equal("fritz", later.UserName)
+
+        Call New Page_Logoff().ProcessRequest(again)
+        Assert.Equal("/default.aspx", again.Response.RedirectLocation)
+        Dim cleared As HttpContext = PortalHost.NewRequest("default.aspx", again.Response.Cookies(0))
+        Assert.Equal(Guid.Empty, New VELDATECMasterPage().CurrentLogonSetupID)
+    End Sub
+
+    <Fact>
+    Public Sub PasswordChangeAsTheAccountPageSavesIt()
+        PortalHost.NewUser("gina", "secret")
+        Dim auth As UserAuth = LogOn("gina", "secret")
+        Assert.True(auth.IsPasswordChangeAllowed())
+        Assert.True(VELDATECMasterPage.TermSettings.UserPasswordChange)
+        auth.LogonUserData.Password = "Newer1"
+        auth.LogonUserData.Save()
+        Assert.Equal(2, LogOn("gina", "secret").LogonDeniedCode)
+        Assert.Equal(0, LogOn("gina", "Newer1").LogonDeniedCode)
+    End Sub
+
+    <Fact>
+    Public Sub ForgottenPasswordMailReachesTheSink()
+        Dim user As TerminalUser = PortalHost.NewUser("hans", "secret")
+        PortalHost.NewRequest("passwordforgot.aspx")
+        Dim page As New Page_SendPass()
+        Assert.True(CBool(GetType(Page_SendPass).GetMethod("SendInternalPasswordMail", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(page, {user})))
+        Dim mail = _Host.Sink.Mails.Find(Function(m) m.Recipients.Contains("hans@example.org"))
+        Assert.NotNull(mail)
+        Assert.Contains("is: secret", mail.Data)
+    End Sub
+End Class
