@@ -32,6 +32,7 @@ Public NotInheritable Class PortalHost
             Path.Combine(bin, "SqlServer.exe"), Path.Combine(_Dir, "terminal.db"), Path.Combine(Root, "006_TORBELIO", "data", "terminal.sql"))) With {.UseShellExecute = False, .RedirectStandardOutput = True})
         Directory.CreateDirectory(Path.Combine(_Dir, "bin"))
         File.WriteAllText(Path.Combine(_Dir, "bin", "UBsaasShared.dll"), "")
+        File.Copy(Path.Combine(Root, "002_TORBELIORDPWebRDPInterface", "src", "BrowserDefinition.bmx"), Path.Combine(_Dir, "bin", "BrowserDefinition.bmx"))
         Dim line As String = _Sql.StandardOutput.ReadLine()
         Connection.AccessKey = New Guid("{9D641680-E90A-4899-BCAD-637919479C5A}")
         Dim connect As String = "Data Source=127.0.0.1," & line.Substring(line.LastIndexOf(":"c) + 1) & ";User ID=sa;Password=x;Initial Catalog=terminal"
