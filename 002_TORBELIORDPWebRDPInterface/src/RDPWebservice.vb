@@ -397,8 +397,8 @@ Public Class RDPWebService
                                     End If
 
                                     Dim BrowserType As String = ""
-                                    ' This request value goes to StartSession. serv.BrowserType
-                                    ' below comes from GetBrowser instead.
+                                    ' StartSession gets the user data of UserAuth, not this request
+                                    ' value. serv.BrowserType below comes from GetBrowser.
                                     If Not context.Request(ProtectedStrings.GetText(128790)) Is Nothing Then
                                         BrowserType = context.Request(ProtectedStrings.GetText(128790))
                                     End If
@@ -490,7 +490,7 @@ Public Class RDPWebService
                                     ' A connected item is not restarted. It is only marked to send
                                     ' a full new screen first.
                                     If Not serv.IsConnected Then
-                                        Dim startresult As ServiceItem.StartSessionReturnVals = serv.StartSession(BrowserType)
+                                        Dim startresult As ServiceItem.StartSessionReturnVals = serv.StartSession(CurrentUserAuth._UserData)
                                         If startresult = ServiceItem.StartSessionReturnVals.Connected Then
                                             ServiceIDstring = serv.ServiceID.ToString(ProtectedStrings.GetText(1550))
                                             statuscode = -1
@@ -865,7 +865,7 @@ Public Class RDPWebService
                                 If jsondata.ContainsKey(ProtectedStrings.GetText(129603)) Then btncode = jsondata.Value(Of Integer)(ProtectedStrings.GetText(129603))
                                 If jsondata.ContainsKey(ProtectedStrings.GetText(129616)) Then shift = jsondata.Value(Of Boolean)(ProtectedStrings.GetText(129616))
                                 If jsondata.ContainsKey(ProtectedStrings.GetText(129629)) Then ctrl = jsondata.Value(Of Boolean)(ProtectedStrings.GetText(129629))
-                                If jsondata.ContainsKey(ProtectedStrings.GetText(129644)) Then ctrl = jsondata.Value(Of Boolean)(ProtectedStrings.GetText(129644))
+                                If jsondata.ContainsKey(ProtectedStrings.GetText(129644)) Then alt = jsondata.Value(Of Boolean)(ProtectedStrings.GetText(129644))
                                 If Not String.IsNullOrEmpty(type) Then
                                     BItem.SendMouseData(type, evid, posx, posy, btncode, shift, ctrl, alt)
                                 End If
@@ -942,9 +942,9 @@ Public Class RDPWebService
                                     If jsondata.ContainsKey(ProtectedStrings.GetText(129600)) Then keyt = jsondata.Value(Of Integer)(ProtectedStrings.GetText(129600))
                                     If jsondata.ContainsKey(ProtectedStrings.GetText(129712)) Then keyc = jsondata.Value(Of Integer)(ProtectedStrings.GetText(129712))
                                     If jsondata.ContainsKey(ProtectedStrings.GetText(129727)) Then charc = jsondata.Value(Of Integer)(ProtectedStrings.GetText(129727))
-                                    If jsondata.ContainsKey(ProtectedStrings.GetText(129616)) Then alt = jsondata.Value(Of Boolean)(ProtectedStrings.GetText(129616))
+                                    If jsondata.ContainsKey(ProtectedStrings.GetText(129616)) Then shift = jsondata.Value(Of Boolean)(ProtectedStrings.GetText(129616))
                                     If jsondata.ContainsKey(ProtectedStrings.GetText(129629)) Then ctrl = jsondata.Value(Of Boolean)(ProtectedStrings.GetText(129629))
-                                    If jsondata.ContainsKey(ProtectedStrings.GetText(129644)) Then ctrl = jsondata.Value(Of Boolean)(ProtectedStrings.GetText(129644))
+                                    If jsondata.ContainsKey(ProtectedStrings.GetText(129644)) Then alt = jsondata.Value(Of Boolean)(ProtectedStrings.GetText(129644))
                                     If Not String.IsNullOrEmpty(type) Then
                                         kl.Add(evid, New KeyData With {.eventid = evid, .altkey = alt, .charcode = charc, .ctrlkey = ctrl, .keyCode = keyc, .keyt = keyt, .keytype = type, .shiftkey = shift})
                                     End If

@@ -14,7 +14,7 @@ Imports System.Web.HttpUtility
 ''' One browser user's remote desktop session. StartSession opens it, StopSession or Dispose
 ''' closes it, and the input and screen methods do nothing until IsConnected is set.
 ''' </summary>
-Friend Class ServiceItem
+Partial Friend Class ServiceItem
     Implements IDisposable
 
     Private _MouseDowntimer As DateTime
