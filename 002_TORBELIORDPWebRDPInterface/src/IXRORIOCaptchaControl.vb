@@ -18,7 +18,7 @@ Public Class IXRORIOCaptchaControl
             If String.IsNullOrEmpty(id) OrElse Context.Session Is Nothing Then Return False
             Dim captcha As IXRORIOCaptchaImage = TryCast(Context.Session(id), IXRORIOCaptchaImage)
             Context.Session.Remove(id)
-            Dim posted As String = Page.Request.Form(UniqueID)
+            Dim posted As String = Context.Request.Form(UniqueID)
             Return captcha IsNot Nothing AndAlso Not String.IsNullOrEmpty(posted) AndAlso
                 String.Equals(posted.Trim, captcha.Text, StringComparison.OrdinalIgnoreCase)
         End Get
@@ -32,7 +32,7 @@ Public Class IXRORIOCaptchaControl
     End Sub
 
     Protected Overrides Sub Render(ByVal writer As HtmlTextWriter)
-        writer.Write("<img src=""" & ResolveUrl(HandlerUrl) & "?CaptchaId=" & CStr(ViewState("CaptchaId")) & """ alt="""" /><br />")
+        writer.Write("<img src=""" & HandlerUrl & "?CaptchaId=" & CStr(ViewState("CaptchaId")) & """ alt="""" /><br />")
         writer.Write("<input type=""text"" autocomplete=""off"" id=""" & ClientID & """ name=""" & UniqueID & """ />")
     End Sub
 End Class
