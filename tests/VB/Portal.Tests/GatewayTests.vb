@@ -62,4 +62,37 @@ Public Class GatewayTests
         Assert.Equal({186, 186}, umlaut.Select(Function(k) k.Key).ToArray())
         Assert.Equal({True, False}, umlaut.Select(Function(k) k.IsDown).ToArray())
     End Sub
+    <Fact>
+    Public Sub SessionSendsInputAndResizeToTheHostPollsItsScreenAndCloses()
+        Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        listener.Start()
+        Dim item As ServiceItem = CType(SessionServer.CreateNewSession(Guid.NewGuid().ToString("N")).CreateServiceItem(1, 1031, False, 0), ServiceItem)
+        ' An access the data layer does not hold is refused. A held one is read through 006's hidden
+        ' strings, so the RDP client is connected here as StartSession connects it.
+        Assert.Equal(ServiceItem.StartSessionReturnVals.AccessIDNotFound, item.StartSession(""))
+        Dim rdp As New TORBELIO.RDPNET.Client.RdpClient With {.QueueMode = True}
+        rdp.Settings.ServerAdress = "127.0.0.1"
+        rdp.Settings.ServerPort = CType(listener.LocalEndpoint, Net.IPEndPoint).Port
+        rdp.Settings.DesktopWidth = 320
+        rdp.Settings.DesktopHeight = 200
+        Assert.True(rdp.Connect())
+        Dim host As New StreamReader(listener.AcceptTcpClient().GetStream())
+        GetType(ServiceItem).GetField("_RDP", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(item, rdp)
+        item.IsConnected = True
+        item.CurrentState = ServiceItem.ConnectStates.Connected
+        RDPWebService.Key_Mapper = New KeyMapper(Path.Combine(_Host.Root, "002_TORBELIORDPWebRDPInterface", "site", "TouchGUI", "TouchBarTexts.xml"), False)
+
+        Assert.True(item.SendKeyBoardData("down", 0, Keys.Y, 0, False, False, False))
+        Assert.Equal("key 4000 44", host.ReadLine())
+        Assert.True(item.SendMouseData("click", 0, 10, 20, 0, False, False, False))
+        Assert.EndsWith(" 10 20", host.ReadLine())
+        Assert.True(item.ResizeScreen(641, 40))
+        Assert.Equal({640, 50}, {item.ScreenWidth, item.ScreenHeight})
+        Threading.Thread.Sleep(200)
+        Assert.NotEmpty(item.BufferedImages)
+        item.AccessID = 0
+        Assert.True(item.StopSession())
+        Assert.False(item.IsConnected)
+        listener.Stop()
+    End Sub
 End Class
