@@ -11,7 +11,7 @@ Public Class Page_Help
 
     Public Overrides Sub LanguageChanged(LCID As Integer)
 
-        If Me.IsMasterPage = False Then
+        If Me.IsMasterPage Then
             Me.MasterPage.PageTitle = GetString(1) & ": " + Me.TermSettings.AppName
             Me.MasterPage.Title = Me.TermSettings.AppName
         End If

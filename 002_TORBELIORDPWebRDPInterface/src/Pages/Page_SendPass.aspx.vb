@@ -22,7 +22,7 @@ Public Class Page_SendPass
     Protected WithEvents ErrorImg As Global.System.Web.UI.WebControls.Image
 
     Public Overrides Sub LanguageChanged(ByVal LCID As Integer)
-        If Not Me.IsMasterPage Then
+        If Me.IsMasterPage Then
             Me.MasterPage.PageTitle = TORBELIO.RDPWeb.RessourceData.SR.GetString("PasswordRequest") & " - " & Me.TermSettings.AppName
             Me.MasterPage.Title = Me.TermSettings.AppName
         End If

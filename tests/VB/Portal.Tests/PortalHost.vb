@@ -44,7 +44,7 @@ Public NotInheritable Class PortalHost
         File.WriteAllText(Path.Combine(bin, "portal.settings.config"), String.Format("<appSettings><add key=""SettingsFile"" value=""{0}"" /><add key=""IXRORIORegistryKey"" value=""{0}"" /></appSettings>", settings))
         Application_Start()
         Assert.NotNull(Pages.VELDATECMasterPage.TermSettings)
-        AppDomain.CurrentDomain.SetData(".appPath", _Dir & "/")
+        AppDomain.CurrentDomain.SetData(".appPath", Path.Combine(Root, "002_TORBELIORDPWebRDPInterface", "site") & "/")
         AppDomain.CurrentDomain.SetData(".appVPath", "/")
     End Sub
 

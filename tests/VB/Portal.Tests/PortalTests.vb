@@ -167,4 +167,16 @@ Public Class PortalTests
         Assert.Contains("App.Scripts.StringTable", body)
         Assert.Contains("WebGlobalASA", body)
     End Sub
+    <Fact>
+    Public Sub HelpPageShowsTheItemsOfTheHelpFile()
+        Dim context As New HttpContext(New Hosting.SimpleWorkerRequest("page_help.aspx", "", New StringWriter()))
+        HttpContext.Current = context
+        Dim page As New Page_Help()
+        Dim panel As New RDPPanel()
+        GetType(Page_Help).GetField("TxtLogonDesc", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(page, New TxtCtrl())
+        GetType(Page_Help).GetProperty("LogonServer", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(page, New TxtCtrl())
+        GetType(Page_Help).GetField("Contentpanel", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(page, panel)
+        page.ProcessRequest(context)
+        Assert.Equal(6, panel.Controls.Count)
+    End Sub
 End Class
