@@ -1,5 +1,5 @@
 -- The terminal database: the tables, views and stored procedures that the data layer (006) and the
--- web parts (002, 005, 014, 023, 025) name, in SQLite's dialect for the SQL Server stand-in
+-- web parts (002, 023, 025) name, in SQLite's dialect for the SQL Server stand-in
 -- (stubs/SqlServer), which creates a new database file from this script. A stored procedure is a
 -- row of StoredProcedures: its parameters in call order and its body, run with the call's values.
 
@@ -98,12 +98,6 @@ CREATE TABLE TerminalTSGServer (ID INTEGER PRIMARY KEY AUTOINCREMENT, TSGServerN
 CREATE TABLE TerminalTSGUser (ID INTEGER PRIMARY KEY AUTOINCREMENT, TSGServer int, UserID int DEFAULT 0, TSGUser nvarchar(255) DEFAULT '',
   TSGPassword nvarchar(255) DEFAULT '', Enabled bit DEFAULT 1, IsPoolUser bit DEFAULT 0);
 
-CREATE TABLE OwaDaten (ID_OwaDaten INTEGER PRIMARY KEY AUTOINCREMENT, AccessID int, Username nvarchar(255) DEFAULT '', Password nvarchar(255) DEFAULT '',
-  OwaUrl nvarchar(1000) DEFAULT '', OwaFlags int DEFAULT 0, OwaDataInt1 int DEFAULT 0, OwaDataInt2 int DEFAULT 0, OwaDataInt3 int DEFAULT 0,
-  OwaDataStr1 nvarchar(1000) DEFAULT '', OwaDataStr2 nvarchar(1000) DEFAULT '', OwaDataStr3 nvarchar(1000) DEFAULT '');
-CREATE TABLE PluginUrl (ID INTEGER PRIMARY KEY AUTOINCREMENT, AccessID int, UserName nvarchar(255) DEFAULT '', Password nvarchar(255) DEFAULT '',
-  Url nvarchar(1000) DEFAULT '', UrlFlags int DEFAULT 0, UrlDataInt1 int DEFAULT 0, UrlDataInt2 int DEFAULT 0, UrlDataInt3 int DEFAULT 0,
-  UrlDataStr1 nvarchar(1000) DEFAULT '', UrlDataStr2 nvarchar(1000) DEFAULT '', UrlDataStr3 nvarchar(1000) DEFAULT '');
 
 -- Stored procedures (name, parameters in call order, body)
 INSERT INTO StoredProcedures VALUES ('spTerminalServerGetByName', '@Name',
@@ -200,31 +194,3 @@ INSERT INTO StoredProcedures VALUES ('Terminal_TSGUser_Insert', '@TSGServer, @Us
 INSERT INTO StoredProcedures VALUES ('Terminal_TSGUser_Update', '@ID, @TSGServer, @UserID, @TSGUser, @TSGPassword, @Enabled, @IsPoolUser',
   'UPDATE TerminalTSGUser SET TSGServer = @TSGServer, UserID = @UserID, TSGUser = @TSGUser, TSGPassword = @TSGPassword, Enabled = @Enabled,
      IsPoolUser = @IsPoolUser WHERE ID = @ID; SELECT @ID AS ID');
-
-INSERT INTO StoredProcedures VALUES ('uspOWA_OwaDaten_LoadOne', '@Id_OwaDaten', 'SELECT * FROM OwaDaten WHERE ID_OwaDaten = @Id_OwaDaten');
-INSERT INTO StoredProcedures VALUES ('uspOWA_OwaDaten_LoadOneByAccessID', '@AccessID', 'SELECT * FROM OwaDaten WHERE AccessID = @AccessID');
-INSERT INTO StoredProcedures VALUES ('uspOWA_OwaDaten_DeleteOne', '@Id_OwaDaten', 'DELETE FROM OwaDaten WHERE ID_OwaDaten = @Id_OwaDaten');
-INSERT INTO StoredProcedures VALUES ('uspOWA_OwaDaten_DeleteOneByAccessId', '@AccessID', 'DELETE FROM OwaDaten WHERE AccessID = @AccessID');
-INSERT INTO StoredProcedures VALUES ('uspOWA_OwaDaten_LoadAll', '', 'SELECT * FROM OwaDaten');
-INSERT INTO StoredProcedures VALUES ('uspOWA_OwaDaten_InsertOne', '@AccessID, @Username, @Password, @OwaUrl, @OwaFlags, @OwaDataInt1, @OwaDataInt2, @OwaDataInt3, @OwaDataStr1, @OwaDataStr2, @OwaDataStr3',
-  'INSERT INTO OwaDaten (AccessID, Username, Password, OwaUrl, OwaFlags, OwaDataInt1, OwaDataInt2, OwaDataInt3, OwaDataStr1, OwaDataStr2, OwaDataStr3)
-   VALUES (@AccessID, @Username, @Password, @OwaUrl, @OwaFlags, @OwaDataInt1, @OwaDataInt2, @OwaDataInt3, @OwaDataStr1, @OwaDataStr2, @OwaDataStr3);
-   SELECT SCOPE_IDENTITY() AS ID_OwaDaten');
-INSERT INTO StoredProcedures VALUES ('uspOWA_OwaDaten_UpdateOne', '@Id_OwaDaten, @AccessID, @Username, @Password, @OwaUrl, @OwaFlags, @OwaDataInt1, @OwaDataInt2, @OwaDataInt3, @OwaDataStr1, @OwaDataStr2, @OwaDataStr3',
-  'UPDATE OwaDaten SET AccessID = @AccessID, Username = @Username, Password = @Password, OwaUrl = @OwaUrl, OwaFlags = @OwaFlags, OwaDataInt1 = @OwaDataInt1,
-     OwaDataInt2 = @OwaDataInt2, OwaDataInt3 = @OwaDataInt3, OwaDataStr1 = @OwaDataStr1, OwaDataStr2 = @OwaDataStr2, OwaDataStr3 = @OwaDataStr3
-   WHERE ID_OwaDaten = @Id_OwaDaten; SELECT @Id_OwaDaten AS ID_OwaDaten');
-
-INSERT INTO StoredProcedures VALUES ('PluginUrl_Get', '@ID', 'SELECT * FROM PluginUrl WHERE ID = @ID');
-INSERT INTO StoredProcedures VALUES ('UrlItem_GetByAccessID', '@AccessID', 'SELECT * FROM PluginUrl WHERE AccessID = @AccessID');
-INSERT INTO StoredProcedures VALUES ('PluginUrl_Delete', '@ID', 'DELETE FROM PluginUrl WHERE ID = @ID');
-INSERT INTO StoredProcedures VALUES ('UrlItem_DeleteByAccessID', '@AccessID', 'DELETE FROM PluginUrl WHERE AccessID = @AccessID');
-INSERT INTO StoredProcedures VALUES ('PluginUrl_List', '', 'SELECT * FROM PluginUrl');
-INSERT INTO StoredProcedures VALUES ('PluginUrl_New', '@AccessID, @UserName, @Password, @Url, @UrlFlags, @UrlDataInt1, @UrlDataInt2, @UrlDataInt3, @UrlDataStr1, @UrlDataStr2, @UrlDataStr3',
-  'INSERT INTO PluginUrl (AccessID, UserName, Password, Url, UrlFlags, UrlDataInt1, UrlDataInt2, UrlDataInt3, UrlDataStr1, UrlDataStr2, UrlDataStr3)
-   VALUES (@AccessID, @UserName, @Password, @Url, @UrlFlags, @UrlDataInt1, @UrlDataInt2, @UrlDataInt3, @UrlDataStr1, @UrlDataStr2, @UrlDataStr3);
-   SELECT SCOPE_IDENTITY() AS ID');
-INSERT INTO StoredProcedures VALUES ('PluginUrl_Change', '@ID, @AccessID, @UserName, @Password, @Url, @UrlFlags, @UrlDataInt1, @UrlDataInt2, @UrlDataInt3, @UrlDataStr1, @UrlDataStr2, @UrlDataStr3',
-  'UPDATE PluginUrl SET AccessID = @AccessID, UserName = @UserName, Password = @Password, Url = @Url, UrlFlags = @UrlFlags, UrlDataInt1 = @UrlDataInt1,
-     UrlDataInt2 = @UrlDataInt2, UrlDataInt3 = @UrlDataInt3, UrlDataStr1 = @UrlDataStr1, UrlDataStr2 = @UrlDataStr2, UrlDataStr3 = @UrlDataStr3
-   WHERE ID = @ID; SELECT @ID AS ID');

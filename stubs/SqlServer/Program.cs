@@ -280,6 +280,7 @@ namespace SqlServer
 
         // ---- SQL
         static readonly Regex Exec = new Regex(@"^\s*EXEC(?:UTE)?\s+([\w\[\]\.]+)\s*(.*)$", RegexOptions.IgnoreCase | RegexOptions.Singleline);
+        static readonly Regex CreateProc = new Regex(@"^\s*CREATE\s+PROC(?:EDURE)?\s+([\w\[\]\.]+)(.*?)\bAS\b(.*)$", RegexOptions.IgnoreCase | RegexOptions.Singleline);
         static readonly Regex ParamRef = new Regex(@"(?<![\w@])[@:$][A-Za-z_]\w*");
 
         bool Execute(string sql, Dictionary<string, object> prms, bool inProc)
@@ -304,6 +305,8 @@ namespace SqlServer
                 }
                 try
                 {
+                    var create = CreateProc.Match(stmt);
+                    if (create.Success) { CreateProcedure(create); Done(done, 0, 0); continue; }
                     string text = Translate(stmt);
                     using (var cmd = new SqliteCommand(text, db))
                     {
@@ -324,6 +327,21 @@ namespace SqlServer
                 }
             }
             return true;
+        }
+
+        // CREATE PROCEDURE name @a type, ... AS body: kept as a row of StoredProcedures.
+        void CreateProcedure(Match create)
+        {
+            string name = create.Groups[1].Value.Replace("[", "").Replace("]", "");
+            var declared = new List<string>();
+            foreach (Match p in ParamRef.Matches(create.Groups[2].Value)) declared.Add(p.Value);
+            using (var cmd = new SqliteCommand("INSERT INTO StoredProcedures (Name, Parameters, Body) VALUES (@n, @p, @b)", db))
+            {
+                cmd.Parameters.Add(new SqliteParameter("@n", name.Substring(name.LastIndexOf('.') + 1)));
+                cmd.Parameters.Add(new SqliteParameter("@p", string.Join(", ", declared)));
+                cmd.Parameters.Add(new SqliteParameter("@b", create.Groups[3].Value.Trim()));
+                cmd.ExecuteNonQuery();
+            }
         }
 
         long TotalChanges()
@@ -373,6 +391,7 @@ namespace SqlServer
         {
             sql = Regex.Replace(sql, @"@@IDENTITY|SCOPE_IDENTITY\s*\(\s*\)", "last_insert_rowid()", RegexOptions.IgnoreCase);
             sql = Regex.Replace(sql, @"\bGETDATE\s*\(\s*\)", "strftime('%Y-%m-%d %H:%M:%f','now','localtime')", RegexOptions.IgnoreCase);
+            sql = Regex.Replace(sql, @"\bINT\s+IDENTITY\s*\(\s*\d+\s*,\s*\d+\s*\)", "INTEGER", RegexOptions.IgnoreCase); // with PRIMARY KEY, the rowid
             sql = Regex.Replace(sql, @"\bISNULL\s*\(", "IFNULL(", RegexOptions.IgnoreCase);
             sql = Regex.Replace(sql, @"(\[dbo\]|\bdbo)\s*\.\s*", "", RegexOptions.IgnoreCase);
             sql = Regex.Replace(sql, @"(?<![\w'])N'", "'");
