@@ -28,14 +28,7 @@ Public Class GatewayTests
         Dim captcha As IXRORIOCaptchaImage = CType(page.Session(id), IXRORIOCaptchaImage)
 
         Dim request As New HttpContext(New Hosting.SimpleWorkerRequest("IXRORIOCaptchaImageHandler.ashx", "CaptchaId=" & id, New StringWriter()))
-        ' As the host does once the application has started: its factory in place, the request on the application.
-        Dim factoryType As Type = GetType(HttpApplication).Assembly.GetType("System.Web.HttpApplicationFactory")
-        Dim factory As Object = Activator.CreateInstance(factoryType, True)
-        factoryType.GetField("app_start_needed", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(factory, False)
-        factoryType.GetField("theFactory", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, factory)
-        Dim app As New HttpApplication()
-        GetType(HttpApplication).GetField("context", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(app, request)
-        request.ApplicationInstance = app
+        request.ApplicationInstance = PortalHost.Serving(New HttpApplication(), request)
         Web.SessionState.SessionStateUtility.AddHttpSessionStateToContext(request, Web.SessionState.SessionStateUtility.GetHttpSessionStateFromContext(page))
         HttpContext.Current = request
         Call New IXRORIOCaptchaImageHandler().ProcessRequest(request)

@@ -11,7 +11,8 @@ Imports TORBELIO.Terminal.TerminalData
 ''' The portal below its start: the SQL Server stand-in with 006's schema, an SMTP sink, a settings
 ''' file (bin path with the IAM marker, so the licence gate runs in its trial) named by the
 ''' appSettings the start reads, and WebGlobalASA.Application_Start run with the database already
-''' opened (its CheckDB reads a hidden string). Requests are HttpContexts with an InProc session.
+''' opened (its CheckDB reads a hidden string), then marked started. Requests are HttpContexts with an
+''' InProc session.
 ''' </summary>
 Public NotInheritable Class PortalHost
     Inherits WebGlobalASA
@@ -46,6 +47,10 @@ Public NotInheritable Class PortalHost
         Assert.NotNull(Pages.VELDATECMasterPage.TermSettings)
         AppDomain.CurrentDomain.SetData(".appPath", Path.Combine(Root, "002_TORBELIORDPWebRDPInterface", "site") & "/")
         AppDomain.CurrentDomain.SetData(".appVPath", "/")
+        Dim factoryType As Type = GetType(HttpApplication).Assembly.GetType("System.Web.HttpApplicationFactory")
+        Dim factory As Object = Activator.CreateInstance(factoryType, True)
+        factoryType.GetField("app_start_needed", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(factory, False)
+        factoryType.GetField("theFactory", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, factory)
     End Sub
 
     ''' <summary>A request to the portal with a new session, as Session_Start adds it.</summary>
@@ -58,6 +63,12 @@ Public NotInheritable Class PortalHost
         HttpContext.Current = context
         CType(GetType(WebGlobalASA).GetField("sessiondata", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), WebSessionManager).AddSession(New WebSessionItem(context.Session, context.Request))
         Return context
+    End Function
+
+    ''' <summary>The application serving a request, as the host hands it one.</summary>
+    Public Shared Function Serving(ByVal app As HttpApplication, ByVal context As HttpContext) As HttpApplication
+        GetType(HttpApplication).GetField("context", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(app, context)
+        Return app
     End Function
 
     Public Shared Function NewUser(ByVal name As String, ByVal password As String) As TerminalUser

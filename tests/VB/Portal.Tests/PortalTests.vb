@@ -179,4 +179,19 @@ Public Class PortalTests
         page.ProcessRequest(context)
         Assert.Equal(6, panel.Controls.Count)
     End Sub
+    <Fact>
+    Public Sub ErrorPageShowsTheErrorOfARequest()
+        Dim output As New StringWriter()
+        Dim context As New HttpContext(New Hosting.SimpleWorkerRequest("default.aspx", "", output))
+        context.AddError(New InvalidOperationException("broken <page>"))
+        PortalHost.Serving(_Host, context)
+        Try
+            GetType(WebGlobalASA).GetMethod("WebGlobalASA_Error", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(_Host, {_Host, EventArgs.Empty})
+        Catch ex As TargetInvocationException When TypeOf ex.InnerException Is Threading.ThreadAbortException
+            Threading.Thread.ResetAbort()
+        End Try
+        context.Response.Flush()
+        Assert.Contains("An error occurred", output.ToString())
+        Assert.Contains("broken &lt;page&gt;", output.ToString())
+    End Sub
 End Class
