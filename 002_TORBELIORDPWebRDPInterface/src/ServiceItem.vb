@@ -726,7 +726,7 @@ Partial Friend Class ServiceItem
                             Dim CurrentItem As Type = Types(I)
                             ' Every type in the assembly implementing the interface gets its
                             ' own instance, so one file can add several validators.
-                            Dim impl As Type = CurrentItem.GetInterface("Terminal.IdentyInterface.ITerminalIdenty", True)
+                            Dim impl As Type = CurrentItem.GetInterface("TORBELIO.Terminal.IdentyInterface.ITerminalIdenty", True)
                             If impl IsNot Nothing Then
                                 worker = CType(Asm.CreateInstance(CurrentItem.FullName), Terminal.IdentyInterface.ITerminalIdenty)
                                 If worker IsNot Nothing Then
