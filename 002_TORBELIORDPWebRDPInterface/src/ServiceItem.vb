@@ -537,9 +537,9 @@ Partial Friend Class ServiceItem
                                         UpList(0).IncrementCounter()
                                         Trace.WriteLine("Connected UserPoolID " & UpList(0).ID)
                                         UpList(0).Save()
-                                        _RDP.Settings.Username = TextMaker.SetData(UpList(0).User)
-                                        _RDP.Settings.Domain = TextMaker.SetData(UpList(0).Domain)
-                                        _RDP.Settings.Password = TextMaker.SetData(UpList(0).Password)
+                                        _RDP.Settings.Username = Global.App.Scripts.StringCipher.Decrypt(UpList(0).User)
+                                        _RDP.Settings.Domain = Global.App.Scripts.StringCipher.Decrypt(UpList(0).Domain)
+                                        _RDP.Settings.Password = Global.App.Scripts.StringCipher.Decrypt(UpList(0).Password)
                                     End If
                                 ' Mode 2 uses the credentials set on this item by the caller.
                                 ' Any other value uses the logon stored on the access entry.
