@@ -609,14 +609,14 @@ Friend Class ScriptEventService
                 ' this server, and -1002 calls SetRemoteApp for DataObjectID1, which must be
                 ' positive.
                 If scriptEvent.DataObjectID = -1001 _
-                    AndAlso scriptEvent.DataObjectType = TerminalScriptEvent.OjectTypes.TerminalServer Then
+                    AndAlso scriptEvent.DataObjectType = TerminalScriptEvent.OjectTypes.Client Then
                     Dim detector As New AppDetect(appDetectPath, appDetectArguments, appDetectFlag)
                     Dim detected As Boolean = detector.StartDetect(serverID)
                     scriptEvent.State = TerminalScriptEvent.States.Finished
                     scriptEvent.Result = StringTable.GetString(11366)
 
                 ElseIf scriptEvent.DataObjectID = -1002 _
-                   AndAlso scriptEvent.DataObjectType = TerminalScriptEvent.OjectTypes.TerminalServer _
+                   AndAlso scriptEvent.DataObjectType = TerminalScriptEvent.OjectTypes.Client _
                    AndAlso scriptEvent.DataObjectID1 > 0 Then
                     Dim detector As New AppDetect(appDetectPath, appDetectArguments, appDetectFlag)
                     Dim detected As Boolean = detector.SetRemoteApp(scriptEvent.DataObjectID1)

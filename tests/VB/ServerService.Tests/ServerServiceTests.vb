@@ -117,7 +117,11 @@ Public Class ServerServiceTests
         Dim key As String = "SOFTWARE\Microsoft\Windows\CurrentVersion\App Paths\probe" & serverID & ".exe"
         Registry.LocalMachine.CreateSubKey(key).SetValue("", exe)
         Try
-            Assert.True(New AppDetect("", "", False).StartDetect(serverID))
+            ' A -1001 event of the Client object type asks the polling service for a detection;
+            ' its result text after the detection needs a hidden string.
+            db.Scalar("INSERT INTO AGTERM_SCRIPTEVENTS (CreatedDate, ExecuteDate, State, TServerID, DataObjectType, DataObjectID, Result) VALUES (@p0, @p0, 0, @p1, @p2, -1001, '')", Date.Now, serverID, CInt(TerminalScriptEvent.OjectTypes.Client))
+            HiddenStringFailure(Sub() Poll(serverID))
+            Assert.True(TerminalAppsBase.GetListByServerOnly(serverID).Cast(Of TerminalAppsBase).Any(Function(a) a.AppExecutePath = exe))
             Assert.True(New AppDetect("", "", False).StartDetect(serverID))
             Dim stored = TerminalAppsBase.GetListByServerOnly(serverID).Cast(Of TerminalAppsBase).Where(Function(a) a.AppExecutePath = exe).ToList
             Assert.Equal("TORBELIO.Terminal.ServerService", Assert.Single(stored).AppName)
