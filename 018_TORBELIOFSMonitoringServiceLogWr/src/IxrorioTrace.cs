@@ -201,8 +201,7 @@ namespace TORBELIO.FSMonitoring.Service.LogWriter
                     }
                     flag = false;
                 }
-                // Cleanup runs after every write that got past the flag, whether or not the write
-                // succeeded.
+                // Cleanup runs after every write, whether or not the write succeeded.
                 DeleteObsoleteFiles();
             }
 		}
