@@ -275,19 +275,14 @@ Partial Public Class WebMapper
 End Class
 
 ''' <summary>
-''' An identity plug-in (ITerminalIdenty) loaded from the DLL that the settings name, with its
-''' settings in the section "Setting" &amp; Index.
+''' An identity plug-in entry: 002's AuthClass, with its settings read from the WebMapper's settings
+''' (section "Setting" &amp; Index) instead of the portal's.
 ''' </summary>
 Friend Class ExternalValidateEntry
+    Inherits TORBELIO.RDPWeb.RDPInterface.UserAuth.AuthClass
     Implements IIdentyBase
 
-    Public Property Index As Integer
-    Public Property Must As Boolean
-    Public Property Name As String = ""
-    Public Property Worker As ITerminalIdenty
-    Public Property DB As DataHandlerMapper
-
-    Public Property Setting(ByVal Key As String, ByVal DefaultValue As String) As String Implements IIdentyBase.Setting
+    Public Shadows Property Setting(ByVal Key As String, ByVal DefaultValue As String) As String Implements IIdentyBase.Setting
         Get
             Return WebMapper.SettingsTerm.IntSetting(SR.GetString("SD_ITokenValidation_Setting_Prefix") & Index, Key, DefaultValue)
         End Get
@@ -295,25 +290,17 @@ Friend Class ExternalValidateEntry
             WebMapper.SettingsTerm.IntSetting(SR.GetString("SD_ITokenValidation_Setting_Prefix") & Index, Key) = value
         End Set
     End Property
-
-    Public Sub NavigateToUrl(ByVal Url As String) Implements IIdentyBase.NavigateToUrl
-    End Sub
 End Class
 
 ''' <summary>
-''' A token plug-in (ITerminalTokenValidation) loaded from the DLL that the settings name, with
-''' its settings in the section "Token setting" &amp; Index.
+''' A token plug-in entry: 002's TokenClass, with its settings read from the WebMapper's settings
+''' (section "Token setting" &amp; Index) instead of the portal's.
 ''' </summary>
 Friend Class ExternalTokenEntry
+    Inherits TORBELIO.RDPWeb.RDPInterface.UserAuth.TokenClass
     Implements IIdentyBase
 
-    Public Property Index As Integer
-    Public Property ID As Guid
-    Public Property Name As String = ""
-    Public Property Worker As ITerminalTokenValidation
-    Public Property DB As DataHandlerMapper
-
-    Public Property Setting(ByVal Key As String, ByVal DefaultValue As String) As String Implements IIdentyBase.Setting
+    Public Shadows Property Setting(ByVal Key As String, ByVal DefaultValue As String) As String Implements IIdentyBase.Setting
         Get
             Return WebMapper.SettingsTerm.IntSetting(SR.GetString("SD_ITokenValidation_TokenSetting_Prefix") & Index, Key, DefaultValue)
         End Get
@@ -321,9 +308,6 @@ Friend Class ExternalTokenEntry
             WebMapper.SettingsTerm.IntSetting(SR.GetString("SD_ITokenValidation_TokenSetting_Prefix") & Index, Key) = value
         End Set
     End Property
-
-    Public Sub NavigateToUrl(ByVal Url As String) Implements IIdentyBase.NavigateToUrl
-    End Sub
 End Class
 
 ''' <summary>
