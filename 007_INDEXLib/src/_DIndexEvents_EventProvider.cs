@@ -288,7 +288,7 @@ namespace INDEXLib
         public void Dispose()// IDisposable
         {
             UnadviseAll();
-            // Finalization is suppressed after Finalize has run, so the cleanup does not run again
+            // Finalization is suppressed after UnadviseAll has run, so the cleanup does not run again
             // from the finalizer thread.
             GC.SuppressFinalize(this);
         }

@@ -2057,10 +2057,6 @@ Imports System.Web.UI.HtmlControls
         End Get
     End Property
     ''' <summary>
-    ''' Layout is built right after the base Init so the child controls are present for view state
-    ''' and postback data loading.
-    ''' </summary>
-    ''' <summary>
     ''' Creates the child controls, lists and resource reader that the layout and the binding use,
     ''' and attaches their handlers. The pager buttons send the "PAGER" command with the arguments
     ''' "1" (first) to "4" (last).
@@ -2112,6 +2108,10 @@ Imports System.Web.UI.HtmlControls
         AddHandler _DataRepeater.ItemDataBound, AddressOf RepeaterItemDataBound
     End Sub
 
+    ''' <summary>
+    ''' Layout is built right after the base Init so the child controls are present for view state
+    ''' and postback data loading.
+    ''' </summary>
     Protected Overrides Sub OnInit(ByVal e As System.EventArgs)
         MyBase.OnInit(e)
 

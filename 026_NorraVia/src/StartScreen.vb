@@ -223,7 +223,7 @@ Imports System.Globalization
 
     ''' <summary>
     ''' Cleanup runs in this order: detach and close the taskbar, kill the configured desktop
-    ''' processes, log off if configured, mark the session record ClosedByApp, then restore the
+    ''' processes, log off if configured, mark the session record Logoff, then restore the
     ''' desktop. The End statement at the bottom stops the whole process at once, so any new cleanup
     ''' must go above it.
     ''' </summary>
@@ -464,8 +464,8 @@ Imports System.Globalization
                                 Next
                             End If
 
-                            ' The session record is written as Connected only once a user is
-                            ' found, and FormClosed later sets the same record to ClosedByApp. The
+                            ' The session record is written as Logon only once a user is
+                            ' found, and FormClosed later sets the same record to Logoff. The
                             ' logon name from Environment.UserName is replaced by the
                             ' MDI_TRUE_USERNAME_VARIABLE environment variable when that is set.
                             Try
@@ -840,9 +840,7 @@ Imports System.Globalization
                         If String.IsNullOrEmpty(sAppDesc) Then
                             Exit Select
                         End If
-                        ' The existence check runs on the raw ini path, before
-                        ' SetUserReplacements.
-                        If Not File.Exists(sAppDesc) Then
+                        If Not File.Exists(SetUserReplacements(sAppDesc)) Then
                             Exit Select
                         End If
 
@@ -1053,7 +1051,7 @@ Imports System.Globalization
     End Property
 
     ''' <summary>
-    ''' Works in two modes. With forced logoff it lists other users' Connected sessions on
+    ''' Works in two modes. With forced logoff it lists other users' Logon sessions on
     ''' iTestServer whose logon name appears among the live sessions. Otherwise it builds a table of
     ''' the user's apps.
     ''' </summary>

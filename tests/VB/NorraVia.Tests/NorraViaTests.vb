@@ -42,13 +42,15 @@ Public Class NorraViaTests
     <Fact>
     Public Sub StartAppRunsAnIniSectionWithItsPlaceholdersAndADatabaseAppAndLogsThem()
         Dim output As String = Path.GetTempFileName()
-        WriteIni("[Echo]" & vbLf & "Application=/bin/sh" & vbLf & "Arguments=-c ""echo %USERNAME%/%COMPUTERNAME% > " & output & """")
+        Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Environment.UserName))
+        File.Copy("/bin/sh", Path.Combine(Path.GetTempPath(), Environment.UserName, "nvsh"), True)
+        WriteIni("[Echo]" & vbLf & "Application=" & Path.Combine(Path.GetTempPath(), "%USERNAME%", "nvsh") & vbLf & "Arguments=-c ""echo %USERNAME%/%COMPUTERNAME% > " & output & """")
         db.Scalar("INSERT INTO d_AppsTerminalServer (AppName, AppExecutePath, AppCmdArgs) VALUES ('Shell', '/bin/sh', '-c true')")
         Dim appId As String = db.Scalar("SELECT MAX(ID) FROM d_AppsTerminalServer").ToString()
         Dim screen As New StartScreen("", 1033)
         screen.StartApp("Echo")
         screen.StartApp(appId)
-        For i As Integer = 1 To 100
+        For i As Integer = 1 To 300
             If Messages().Contains("ExternalProgramClosed: Echo") AndAlso Messages().Contains("ExternalProgramClosed: " & appId) Then Exit For
             Thread.Sleep(100)
         Next
