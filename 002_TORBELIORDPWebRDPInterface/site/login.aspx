@@ -1,6 +1,6 @@
 <%@ Page Language="C#" AutoEventWireup="false" MasterPageFile="~/IXRORIOMaster.Master" Inherits="TORBELIO.RDPWeb.RDPInterface.Pages.Page_Login" %>
 <asp:Content ContentPlaceHolderID="Content" runat="server">
-<rdp:TxtCtrl ID="TxtLogonDesc" runat="server" />
+<rdp:TxtCtrl ID="TxtLogonDesc" runat="server" Key="Page_Login_Title" />
 <rdp:TxtCtrl ID="TxtCtrlTitle" runat="server" />
 <rdp:TxtCtrl ID="TxtCtrlDesc" runat="server" />
 <rdp:RDPPanel ID="ErrorText" runat="server" Visible="false"><rdp:TxtCtrl ID="ErrorTextTitle" runat="server" /> <asp:Literal ID="ErrorTextDesc" runat="server" /></rdp:RDPPanel>

@@ -1,6 +1,6 @@
 <%@ Page Language="C#" AutoEventWireup="false" MasterPageFile="~/IXRORIOMaster.Master" Inherits="TORBELIO.RDPWeb.RDPInterface.Pages.Page_Account" %>
 <asp:Content ContentPlaceHolderID="Content" runat="server">
-<rdp:TxtCtrl ID="TxtLogonDesc" runat="server" />
+<rdp:TxtCtrl ID="TxtLogonDesc" runat="server" Key="Page_Account_Title" />
 <asp:Label ID="TxtValueName" runat="server" /><br />
 <asp:Label ID="TxtValueCompany" runat="server" /><br />
 <asp:Label ID="TxtValueEmail" runat="server" /><br />

@@ -1,6 +1,6 @@
 <%@ Page Language="C#" AutoEventWireup="false" MasterPageFile="~/IXRORIOMaster.Master" Inherits="TORBELIO.RDPWeb.RDPInterface.Pages.Page_SendPass" %>
 <asp:Content ContentPlaceHolderID="Content" runat="server">
-<rdp:TxtCtrl ID="TxtLogonDesc" runat="server" />
+<rdp:TxtCtrl ID="TxtLogonDesc" runat="server" Key="Page_SendPass_Title" />
 <asp:Panel ID="passpanel" runat="server">
 <rdp:TxtCtrl ID="TxtCtrlDesc" runat="server" />
 <asp:TextBox ID="TxtUserName" runat="server" />

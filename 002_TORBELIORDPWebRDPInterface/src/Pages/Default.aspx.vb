@@ -199,9 +199,9 @@ Partial Public Class Page_Default
                 If MasterPage.UserAuth.IsPasswordChangeAllowed() = True Then
                     ' Redirect with True ends the response, so a user without web login never
                     ' reaches the resource list.
-                    Response.Redirect("ChangePassword.aspx", True)
+                    Response.Redirect("page_account.aspx", True)
                 Else
-                    Response.Redirect("LogonError.aspx", True)
+                    Response.Redirect("logout.aspx", True)
                 End If
             End If
 

@@ -277,12 +277,12 @@ Public Class Page_Login
                     If MasterPage.UserAuth.Waittoken = 0 Then
                         If Not MasterPage.UserAuth.IsWebLoginAllowed Then
                             If MasterPage.UserAuth.IsPasswordChangeAllowed Then
-                                Response.Redirect("./PasswordChange.aspx")
+                                Response.Redirect("./page_account.aspx")
                             Else
-                                Response.Redirect("./NotAllowed.aspx")
+                                Response.Redirect("./logout.aspx")
                             End If
                         Else
-                            Response.Redirect("./SessionDetail.aspx")
+                            Response.Redirect("./default.aspx")
                         End If
                     Else
                         TokenSwitch()
@@ -318,7 +318,7 @@ Public Class Page_Login
     End Sub
 
     Private Sub TokenCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TokenCancel.Click
-        Response.Redirect("./NotAllowed.aspx")
+        Response.Redirect("./logout.aspx")
     End Sub
 
     Friend Class TokenWeb
@@ -341,12 +341,12 @@ Public Class Page_Login
                 Else
                     If Not MasterPage.UserAuth.IsWebLoginAllowed Then
                         If MasterPage.UserAuth.IsPasswordChangeAllowed Then
-                            Response.Redirect("./PasswordChange.aspx")
+                            Response.Redirect("./page_account.aspx")
                         Else
-                            Response.Redirect("./NotAllowed.aspx")
+                            Response.Redirect("./logout.aspx")
                         End If
                     Else
-                        Response.Redirect("./SessionDetail.aspx")
+                        Response.Redirect("./default.aspx")
                     End If
                 End If
             Else
@@ -363,12 +363,12 @@ Public Class Page_Login
             Else
                 If Not MasterPage.UserAuth.IsWebLoginAllowed Then
                     If MasterPage.UserAuth.IsPasswordChangeAllowed Then
-                        Response.Redirect("./PasswordChange.aspx")
+                        Response.Redirect("./page_account.aspx")
                     Else
-                        Response.Redirect("./NotAllowed.aspx")
+                        Response.Redirect("./logout.aspx")
                     End If
                 Else
-                    Response.Redirect("./SessionDetail.aspx")
+                    Response.Redirect("./default.aspx")
                     Return True
                 End If
             End If

@@ -244,7 +244,7 @@ Public Class Page_Remote
                 End If
             End If
         End If
-        Me.Response.Redirect("~/forms/ServiceSelect.aspx", True)
+        Me.Response.Redirect("~/default.aspx", True)
     End Sub
 
     ''' <summary>
