@@ -201,7 +201,7 @@ Partial Public Class Page_Default
                     ' reaches the resource list.
                     Response.Redirect("page_account.aspx", True)
                 Else
-                    Response.Redirect("logout.aspx", True)
+                    Response.Redirect("LogonError.aspx", True)
                 End If
             End If
 

@@ -279,10 +279,10 @@ Public Class Page_Login
                             If MasterPage.UserAuth.IsPasswordChangeAllowed Then
                                 Response.Redirect("./page_account.aspx")
                             Else
-                                Response.Redirect("./logout.aspx")
+                                Response.Redirect("./NotAllowed.aspx")
                             End If
                         Else
-                            Response.Redirect("./default.aspx")
+                            Response.Redirect("./SessionDetail.aspx")
                         End If
                     Else
                         TokenSwitch()
@@ -318,7 +318,7 @@ Public Class Page_Login
     End Sub
 
     Private Sub TokenCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TokenCancel.Click
-        Response.Redirect("./logout.aspx")
+        Response.Redirect("./NotAllowed.aspx")
     End Sub
 
     Friend Class TokenWeb
@@ -343,10 +343,10 @@ Public Class Page_Login
                         If MasterPage.UserAuth.IsPasswordChangeAllowed Then
                             Response.Redirect("./page_account.aspx")
                         Else
-                            Response.Redirect("./logout.aspx")
+                            Response.Redirect("./NotAllowed.aspx")
                         End If
                     Else
-                        Response.Redirect("./default.aspx")
+                        Response.Redirect("./SessionDetail.aspx")
                     End If
                 End If
             Else
@@ -365,10 +365,10 @@ Public Class Page_Login
                     If MasterPage.UserAuth.IsPasswordChangeAllowed Then
                         Response.Redirect("./page_account.aspx")
                     Else
-                        Response.Redirect("./logout.aspx")
+                        Response.Redirect("./NotAllowed.aspx")
                     End If
                 Else
-                    Response.Redirect("./default.aspx")
+                    Response.Redirect("./SessionDetail.aspx")
                     Return True
                 End If
             End If
