@@ -9,7 +9,8 @@ Imports System.Threading
 Module MainModule
     Public oLoginUser As String()
     Public TerminalLogIn As Boolean = False
-    Public Const DEFAULT_ACCESS_KEY As String = "{5F0C8E4A-26A1-4B8E-9C3D-0A6E2B7F1D26}"
+    ''' <summary>Key that TermSqlService (025) takes from its callers when ConnectStringIsWebService is set.</summary>
+    Public Const DEFAULT_ACCESS_KEY As String = "{D5DC9FC6-402F-47D6-ABFE-665332680A3C}"
     Public MDI_SERVER_CONNECTIONSTRING As String = ""
     Public MDI_SERVER_CONNECTIONSTRING_ALT As String = ""
     Public MDI_SERVER_CONNECTTIMEOUT As Integer = 5
