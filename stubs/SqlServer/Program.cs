@@ -227,14 +227,23 @@ namespace SqlServer
             pos += 2; // option flags
             var names = new List<string>();
             var values = new List<object>();
+            string missing = null;
             while (pos < m.Length && m[pos] != 0xFF && m[pos] != 0x80)
             {
                 int l = m[pos++];
                 names.Add(Encoding.Unicode.GetString(m, pos, l * 2)); pos += l * 2;
-                pos++; // status flags
+                if ((m[pos++] & 2) != 0 && missing == null) missing = names[names.Count - 1]; // status flags: 2 = default (SqlClient's null value)
                 values.Add(ReadValue(m, ref pos));
             }
             bool ok;
+            if (missing != null)
+            {
+                bool text = name == "sp_executesql";
+                Error((text ? "The parameterized query" : "Procedure or function '" + name + "'") + " expects the parameter '" + missing + "', which was not supplied.", text ? 8178 : 201);
+                w.Write((byte)0x79); w.Write(1);
+                Done(0xFE, 2, 0);
+                return;
+            }
             if (name == "sp_executesql")
             {
                 var prms = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase);

@@ -73,6 +73,11 @@ Public Class DataServerTests
         Assert.True(server.ID > 0)
         Assert.Equal("ts1", TerminalServer.GetByIPAddress("10.1.2.3").DescriptionShort)
         Assert.Equal(server.ID, TerminalServer.GetByName("TS1").ID)
+        ' Descriptions left Nothing are refused, as SqlClient sends no value for them.
+        Dim unnamed As New TerminalServer()
+        unnamed.IPAddress = "10.1.2.4"
+        Assert.ThrowsAny(Of Exception)(Sub() unnamed.Save())
+        Assert.Null(TerminalServer.GetByIPAddress("10.1.2.4"))
     End Sub
 
     <Fact>

@@ -99,7 +99,7 @@ Namespace TORBELIO.Terminal.TerminalData
             Dim names() As String = ParameterNames()
             Dim i As Integer = 0
             For Each value As Object In _Prarameter.Values
-                pCMD.Parameters.AddWithValue(names(i), If(value Is Nothing, DBNull.Value, value))
+                pCMD.Parameters.AddWithValue(names(i), value)
                 i += 1
             Next
             Return pCMD
