@@ -108,7 +108,8 @@ INSERT INTO StoredProcedures VALUES ('spGetUserServerLogon2', '@userID, @WTS_ID_
      a.TSGServer, a.TSGServerUser, a.TSGActiveProfile, a.NoOptions, a.AllowDriveMap, a.AllowDevicesMap, a.AllowPrinterMap, a.AllowSmartCardsMap,
      a.AllowPortsMap, a.AllowPOSDevicesMap, a.AllowClipBoardMap, a.CollorDepth, a.PerformanceFlags, a.AudioMap, a.DesktopSizeMode, a.ScreenMode,
      a.ToConsole, a.TransParentMode, a.TransParentModeColor, a.UseAppMode, a.AppPrefix, a.AppProgGroup, a.AppAddProgGroup, a.AppAddDesktop,
-     a.AppDoNotRemoveLinks, a.AllowMultiScreen, a.RemoteAppHostAppDir, a.TermFlags, a.AppFlags, a.OrderNr, a.AllowedDrives, a.AllowedPrinters
+     a.AppDoNotRemoveLinks, a.AllowMultiScreen, a.RemoteAppHostAppDir, a.TermFlags, a.AppFlags, a.OrderNr, a.AllowedDrives, a.AllowedPrinters,
+     a.ID AS resID, 0 AS resType, s.DescriptionShort AS resName, s.Description AS resDescription, s.IconImage AS resIcon, a.PlugInClass
    FROM TerminalAllowServerUser a JOIN TerminalServer s ON s.ID = a.ServerID
    WHERE a.UserID = @userID AND a.Enabled = 1 AND s.Enabled = 1 AND (IFNULL(@WTS_ID_String, '''') = '''' OR a.DataStr = @WTS_ID_String)
    ORDER BY a.OrderNr');
@@ -132,7 +133,8 @@ INSERT INTO StoredProcedures VALUES ('torbelio_DeleteTerminalUserApps', '@iD', '
 INSERT INTO StoredProcedures VALUES ('torbelio_SelectTerminalUserAppsByUserAndAccessListID', '@UserID, @AccessListID',
   'SELECT * FROM TerminalserverUserApps WHERE UserID = @UserID AND AccessListID = @AccessListID ORDER BY OrderNr');
 INSERT INTO StoredProcedures VALUES ('torbelio_SelectTerminalUserAppsByUserAndAccessListIDWithAppData', '@UserID, @AccessListID',
-  'SELECT ua.*, p.AppName, p.AppNameDescription, p.AppIconName, p.AppIconFile, p.AppExecutePath, p.AppWorkingDir, p.AppFlags, p.ServerID
+  'SELECT ua.iD AS UserAppsID, ua.UserID, ua.AppID, ua.AccessListID, ua.AccessAppFlags, ua.AppCmdArgs, ua.OrderNr, p.ID, p.ServerID, p.AppName, p.AppNameDescription,
+     p.AppIconName, p.AppIconFile, p.AppHelpFile, p.ShowHelpOnStart, p.AppExecutePath, p.AppWorkingDir, p.AppFlags
    FROM TerminalserverUserApps ua JOIN d_AppsTerminalServer p ON p.ID = ua.AppID WHERE ua.UserID = @UserID AND ua.AccessListID = @AccessListID ORDER BY ua.OrderNr');
 INSERT INTO StoredProcedures VALUES ('torbelio_InsertTerminalUserApps', '@UserID, @AppID, @AccessListID, @AccessAppFlags, @AppCmdArgs, @OrderNr',
   'INSERT INTO TerminalserverUserApps (UserID, AppID, AccessListID, AllowServerUser, AccessList, AccessAppFlags, AppCmdArgs, OrderNr)

@@ -140,6 +140,7 @@ Public Class DataServerTests
         Assert.Equal(1, data.Rows.Count)
         Assert.Equal("ntcarol", data.Rows(0)("NTUser"))
         Assert.Equal(TerminalServer.GetByIPAddress("10.9.9.9").ID, data.Rows(0)("ServerID"))
+        Assert.Equal("10.9.9.9", data.Rows(0)("resName"))
     End Sub
 
     <Fact>
@@ -152,6 +153,23 @@ Public Class DataServerTests
         Dim data As DataTable = user.GetServerLogonData(Guid.NewGuid(), TerminalUser.LogonDataModes.ClientLogon)
         Assert.Equal(pool.User, data.Rows(0)("NTUser"))
         Assert.Equal(1, TerminalUserPool.Create(pool.ID).Counter)
+    End Sub
+
+    <Fact>
+    Public Sub OwnPoolUserInUseIsKeptUntilTheServerTimeout()
+        Dim user As TerminalUser = NewAccess("erin", "10.7.7.7", True)
+        Dim db As New DataHandler()
+        db.CommandText = "UPDATE TerminalAllowServerUser SET LoginParameter = 1 WHERE UserID = @UserID"
+        db.Prarameter.Add("@UserID", user.ID)
+        db.ExecuteNonQuery()
+        Dim pool As New TerminalUserPool()
+        pool.ServerID = TerminalServer.GetByIPAddress("10.7.7.7").ID
+        pool.LogonUser = "pooluser"
+        pool.UsedByUser = 99
+        pool.LastUse = DateTime.Now.AddMinutes(-30)
+        pool.Save()
+        Dim data As DataTable = user.GetServerLogonData(Guid.NewGuid(), TerminalUser.LogonDataModes.ClientLogon)
+        Assert.Equal("", data.Rows(0)("NTUser"))
     End Sub
 
     <Fact>

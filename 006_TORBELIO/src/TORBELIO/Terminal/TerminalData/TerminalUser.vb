@@ -928,7 +928,7 @@ Public Class TerminalUser
                             If retVal.Columns.Contains("TerminalUserID") Then
 
                                 If (CInt(newRow("LoginParameter")) And LoginParameters.OwnUser) = LoginParameters.OwnUser Then
-                                    AvalUsers = TerminalUserPool.GetUnUsedListByServerLocked(CType(newRow("ServerID"), Integer), CType(newRow("TerminalUserID"), Integer))
+                                    AvalUsers = TerminalUserPool.GetUnUsedListByServerLocked(CType(newRow("ServerID"), Integer), TerminalServer.GetByID(CType(newRow("ServerID"), Integer)).PoolLogOffTimeOutMin)
                                     IsOwnPool = True
                                 Else
                                     AvalUsers = TerminalUserPool.GetUnUsedListByServer(CType(newRow("ServerID"), Integer))
