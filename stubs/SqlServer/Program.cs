@@ -280,7 +280,7 @@ namespace SqlServer
                 var prms = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase);
                 for (int i = 0; i < names.Count; i++)
                     prms[names[i] == "" && i < order.Length ? Key(order[i]) : Key(names[i])] = values[i];
-                ok = Execute(body, prms, true);
+                ok = Execute(body, prms, true, true);
             }
             w.Write((byte)0x79); w.Write(ok ? 0 : 1);
             Done(0xFE, (ok ? 0 : 2) | (more ? 1 : 0), 0);
@@ -292,11 +292,18 @@ namespace SqlServer
         static readonly Regex CreateProc = new Regex(@"^\s*CREATE\s+PROC(?:EDURE)?\s+([\w\[\]\.]+)(.*?)\bAS\b(.*)$", RegexOptions.IgnoreCase | RegexOptions.Singleline);
         static readonly Regex ParamRef = new Regex(@"(?<![\w@])[@:$][A-Za-z_]\w*");
 
-        bool Execute(string sql, Dictionary<string, object> prms, bool inProc)
+        bool Execute(string sql, Dictionary<string, object> prms, bool inProc, bool body = false)
         {
             byte done = (byte)(inProc ? 0xFF : 0xFD);
             foreach (string stmt in Split(sql))
             {
+                // a batch or sp_executesql text may only use the parameters it was sent
+                foreach (Match p in ParamRef.Matches(Regex.Replace(stmt, "'[^']*'", "''")))
+                    if (!body && p.Value[0] == '@' && !prms.ContainsKey(Key(p.Value)) && !CreateProc.IsMatch(stmt))
+                    {
+                        Error("Must declare the scalar variable \"" + p.Value + "\".", 137);
+                        return false;
+                    }
                 var exec = Exec.Match(stmt);
                 if (exec.Success)
                 {
