@@ -66,6 +66,32 @@ Public Class SageTerminalTests
     End Sub
 
     <Fact>
+    Public Sub TimeModeMapsTheInitialsTypedIntoTheWindow()
+        Dim Started As Boolean = False
+        Using Driver As New Timer With {.Interval = 50, .Enabled = True}
+            AddHandler Driver.Tick, Sub()
+                                        ' The window is started (then closed) outside the tick, as Mono's timer doesn't tick
+                                        ' again while a tick runs, and the licence dialog comes up on the click.
+                                        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                            Dim Window As FormMain = TryCast(f, FormMain)
+                                            If Window Is Nothing Then
+                                                f.Close()
+                                            ElseIf Not Started Then
+                                                Started = True
+                                                Window.Controls.OfType(Of TextBox).First(Function(t) Not t.Multiline).Text = "j.doe"
+                                                Window.BeginInvoke(New MethodInvoker(Sub()
+                                                                                         Window.ButtonStart.PerformClick()
+                                                                                         Window.Close()
+                                                                                     End Sub))
+                                            End If
+                                        Next
+                                    End Sub
+            AppRun.Main(New String() {"/thetime"})
+        End Using
+        Assert.Equal(Queue, AppSection()("PrinterServerName", ""))
+    End Sub
+
+    <Fact>
     Public Sub AfterTheTrialNothingIsMapped()
         Directory.CreateDirectory(Path.GetDirectoryName(Store))
         File.WriteAllText(Store, "FirstStart=" & Date.Today.AddDays(-15).ToString("yyyy-MM-dd"))
