@@ -23,19 +23,19 @@ Public Class ImportToolTests
         Template.Save()
         Dim Csv As String = Path.GetTempFileName()
         File.WriteAllText(Csv, "username;title;firstname;lastname;phone;email;startdate;copyfromuser" & vbLf &
-            "aberg;Frau;Anna;Berg;0301234;anna@example.org;2026-01-01;template" & vbLf &
+            "a.berg;Frau;Anna;Berg;0301234;anna@example.org;2026-01-01;template" & vbLf &
             "bkurz;Herr;Ben;Kurz;;ben@example.org;not a date;" & vbLf &
             "clang;Herr;Carl;Lang;;carl@example.org;;nobody" & vbLf)
 
         Assert.True(Form1.ImportData(Csv))
 
-        Dim Anna As TerminalUser = TerminalUser.GetByName("aberg")
+        Dim Anna As TerminalUser = TerminalUser.GetByName("a.berg")
         Assert.Equal("0301234", Anna.Phone)
         Assert.Equal(New Date(2026, 1, 1), Anna.StartAtDate)
         Assert.Null(TerminalUser.GetByName("bkurz"))
         Assert.Null(TerminalUser.GetByName("clang"))
         Dim Log As String = File.ReadAllText(Csv & ".log")
-        Assert.Contains("User:aberg was saved.", Log)
+        Assert.Contains("User:a.berg was saved.", Log)
         Assert.Contains("Line: 2 Field: StartDate", Log)
         Assert.Contains("COPY USER NOT EXISTS user: nobody", Log)
         Assert.Contains("Import Ends 1 User was created", Log)
