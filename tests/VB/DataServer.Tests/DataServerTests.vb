@@ -3,38 +3,6 @@ Imports System.IO
 Imports TORBELIO.Terminal.TerminalData
 Imports Xunit
 
-''' <summary>
-''' Starts the SQL Server stand-in on a free loopback port with a new database file from 006's
-''' schema and points 006's Connection at it, as the programs do from their settings.
-''' </summary>
-Public NotInheritable Class StandIn
-    Implements IDisposable
-
-    Private ReadOnly _process As Process
-    Private ReadOnly _db As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".db")
-
-    Public Sub New()
-        Dim dir As String = AppDomain.CurrentDomain.BaseDirectory
-        Dim root As String = dir
-        While Not Directory.Exists(Path.Combine(root, "006_TORBELIO"))
-            root = Path.GetDirectoryName(root)
-        End While
-        Dim args As String = String.Format("""{0}"" --db ""{1}"" --schema ""{2}"" --listen 127.0.0.1:0",
-            Path.Combine(dir, "SqlServer.exe"), _db, Path.Combine(root, "006_TORBELIO", "data", "terminal.sql"))
-        _process = Process.Start(New ProcessStartInfo("mono", args) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        Dim line As String = _process.StandardOutput.ReadLine()
-        Connection.DefaultConnectionString = "Data Source=127.0.0.1," & line.Substring(line.LastIndexOf(":"c) + 1) & ";User ID=sa;Password=x;Initial Catalog=terminal"
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        _process.Kill()
-        _process.WaitForExit()
-        For Each f As String In {_db, _db & "-wal", _db & "-shm"}
-            File.Delete(f)
-        Next
-    End Sub
-End Class
-
 Public Class DataServerTests
     Implements IClassFixture(Of StandIn)
 

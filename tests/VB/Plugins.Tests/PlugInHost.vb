@@ -15,20 +15,12 @@ Public NotInheritable Class PlugInHost
     Public ReadOnly Folder As String
     Public ReadOnly Handler As IDataBaseAccess
     Public ReadOnly Versions As Integer()
-    Private ReadOnly _Sql As Process
+    Private ReadOnly _Sql As New StandIn()
     Private ReadOnly _Dir As String = Path.Combine(Path.GetTempPath(), "plugins-" & Guid.NewGuid().ToString("N"))
 
     Public Sub New()
-        Dim bin As String = AppDomain.CurrentDomain.BaseDirectory
-        Dim root As String = bin
-        While Not Directory.Exists(Path.Combine(root, "006_TORBELIO"))
-            root = Path.GetDirectoryName(root)
-        End While
+        Dim root As String = _Sql.Root
         Directory.CreateDirectory(_Dir)
-        _Sql = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" --db ""{1}"" --schema ""{2}"" --listen 127.0.0.1:0",
-            Path.Combine(bin, "SqlServer.exe"), Path.Combine(_Dir, "terminal.db"), Path.Combine(root, "006_TORBELIO", "data", "terminal.sql"))) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        Dim line As String = _Sql.StandardOutput.ReadLine()
-        Connection.DefaultConnectionString = "Data Source=127.0.0.1," & line.Substring(line.LastIndexOf(":"c) + 1) & ";User ID=sa;Password=x;Initial Catalog=terminal"
         Dim site As String = Path.Combine(root, "002_TORBELIORDPWebRDPInterface", "site")
         Dim settings As String = Path.Combine(_Dir, "terminal.config")
         File.WriteAllText(settings, File.ReadAllText(Path.Combine(site, "terminal.config")).Replace("@SITE@", site))
@@ -38,8 +30,7 @@ Public NotInheritable Class PlugInHost
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        _Sql.Kill()
-        _Sql.WaitForExit()
+        _Sql.Dispose()
         Directory.Delete(_Dir, True)
     End Sub
 End Class

@@ -20,24 +20,17 @@ Public NotInheritable Class PortalHost
 
     Public ReadOnly Root As String
     Public ReadOnly Sink As New SmtpSink()
-    Private ReadOnly _Sql As Process
+    Private ReadOnly _Sql As New StandIn()
     Private ReadOnly _Dir As String = Path.Combine(Path.GetTempPath(), "portal-" & Guid.NewGuid().ToString("N"))
 
     Public Sub New()
         Dim bin As String = AppDomain.CurrentDomain.BaseDirectory
-        Root = bin
-        While Not Directory.Exists(Path.Combine(Root, "006_TORBELIO"))
-            Root = Path.GetDirectoryName(Root)
-        End While
-        _Sql = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" --db ""{1}"" --schema ""{2}"" --listen 127.0.0.1:0",
-            Path.Combine(bin, "SqlServer.exe"), Path.Combine(_Dir, "terminal.db"), Path.Combine(Root, "006_TORBELIO", "data", "terminal.sql"))) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Root = _Sql.Root
         Directory.CreateDirectory(Path.Combine(_Dir, "bin"))
         File.WriteAllText(Path.Combine(_Dir, "bin", "UBsaasShared.dll"), "")
         File.Copy(Path.Combine(Root, "002_TORBELIORDPWebRDPInterface", "src", "BrowserDefinition.bmx"), Path.Combine(_Dir, "bin", "BrowserDefinition.bmx"))
-        Dim line As String = _Sql.StandardOutput.ReadLine()
         Connection.AccessKey = New Guid("{9D641680-E90A-4899-BCAD-637919479C5A}")
-        Dim connect As String = "Data Source=127.0.0.1," & line.Substring(line.LastIndexOf(":"c) + 1) & ";User ID=sa;Password=x;Initial Catalog=terminal"
-        Connection.DefaultConnectionString = connect
+        Dim connect As String = Connection.DefaultConnectionString
         Dim settings As String = Path.Combine(_Dir, "terminal.config")
         File.WriteAllText(settings, String.Join(vbLf, "BinPath=" & Path.Combine(_Dir, "bin"),
             "TemplatePath=" & Path.Combine(Root, "002_TORBELIORDPWebRDPInterface", "site", "App_Data", "Templates"),
@@ -83,8 +76,7 @@ Public NotInheritable Class PortalHost
 
     Public Overrides Sub Dispose() Implements IDisposable.Dispose
         Sink.Dispose()
-        _Sql.Kill()
-        _Sql.WaitForExit()
+        _Sql.Dispose()
         Directory.Delete(_Dir, True)
     End Sub
 End Class

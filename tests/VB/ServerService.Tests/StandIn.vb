@@ -9,16 +9,19 @@ Imports TORBELIO.Terminal.TerminalData
 Public NotInheritable Class StandIn
     Implements IDisposable
 
+    ''' <summary>The repository's root folder.</summary>
+    Public ReadOnly Root As String
     Private ReadOnly process As Process
     Private ReadOnly db As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString & ".db")
 
     Public Sub New()
-        Dim dir As String = AppDomain.CurrentDomain.BaseDirectory, root As String = dir
-        Do Until Directory.Exists(Path.Combine(root, "006_TORBELIO"))
-            root = Path.GetDirectoryName(root)
+        Dim dir As String = AppDomain.CurrentDomain.BaseDirectory
+        Root = dir
+        Do Until Directory.Exists(Path.Combine(Root, "006_TORBELIO"))
+            Root = Path.GetDirectoryName(Root)
         Loop
         process = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" --db ""{1}"" --schema ""{2}"" --listen 127.0.0.1:0",
-            Path.Combine(dir, "SqlServer.exe"), db, Path.Combine(root, "006_TORBELIO", "data", "terminal.sql"))) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Path.Combine(dir, "SqlServer.exe"), db, Path.Combine(Root, "006_TORBELIO", "data", "terminal.sql"))) With {.UseShellExecute = False, .RedirectStandardOutput = True})
         Dim line As String = process.StandardOutput.ReadLine()
         Connection.DefaultConnectionString = "Data Source=127.0.0.1," & line.Substring(line.LastIndexOf(":"c) + 1) & ";User ID=sa;Password=x;Initial Catalog=terminal"
     End Sub
@@ -38,6 +41,8 @@ Public NotInheritable Class StandIn
     Public Sub Dispose() Implements IDisposable.Dispose
         process.Kill()
         process.WaitForExit()
-        File.Delete(db)
+        For Each f As String In {db, db & "-wal", db & "-shm"}
+            File.Delete(f)
+        Next
     End Sub
 End Class

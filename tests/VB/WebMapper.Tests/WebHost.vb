@@ -13,25 +13,18 @@ Public NotInheritable Class WebHost
     Public Const ApiKey As String = "test-api-key"
     Public Shared ReadOnly ServiceKey As New Guid("D5DC9FC6-402F-47D6-ABFE-665332680A3C")
     Public ReadOnly Url As String
-    Private ReadOnly _sql As Process
+    Private ReadOnly _sql As New StandIn()
     Private ReadOnly _web As Process
-    Private ReadOnly _db As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".db")
     Private ReadOnly _config As String
     Private ReadOnly _shipped As String
     Private ReadOnly _run As String
 
     Public Sub New()
-        Dim root As String = AppDomain.CurrentDomain.BaseDirectory
-        While Not Directory.Exists(Path.Combine(root, "006_TORBELIO"))
-            root = Path.GetDirectoryName(root)
-        End While
-        _sql = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" --db ""{1}"" --schema ""{2}"" --listen 127.0.0.1:0",
-            Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SqlServer.exe"), _db, Path.Combine(root, "006_TORBELIO", "data", "terminal.sql"))) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        Dim line As String = _sql.StandardOutput.ReadLine()
+        Dim root As String = _sql.Root
         _config = Path.Combine(root, "025_TORBELIOTerminalWebMapper", "site", "bin", "terminal.config")
         _shipped = File.ReadAllText(_config)
         File.WriteAllText(_config,
-            "APIKey=" & ApiKey & vbLf & "[Database]" & vbLf & "ConnectString=Data Source=127.0.0.1," & line.Substring(line.LastIndexOf(":"c) + 1) & ";User ID=sa;Password=x;Initial Catalog=terminal" & vbLf)
+            "APIKey=" & ApiKey & vbLf & "[Database]" & vbLf & "ConnectString=" & Connection.DefaultConnectionString & vbLf)
         Dim port As Integer = FreePort()
         Dim psi As New ProcessStartInfo("bash", String.Format("""{0}"" {1}", Path.Combine(root, "stubs", "web", "serve"), port)) With {.UseShellExecute = False}
         _run = Path.Combine(Path.GetTempPath(), "webmapper-tests-" & port)
@@ -84,9 +77,7 @@ Public NotInheritable Class WebHost
     Public Sub Dispose() Implements IDisposable.Dispose
         Process.Start("kill", "-TERM " & _web.Id).WaitForExit()
         _web.WaitForExit(10000)
-        _sql.Kill()
-        _sql.WaitForExit()
-        File.Delete(_db)
+        _sql.Dispose()
         File.WriteAllText(_config, _shipped)
         Directory.Delete(_run, True)
     End Sub
