@@ -115,42 +115,58 @@ End Class
 ''' </summary>
 ''' <remarks></remarks>
 Friend Class TermSQLConnection
+    ''' <summary>
+    ''' holds the Default ConnectionString
+    ''' </summary>
+    ''' <remarks></remarks>
+    Private Shared _DefaultConnectionString As String = String.Empty
+    ''' <summary>
+    ''' holds the Alt Connectionstr
+    ''' </summary>
+    ''' <remarks></remarks>
+    Private Shared _AlternateConnectionString As String = String.Empty
+    ''' <summary>
+    '''     The default Connecttimeout for SQlConnection
+    ''' </summary>
+    ''' <remarks></remarks>
+    Private Shared _DBDefaultTimeout As Integer = 5000
+
     '''  <summary>
     '''     Clears Data
     '''  </summary>
     '''  <remarks></remarks>
     Friend Shared Sub Clear()
-        Connection.DefaultConnectTimeOut = 5
-        Connection.AlternateConnectionString = String.Empty
-        Connection.DefaultConnectionString = String.Empty
+        _DBDefaultTimeout = 5
+        _AlternateConnectionString = String.Empty
+        _DefaultConnectionString = String.Empty
     End Sub
     '''  <summary>
     '''     Read from Settings
     '''  </summary>
     '''  <remarks></remarks>
     Friend Shared Sub Read()
-        Connection.DefaultConnectionString = WebMapper.SettingsTerm.DBConnectstring
-        Connection.AlternateConnectionString = WebMapper.SettingsTerm.DBConnectstringAlternate
-        Connection.DefaultConnectTimeOut = WebMapper.SettingsTerm.DBConnectTimeOut
+        _DefaultConnectionString = WebMapper.SettingsTerm.DBConnectstring
+        _AlternateConnectionString = WebMapper.SettingsTerm.DBConnectstring
+        _DBDefaultTimeout = WebMapper.SettingsTerm.DBConnectTimeOut
     End Sub
     Public Shared ReadOnly Property DefaultConnectionString() As String
         Get
-            If String.IsNullOrEmpty(Connection.DefaultConnectionString) Then
+            If String.IsNullOrEmpty(_DefaultConnectionString) Then
                 Read()
             End If
-            Return Connection.DefaultConnectionString
+            Return _DefaultConnectionString
         End Get
     End Property
     Public Shared ReadOnly Property AlternateConnectionString() As String
         Get
-            Return Connection.AlternateConnectionString
+            Return _AlternateConnectionString
 
         End Get
     End Property
 
     Public Shared ReadOnly Property DefaultConnectTimeOut As Integer
         Get
-            Return Connection.DefaultConnectTimeOut
+            Return _DBDefaultTimeout
         End Get
     End Property
 End Class

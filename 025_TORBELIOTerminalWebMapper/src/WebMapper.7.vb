@@ -359,7 +359,9 @@ Namespace A
     ''' <summary>Hands a changed settings file on to the database connection.</summary>
     Friend NotInheritable Class SettingsNotifier
         Friend Shared Sub Notify()
-            TermSQLConnection.Read()
+            Connection.DefaultConnectionString = WebMapper.SettingsTerm.DBConnectstring
+            Connection.AlternateConnectionString = WebMapper.SettingsTerm.DBConnectstringAlternate
+            Connection.DefaultConnectTimeOut = WebMapper.SettingsTerm.DBConnectTimeOut
         End Sub
     End Class
 End Namespace
