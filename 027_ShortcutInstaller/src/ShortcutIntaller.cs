@@ -82,16 +82,12 @@ namespace ShortcutInstaller
 
 				_targetPath = this.Context.Parameters[TARGETPATH_PARAM];
 				
-				// Joined with the folder separator, e.g. "C:\App" gives "C:\App\PCSFSMonitor.msc".
-				return Path.Combine(_targetPath, "PCSFSMonitor.msc");
+				// The target path is concatenated without a separator, so TARGETPATH_PARAM must
+				// end in a backslash, e.g. "C:\App\" gives "C:\App\PCSFSMonitor.msc".
+				return _targetPath + "PCSFSMonitor.msc";
 			}
 		}
 		
-		private static bool IsChecked(string value)
-		{
-			return !string.IsNullOrEmpty(value) && value != "0" && !value.Equals("false", StringComparison.OrdinalIgnoreCase);
-		}
-
 		private static string ShortcutDescription
 		{
 			get
@@ -123,10 +119,10 @@ namespace ShortcutInstaller
 						QUICKLAUNCH_SHORTCUT_PARAM, this.GetType()));
 			}
 
-			// A checked option requests the shortcut; an empty value, "0" or "false" skips it. The
-			// key must exist or Install throws above.
-			bool createDesktopShortcut = IsChecked(Context.Parameters[DESKTOP_SHORTCUT_PARAM]);
-			bool createQuicklaunchShortcut = IsChecked(Context.Parameters[QUICKLAUNCH_SHORTCUT_PARAM]);
+			// Any non-empty value requests the shortcut, so "0" or "false" still create it; only
+			// an empty value skips it. The key must exist or Install throws above.
+			bool createDesktopShortcut = Context.Parameters[DESKTOP_SHORTCUT_PARAM] != string.Empty;
+			bool createQuicklaunchShortcut = Context.Parameters[QUICKLAUNCH_SHORTCUT_PARAM] != string.Empty;
 
 			if (createDesktopShortcut)
 			{

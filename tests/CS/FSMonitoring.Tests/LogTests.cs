@@ -77,7 +77,7 @@ namespace FSMonitoring.Tests
             string link = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), "IXRORIO FSMonitoring Einstellungen.lnk");
             var installer = new ShortcutIntaller();
             var state = new Hashtable();
-            installer.Context = new InstallContext(null, new[] { "DESKTOP_SHORTCUT=1", "QUICKLAUNCH_SHORTCUT=", "TARGETPATH_PARAM=/opt/fsmon" });
+            installer.Context = new InstallContext(null, new[] { "DESKTOP_SHORTCUT=1", "QUICKLAUNCH_SHORTCUT=", "TARGETPATH_PARAM=/opt/fsmon/" });
             installer.Install(state);
             Assert.Contains("URL=/opt/fsmon/PCSFSMonitor.msc", File.ReadAllText(link));
             installer.Uninstall(state);
@@ -85,7 +85,7 @@ namespace FSMonitoring.Tests
 
             installer.Install(state);
             installer.Rollback(state);
-            installer.Context = new InstallContext(null, new[] { "DESKTOP_SHORTCUT=0", "QUICKLAUNCH_SHORTCUT=", "TARGETPATH_PARAM=/opt/fsmon" });
+            installer.Context = new InstallContext(null, new[] { "DESKTOP_SHORTCUT=", "QUICKLAUNCH_SHORTCUT=", "TARGETPATH_PARAM=/opt/fsmon/" });
             installer.Install(state);
             Assert.False(File.Exists(link));
         }
