@@ -83,7 +83,7 @@ void Control_Command(object sender, CommandEventArgs e) { Result.Text = "Command
 
 <x:IXRORIOCheckBox ID="Flag" runat="server" Text="Flag" AutoPostBack="true" CommandName="Toggle" CommandArgument="1" OnCommand="Control_Command" />
 <x:IXRORIOImageDropDownList ID="Images" runat="server" AutoPostBack="true" CommandName="Pick" CommandArgTemplate="{0}:{1}" OnCommand="Control_Command" />
-<x:IXRORIOPicturePanel ID="Pictures" runat="server" DataIdField="Id" DataNameField="Name" OnRequestDataSource="Pictures_Request" />
+<x:IXRORIOPicturePanel ID="Pictures" runat="server" DataIdField="Id" DataNameField="Name" CssClassSelecterImageSelect="selected" OnRequestDataSource="Pictures_Request" />
 </form>
 </body>
 </html>

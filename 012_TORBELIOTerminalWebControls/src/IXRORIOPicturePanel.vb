@@ -140,6 +140,15 @@ Public Class IXRORIOPicturePanel
     End Property
 
 
+    Public Property CssClassSelecterImageSelect() As String
+        Get
+            Return _CssClassSelecterImageSelect
+        End Get
+        Set(ByVal Value As String)
+            _CssClassSelecterImageSelect = Value
+        End Set
+    End Property
+
     Public Property PanelHeight() As System.Web.UI.WebControls.Unit
         Get
             Return _PanelHeight
@@ -569,12 +578,13 @@ Public Class IXRORIOPicturePanel
                 ' in the postback argument.
                 hyp.ID = "PICItem_" & lii.ID.ToString("N")
                 hyp.CssClass = Me._CssClassSelecterImageNormal
+                If _isImageID AndAlso lii.ID.Equals(_ImageID) Then hyp.CssClass = Me._CssClassSelecterImageSelect
                 ' Clicking the link posts back to this control with the argument "SelectItem="
                 ' followed by the Guid in "N" format.
                 hyp.NavigateUrl = "Javascript:" & Page.ClientScript.GetPostBackEventReference(Me, "SelectItem=" & lii.ID.ToString("N"))
 
                 Dim [lib] As System.Web.UI.WebControls.Label = New Label
-                [lib].Text = hyp.ID
+                [lib].Text = lii.Name
 
                 hyp.Controls.Add([lib])
 
@@ -590,10 +600,11 @@ Public Class IXRORIOPicturePanel
     End Sub
 
     ''' <summary>
-    ''' The postback rebinds only when a data source is available. The event argument is not read
-    ''' here.
+    ''' A "SelectItem=" argument marks that picture as the chosen one. The postback rebinds only
+    ''' when a data source is available.
     ''' </summary>
     Public Sub RaisePostBackEvent(ByVal eventArgument As String) Implements IPostBackEventHandler.RaisePostBackEvent
+        If eventArgument.StartsWith("SelectItem=") Then _isImageID = Guid.TryParse(eventArgument.Substring(11), _ImageID)
         If DoDataSource() Then
             Me.DataBind()
         End If

@@ -209,6 +209,18 @@ Public Class ControlsTests
     End Sub
 
     <Fact>
+    Public Sub PicturePanelMarksThePostedPictureAndLabelsItByName()
+        Dim panel = Hosted(New PicturePanel() With {.ID = "Pictures", .DataIdField = "Id", .DataNameField = "Name", .CssClassSelecterImageSelect = "chosen"})
+        panel.Init()
+        Dim id = Guid.NewGuid()
+        AddHandler panel.RequestDataSource, Sub() panel.DataSource = {New Picture With {.Id = Guid.NewGuid(), .Name = "Sea"}, New Picture With {.Id = id, .Name = "Hill"}}
+        panel.RaisePostBackEvent("SelectItem=" & id.ToString("N"))
+        Dim html = Rendered(panel)
+        Assert.Matches("<a [^>]*class=""chosen""[^>]*SelectItem=" & id.ToString("N") & "[^>]*><span>Hill</span></a>", html)
+        Assert.Single(Text.RegularExpressions.Regex.Matches(html, "class=""chosen"""))
+    End Sub
+
+    <Fact>
     Public Sub RangeConvertersTurnBlankTextIntoAnEmptyRange()
         Dim fromConverter As New RangeConverters.RangeFromConverter()
         Dim toConverter As New RangeConverters.RangeToConverter()
