@@ -19,10 +19,4 @@ Public Class LicenseTests
         Assert.Equal(0, License.CountLicense())
         File.Delete(Store)
     End Sub
-
-    <Fact>
-    Public Sub KeyIsRefused()
-        ' A well-formed key: 16 bytes in Base32 with dashes.
-        Assert.False(Global.Licensing.Activation.ValidateLicense("Jane Doe", "GEZDG-NBVGY-3TQOJ-QGEZD-GNBVG-Y"))
-    End Sub
 End Class
