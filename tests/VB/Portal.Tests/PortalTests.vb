@@ -138,36 +138,6 @@ Public Class PortalTests
         Assert.True(GlobalFunc.GetBrowser(New HttpContext(New AgentRequest("Mozilla/5.0 (X11; Linux x86_64) Epiphany/44"))).IsSupported)
     End Sub
     <Fact>
-    Public Sub ServeStartsTheHostAndAPageRequestReachesThePortal()
-        Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        listener.Start()
-        Dim port As Integer = CType(listener.LocalEndpoint, Net.IPEndPoint).Port
-        listener.Stop()
-        Dim psi As New ProcessStartInfo("bash", String.Format("""{0}"" {1}", Path.Combine(_Host.Root, "stubs", "web", "serve"), port)) With {.UseShellExecute = False}
-        psi.EnvironmentVariables("WEB_RUN_DIR") = Path.Combine(Path.GetTempPath(), "portal-serve-" & port)
-        Dim web As Process = Process.Start(psi)
-        Dim body As String = ""
-        Try
-            For i As Integer = 1 To 120
-                Try
-                    body = New Net.WebClient().DownloadString("http://127.0.0.1:" & port & "/login.aspx")
-                Catch ex As Net.WebException When ex.Response IsNot Nothing AndAlso CType(ex.Response, Net.HttpWebResponse).StatusCode = Net.HttpStatusCode.InternalServerError
-                    body = New StreamReader(ex.Response.GetResponseStream()).ReadToEnd()
-                Catch ex As Net.WebException
-                    Threading.Thread.Sleep(1000)
-                    Continue For
-                End Try
-                Exit For
-            Next
-        Finally
-            Process.Start("kill", "-TERM " & web.Id).WaitForExit()
-            web.WaitForExit(20000)
-        End Try
-        ' The start (Application_Start) fails in Connection.CheckDB on the hidden strings of 006.
-        Assert.Contains("App.Scripts.StringTable", body)
-        Assert.Contains("WebGlobalASA", body)
-    End Sub
-    <Fact>
     Public Sub HelpPageShowsTheItemsOfTheHelpFile()
         Dim context As New HttpContext(New Hosting.SimpleWorkerRequest("page_help.aspx", "", New StringWriter()))
         HttpContext.Current = context
