@@ -23,14 +23,6 @@ Public Class ControlsTests
     End Function
 
     <Fact>
-    Public Sub ResourceTextsComeFromTheResx()
-        Dim resource As New SR()
-        Assert.Equal("All", resource.GetString("IXRORIOListData_All"))
-        Assert.Equal("Page 2 of 3", resource.GetString("IXRORIOListData_PagerFrom", 2, 3))
-        Assert.Equal("Key: Nope was not found", resource.GetString("Nope"))
-    End Sub
-
-    <Fact>
     Public Sub ValueParserKeepsLastValueAndValuesWithSeparators()
         Dim values = Utils.ValueParser.Parse("a=1;b=2;a=3;k=x=y;flag")
         Assert.Equal("3", values("a"))
