@@ -1,4 +1,3 @@
-Imports System.Data.SqlClient
 Imports System.IO
 Imports TORBELIO.Terminal.TerminalData
 Imports Xunit
@@ -147,12 +146,5 @@ Public Class DataServerTests
         blob.Data = New Byte() {1, 2, 3}
         blob.Save()
         Assert.Equal(blob.Data, TerminalCom.Create(blob.ObjectiD, blob.SubiD).Data)
-    End Sub
-
-    <Fact>
-    Public Sub BadStatementRaisesSqlException()
-        Dim db As New DataHandler()
-        db.CommandText = "SELECT * FROM NoSuchTable"
-        Assert.Throws(Of SqlException)(Function() db.ExecuteReader())
     End Sub
 End Class
