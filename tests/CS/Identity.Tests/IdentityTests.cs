@@ -114,7 +114,7 @@ namespace Identity.Tests
         }
 
         [Fact]
-        public void User_accepted_with_keyword_in_any_case()
+        public void UserAcceptedWithKeywordInAnyCase()
         {
             _host.Settings["RadiusServerUserField"] = "%username%";
             Assert.Equal(IdentyRetrunvals.ResultSuccessful, Validator().ValidateUser(_host, "accept", "acceptpw", ""));
@@ -122,19 +122,19 @@ namespace Identity.Tests
         }
 
         [Fact]
-        public void User_rejected()
+        public void UserRejected()
         {
             Assert.Equal(IdentyRetrunvals.ResultFail, Validator().ValidateUser(_host, "accept", "wrong", ""));
         }
 
         [Fact]
-        public void Long_non_ascii_password_hidden_right()
+        public void LongNonAsciiPasswordHiddenRight()
         {
             Assert.Equal(IdentyRetrunvals.ResultSuccessful, Validator().ValidateUser(_host, "longpw", "ein längeres Passwort über 16 Bytes", ""));
         }
 
         [Fact]
-        public void Challenge_answered_with_token()
+        public void ChallengeAnsweredWithToken()
         {
             ITerminalTokenValidation token = _host.Load<ITerminalTokenValidation>("TORBELIO.Terminal.IdentityRadius.dll", "TORBELIO.Terminal.IdentyInterface.ITerminalTokenValidation");
             Assert.Equal(TokenRetrunvals.ResultSuccessful, token.ValidateToken(Guid.NewGuid(), _host, Guid.Empty, "challenge", "challengepw", "123456", ""));
@@ -200,7 +200,7 @@ namespace Identity.Tests
         }
 
         [Fact]
-        public void Login_step_shows_QR_code_to_new_user()
+        public void LoginStepShowsQrCodeToNewUser()
         {
             string html = Render(LoginStep());
             Assert.True(_host.Properties.ContainsKey("GOOGLEAUTH_AUTHCODE"));
@@ -208,7 +208,7 @@ namespace Identity.Tests
         }
 
         [Fact]
-        public void Login_step_takes_right_code_and_refuses_wrong_one()
+        public void LoginStepTakesRightCodeAndRefusesWrongOne()
         {
             IdentyWebControl web = LoginStep();
             Assert.Contains("Sorry, the token is wrong", Check(web, Code(500000)));
@@ -217,7 +217,7 @@ namespace Identity.Tests
         }
 
         [Fact]
-        public void Admin_panel_shows_key_and_saves()
+        public void AdminPanelShowsKeyAndSaves()
         {
             IdentyAdminControl admin = _token.GetWebAdminControl();
             admin.TerminalBase = _host;
