@@ -38,7 +38,7 @@ Public Class PlugInWebClient
             Dim item As UrlItem = UrlItem.CreateByAccessID(_DB, _accessid)
             If Not item Is Nothing Then
                 writer.WriteLine("        Dim url As New urlitem")
-                writer.WriteLine("        Dim res As System.IO.Stream = Cynevex.IO.WebReader.GetStream(""" & HttpUtility.HtmlEncode(item.UrlUrl) & """)")
+                writer.WriteLine("        Dim res As System.IO.Stream = Cynevex.IO.WebReader.GetStream(""" & item.UrlUrl & """)")
                 writer.WriteLine("")
             End If
         End If

@@ -103,13 +103,13 @@ Public Class PluginsTests
 
     <Fact>
     Public Sub PluginPageRendersTheUsersUrlPlugIn()
-        Dim item As New TORBELIO.IAM.PlugInUrl.UrlItem With {.AccessID = 12, .UrlUrl = Url}
+        Dim item As New TORBELIO.IAM.PlugInUrl.UrlItem With {.AccessID = 12, .UrlUrl = "http://127.0.0.1/a?x=1&y=2"}
         item.Save(_Host.Handler)
         Dim web As PlugInWebControl = PlugInHost.UrlInfo.CreatePlugInWebControl()
         web.AccessID = 12
         web.LCID = 1033
         web.DB = _Host.Handler
-        Assert.Contains("GetStream(""" & HttpUtility.HtmlEncode(Url) & """)", Render(web))
+        Assert.Contains("GetStream(""http://127.0.0.1/a?x=1&y=2"")", Render(web))
     End Sub
 
     <Fact>
