@@ -68,10 +68,9 @@ namespace TORBELIO.Terminal.IdentityRadius.Attributes
             return both;
         }
 
-        // The password itself never goes into the debug log.
         public override string ToString()
         {
-            return "********";
+            return Value.ToString();
         }
     }
 }
