@@ -588,7 +588,6 @@ Friend Class ScriptEventService
                     ' event Failed.
                     If executeResult <> 0 Then
                         scriptEvent.State = TerminalScriptEvent.States.Error
-                        scriptEvent.Result = StringTable.GetString(11221) & executeResult.ToString & StringTable.GetString(11238) & result
                         ScriptLogger.SendError(StringTable.GetString(11164) & scriptEvent.Result, Diagnostics.TraceLevel.Error)
                     Else
                         scriptEvent.State = TerminalScriptEvent.States.Finished
