@@ -405,7 +405,7 @@ namespace TORBELIO.FSMonitoring.Service
             get { return _includeFilter; }
             set
             {
-                _includeFilter = value ?? string.Empty;
+                _includeFilter = value;
                 Settings.Instance.IncludeFilter = _includeFilter;
                 // Entries are separated by ';'. Empty entries are dropped, so "a;;b" gives two
                 // filters.
@@ -421,7 +421,7 @@ namespace TORBELIO.FSMonitoring.Service
             get { return _excludeFilter; }
             set
             {
-                _excludeFilter = value ?? string.Empty;
+                _excludeFilter = value;
                 Settings.Instance.ExcludeFilter = _excludeFilter;
                 _exclFilters = _excludeFilter.Split(new[] { ';' }, StringSplitOptions.RemoveEmptyEntries);
             }

@@ -24,7 +24,6 @@ namespace FSMonitoring.Tests
             var seen = new List<string>();
             Log handler = (s, e) => { lock (seen) seen.Add(e.Record.RequestID + " " + Path.GetFileName(e.Record.Path)); };
             LogReader reader = LogReader.GetInstance();
-            reader.ExcludeFilter = null;
             reader.IncludeFilter = dir + "/*.txt";
             reader.ExcludeFilter = dir + "/b";
             reader.LogType = LogType.Write;
