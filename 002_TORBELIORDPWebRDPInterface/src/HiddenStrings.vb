@@ -1,6 +1,6 @@
 ''' <summary>
-''' 002's accessors of its hidden strings, pointed at the one App.Scripts.StringTable of 006
-''' (DESIGN.md, Hidden strings).
+''' 002's accessors of its hidden strings, which no part holds, pointed at the one
+''' App.Scripts.StringTable of 006; its resource is absent, so a call fails here.
 ''' </summary>
 Friend NotInheritable Class StringTable
     Friend Shared Function GetText(ByVal index As Integer) As String
