@@ -10,7 +10,6 @@ Public Class IXRORIOCaptchaControl
     Inherits WebControl
 
     Public Property ErrorMessage() As String = "The code does not match the picture."
-    Public Property HandlerUrl() As String = "IXRORIOCaptchaImageHandler.ashx"
 
     Public ReadOnly Property IsValid() As Boolean
         Get
@@ -32,7 +31,7 @@ Public Class IXRORIOCaptchaControl
     End Sub
 
     Protected Overrides Sub Render(ByVal writer As HtmlTextWriter)
-        writer.Write("<img src=""" & HandlerUrl & "?CaptchaId=" & CStr(ViewState("CaptchaId")) & """ alt="""" /><br />")
+        writer.Write("<img src=""IXRORIOCaptchaImageHandler.ashx?CaptchaId=" & CStr(ViewState("CaptchaId")) & """ alt="""" /><br />")
         writer.Write("<input type=""text"" autocomplete=""off"" id=""" & ClientID & """ name=""" & UniqueID & """ />")
     End Sub
 End Class
