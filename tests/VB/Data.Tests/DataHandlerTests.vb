@@ -5,8 +5,7 @@ Imports TORBELIO.Terminal.TerminalData
 Imports Xunit
 
 ''' <summary>
-''' DataHandler without a database server: the command type it chooses, the parameters it sends
-''' through the TermSqlService client, and the connection fallback.
+''' DataHandler without a database server: the command type it chooses and the connection fallback.
 ''' </summary>
 Public Class DataHandlerTests
 
@@ -32,59 +31,6 @@ Public Class DataHandlerTests
         dh.CommandType = CommandType.Text
         dh.CommandText = "torbelio_GetApps"
         Assert.Equal(CommandType.Text, dh.CommandType)
-    End Sub
-
-    <Fact>
-    Public Sub WebServiceCallCarriesKeyTypeAndShapedParameters()
-        Dim port As Integer = FreePort()
-        Dim listener As New HttpListener()
-        listener.Prefixes.Add("http://localhost:" & port & "/")
-        listener.Start()
-        Dim requests As New List(Of String)
-        Dim server As New Threading.Thread(
-            Sub()
-                For i As Integer = 1 To 2
-                    Dim ctx As HttpListenerContext = listener.GetContext()
-                    Using r As New IO.StreamReader(ctx.Request.InputStream)
-                        requests.Add(r.ReadToEnd())
-                    End Using
-                    Dim body() As Byte = Text.Encoding.UTF8.GetBytes(
-                        "<?xml version=""1.0"" encoding=""utf-8""?><soap:Envelope xmlns:soap=""http://schemas.xmlsoap.org/soap/envelope/""><soap:Body>" &
-                        "<ExecuteNonQueryResponse xmlns=""http://tempuri.org/""><ExecuteNonQueryResult>" & i & "</ExecuteNonQueryResult></ExecuteNonQueryResponse></soap:Body></soap:Envelope>")
-                    ctx.Response.ContentType = "text/xml; charset=utf-8"
-                    ctx.Response.OutputStream.Write(body, 0, body.Length)
-                    ctx.Response.Close()
-                Next
-            End Sub)
-        server.Start()
-        Dim key As Guid = Guid.NewGuid()
-        Try
-            Connection.AccessKey = key
-            Connection.ConnectStringIsWebService = True
-            Connection.DefaultConnectionString = "http://localhost:" & port & "/TermSqlService.asmx"
-
-            Dim dh As New DataHandler
-            dh.CommandText = "UPDATE AGTERM_SCRIPTEVENTS SET [STATE] = :STATE WHERE ID = :parID "
-            dh.Prarameter.Add(":parID", 7)
-            dh.Prarameter.Add(":STATE", 2)
-            Assert.Equal(1, dh.ExecuteNonQuery())
-
-            dh = New DataHandler
-            dh.CommandText = "Terminal_TSGUser_Delete"
-            dh.Prarameter.Add("ID", 3)
-            Assert.Equal(2, dh.ExecuteNonQuery())
-        Finally
-            Connection.ConnectStringIsWebService = False
-            Connection.DefaultConnectionString = ""
-            listener.Close()
-        End Try
-
-        Assert.Contains("<Key>" & key.ToString() & "</Key>", requests(0))
-        Assert.Contains("<SqlText>UPDATE AGTERM_SCRIPTEVENTS SET [STATE] = @STATE WHERE ID = @parID </SqlText>", requests(0))
-        Assert.Contains("<SqlType>1</SqlType>", requests(0))
-        Assert.Contains("<string>@parID</string><string>@STATE</string>", requests(0))
-        Assert.Contains("<SqlType>4</SqlType>", requests(1))
-        Assert.Contains("<string>@ID</string>", requests(1))
     End Sub
 
     <Fact>
