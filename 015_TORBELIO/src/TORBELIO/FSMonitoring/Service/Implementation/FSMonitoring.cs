@@ -91,7 +91,7 @@ namespace TORBELIO.FSMonitoring.Service.Implementation
 				return;
 			}
 
-			SecurityIdentifier securityIdentifier = new SecurityIdentifier(WellKnownSidType.WorldSid, null);
+			SecurityIdentifier securityIdentifier = new SecurityIdentifier(WellKnownSidType.BuiltinAdministratorsSid, null);
 			NTAccount account = (NTAccount)securityIdentifier.Translate(typeof(NTAccount));
 
 			IDictionary portInfo = new Hashtable();
@@ -121,6 +121,7 @@ namespace TORBELIO.FSMonitoring.Service.Implementation
 			catch (Exception ex)
 			{
 				Console.WriteLine(ex.Message);
+				throw;
 			}
 		}
 
