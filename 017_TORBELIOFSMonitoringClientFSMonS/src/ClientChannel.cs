@@ -74,9 +74,9 @@ namespace TORBELIO.FSMonitoring.Client.FSMonSheet
         {
             get
             {
-                // Reflects only the service status on each call, not whether a proxy was obtained
+                // Reflects the service status on each call and whether a proxy was obtained
                 // at construction.
-                return IsServiceReady();
+                return monitorSrv != null && IsServiceReady();
             }
         }
 
