@@ -185,8 +185,11 @@ namespace TORBELIO.FSMonitoring.Service.LogWriter
 					{
 						_aBuffer.Enqueue(o_Item);
 					}
-					_evQueueEmpty.Reset();
-					System.Threading.Interlocked.Exchange(ref _emptyFlag, 0);
+					if (aItems.Count > 0)
+					{
+						_evQueueEmpty.Reset();
+						System.Threading.Interlocked.Exchange(ref _emptyFlag, 0);
+					}
 					IncrementCounterNumItemsAt(aItems.Count);
 
                     numItems = _aBuffer.Count;
@@ -228,7 +231,13 @@ namespace TORBELIO.FSMonitoring.Service.LogWriter
 					{
 						System.Threading.Interlocked.Decrement(ref _cntThreads);
 						System.Threading.Interlocked.Exchange(ref _emptyFlag, 1);
-						_evQueueEmpty.Set();
+						lock(this)
+						{
+							if (_evQueueEmpty != null)
+							{
+								_evQueueEmpty.Set();
+							}
+						}
 
 						DecrementCounterNumThreads();
 						break;
@@ -341,7 +350,7 @@ namespace TORBELIO.FSMonitoring.Service.LogWriter
 
 		protected virtual void Dispose(bool disposing)
 		{
-			// Threads still draining may touch the disposed event afterwards; the callback is
+			// Threads still draining skip the event once it is disposed; the callback is
 			// cleared, so they drop later items.
 			lock(this)
 			{
