@@ -71,6 +71,14 @@ namespace FSMonitoring.Tests
         }
 
         [Fact]
+        public void QueueSignalsEmptyAfterAnEmptyRange()
+        {
+            var queue = new FifoQueue<int>(item => true);
+            queue.EnqueueRange(new List<int>());
+            Assert.True(queue.WaitEmpty(1000));
+        }
+
+        [Fact]
         public void InstallPutsTheShortcutOnTheDesktopAndUninstallOrRollbackRemovesIt()
         {
             string link = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), "IXRORIO FSMonitoring Einstellungen.lnk");

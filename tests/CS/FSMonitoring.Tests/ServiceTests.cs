@@ -90,8 +90,10 @@ namespace FSMonitoring.Tests
             string watched = Temp.NewDir();
             string file = Path.Combine(watched, "a.txt");
             Directory.CreateDirectory(Path.Combine(watched, "skip"));
+            var builtBeforeTheService = new ClientChannel();
             using (var service = new Service("<EventLogTraceLevel>Info</EventLogTraceLevel>"))
             {
+                Assert.False(builtBeforeTheService.IsChannelReady);
                 var client = new ClientChannel();
                 client.IncludeFilter = watched;
                 client.ExcludeFilter = Path.Combine(watched, "skip");
