@@ -63,14 +63,14 @@ namespace TORBELIO.FSMonitoring.Service
         /// </summary>
         public LogRecord(SerializationInfo info, StreamingContext ctxt)
         {
-            _offset = (int)info.GetInt32("Offset");
-            _lenght = (int)info.GetInt32("Lenght");
+            _offset = info.GetInt32("Offset");
+            _lenght = info.GetInt32("Lenght");
 
-            _recordID = (uint)info.GetUInt32("RecordID");
-            _processID = (int)info.GetInt32("ProcessID");
-            _processName = (string)info.GetString("ProcessName");
-            _path = (string)info.GetString("Path");
-            _dateTime = (DateTime)info.GetDateTime("DateTime");
+            _recordID = info.GetUInt32("RecordID");
+            _processID = info.GetInt32("ProcessID");
+            _processName = info.GetString("ProcessName");
+            _path = info.GetString("Path");
+            _dateTime = info.GetDateTime("DateTime");
             _data = (byte[])info.GetValue("Data", typeof(byte[]));
             _transactionStatus = info.GetByte("TransactionStatus");
         }
