@@ -752,9 +752,7 @@ namespace TORBELIO.FSMonitoring.Service
                 !IODevice.DeviceIoControl(_hDevice, controlCode, IntPtr.Zero, 0, IntPtr.Zero, 0, out bytesReturned,
                                           0))
             {
-                var error = Marshal.GetLastWin32Error();
-                var e = new Win32Exception(error);
-                throw e;
+                throw new Win32Exception(Marshal.GetLastWin32Error());
             }
         }
 
@@ -770,9 +768,7 @@ namespace TORBELIO.FSMonitoring.Service
                                                    0);
             if (!result)
             {
-                var error = Marshal.GetLastWin32Error();
-                var e = new Win32Exception(error);
-                throw e;
+                throw new Win32Exception(Marshal.GetLastWin32Error());
             }
         }
 
@@ -789,9 +785,7 @@ namespace TORBELIO.FSMonitoring.Service
                                                    0);
             if (!result)
             {
-                var error = Marshal.GetLastWin32Error();
-                var e = new Win32Exception(error);
-                throw e;
+                throw new Win32Exception(Marshal.GetLastWin32Error());
             }
         }
 
@@ -838,9 +832,7 @@ namespace TORBELIO.FSMonitoring.Service
 
                 if (!result)
                 {
-                    var error = Marshal.GetLastWin32Error();
-                    var e = new Win32Exception(error);
-                    throw e;
+                    throw new Win32Exception(Marshal.GetLastWin32Error());
                 }
             }
             finally
@@ -874,9 +866,7 @@ namespace TORBELIO.FSMonitoring.Service
                                                        Marshal.SizeOf(driveMask), out bytesReturned, 0);
                 if (!result)
                 {
-                    var error = Marshal.GetLastWin32Error();
-                    var e = new Win32Exception(error);
-                    throw e;
+                    throw new Win32Exception(Marshal.GetLastWin32Error());
                 }
             }
             finally
@@ -919,9 +909,7 @@ namespace TORBELIO.FSMonitoring.Service
                                                            _nOutBufferSize, out bytesReturned, 0);
                     if (!result)
                     {
-                        var error = Marshal.GetLastWin32Error();
-                        var exception = new Win32Exception(error);
-                        throw exception;
+                        throw new Win32Exception(Marshal.GetLastWin32Error());
                     }
 
                     // A zero-byte reply means the driver has nothing queued, which ends this pass.
