@@ -296,9 +296,7 @@ namespace TORBELIO.FSMonitoring.Service.LogWriter
         private static decimal GetMbFileSize(long length)
         {
             // Bytes to megabytes, e.g. 3,145,728 bytes gives 3.
-            decimal len = Decimal.Divide(length, 1024 * 1024);
-
-            return len;
+            return Decimal.Divide(length, 1024 * 1024);
         }
 
         private static int TranslatePeriodToHours(int deleteLimit)
