@@ -61,11 +61,11 @@ namespace TORBELIO.FSMonitoring.Service.Implementation
 
 			if (e.Record != null)
 			{
-				string temp;
-				string _pName = Common.Utils.ExGetProcessInfoByPID(e.Record.ProcessID, out temp);
+				string processName;
+				string programFile = Common.Utils.ExGetProcessInfoByPID(e.Record.ProcessID, out processName);
 
 				IxrorioTrace.InfoFormat(_format,
-							_pName.Equals(String.Empty) ? temp : _pName,
+							programFile.Equals(String.Empty) ? processName : programFile,
 							e.Record.DateTime,
 							e.Record.ProcessID,
 							e.Record.ProcessName,
