@@ -66,7 +66,7 @@ Partial Public Class WebMapper
         End Get
     End Property
 
-    Private ReadOnly Property _PlugInControll As A.ServiceLoader
+    Private ReadOnly Property _PlugInControll As Setup.ServiceLoader
         Get
             Return _SL
         End Get
@@ -346,7 +346,7 @@ Friend Class TerminalLicenseData
     End Function
 End Class
 
-Namespace A
+Namespace Setup
     ''' <summary>The service plug-ins of the plug-in folder (002's plug-in controller).</summary>
     Friend Class ServiceLoader
         Inherits TORBELIO.RDPWeb.RDPInterface.PluginHandler

@@ -16,7 +16,7 @@ Partial Public Class WebMapper
     Private _sak As TORBELIO.Terminal.IdentyInterface.ITerminalIdenty
     Private _Si As List(Of ServicePlugInInfo)
     Private _PIS As Dictionary(Of Guid, PlugInService)
-    Private _SL As A.ServiceLoader
+    Private _SL As Setup.ServiceLoader
     Private _sim() As Byte = {&H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0}
     Private _len As Byte() = {&H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0}
     Private _version As Integer = 0
@@ -27,7 +27,7 @@ Partial Public Class WebMapper
     Private Resp As HttpResponse
 
     Public Sub New()
-        _SL = New A.ServiceLoader(_Settings.PlugInServiceDirectory)
+        _SL = New Setup.ServiceLoader(_Settings.PlugInServiceDirectory)
     End Sub
 
     Shared Sub New()
@@ -71,7 +71,7 @@ Partial Public Class WebMapper
 
 #Region "Setting changed"
     Private Shared Sub TermSettings_Change()
-        A.SettingsNotifier.Notify()
+        Setup.SettingsNotifier.Notify()
     End Sub
 #End Region
 
