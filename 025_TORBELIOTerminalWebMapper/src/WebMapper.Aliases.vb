@@ -62,13 +62,13 @@ Partial Public Class WebMapper
 
     Private ReadOnly Property _IdentyConnectivity As List(Of ExternalValidateEntry)
         Get
-            Return ca9efcecf34cfb357c4e25f0f16e190e3
+            Return _ExternalValidateList
         End Get
     End Property
 
     Private ReadOnly Property _PlugInControll As Setup.ServiceLoader
         Get
-            Return _SL
+            Return _ServiceLoader
         End Get
     End Property
 #End Region

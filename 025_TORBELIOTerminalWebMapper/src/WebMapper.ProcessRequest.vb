@@ -107,7 +107,7 @@ Partial Public Class WebMapper
           End If
         End If
         ' The commands read their values by this mode (their access mode): 0 the plain body, 1 the deciphered table.
-        _version = _cryptoType : c03682153f1e10ccceb6dedfe52ea8512 = _cryptoType
+        _version = _cryptoType
         If _cryptoType = 0 Then
           If context.Request("") IsNot Nothing Then
             command = context.Request("")

@@ -16,7 +16,7 @@ Partial Public Class WebMapper
     Private _sak As TORBELIO.Terminal.IdentyInterface.ITerminalIdenty
     Private _Si As List(Of ServicePlugInInfo)
     Private _PIS As Dictionary(Of Guid, PlugInService)
-    Private _SL As Setup.ServiceLoader
+    Private _ServiceLoader As Setup.ServiceLoader
     Private _sim() As Byte = {&H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0}
     Private _len As Byte() = {&H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0}
     Private _version As Integer = 0
@@ -27,7 +27,7 @@ Partial Public Class WebMapper
     Private Resp As HttpResponse
 
     Public Sub New()
-        _SL = New Setup.ServiceLoader(_Settings.PlugInServiceDirectory)
+        _ServiceLoader = New Setup.ServiceLoader(_Settings.PlugInServiceDirectory)
     End Sub
 
     Shared Sub New()
@@ -63,8 +63,8 @@ Partial Public Class WebMapper
             End If
         End If
         _ServerName = Environment.MachineName
-        Settings = _Settings : mcEasySettings = _Settings : c7c72e6d860585e220cb283adbe99f6e0 = _Settings
-        __SaaSServer = _ServerName : SaaSServer = _ServerName : c66451258b53c9ae3a8e2e7e31e2b1d3a = _ServerName
+        Settings = _Settings : mcEasySettings = _Settings
+        __SaaSServer = _ServerName : SaaSServer = _ServerName
     End Sub
 
 #End Region

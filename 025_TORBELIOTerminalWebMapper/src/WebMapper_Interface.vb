@@ -8,12 +8,9 @@ Imports TORBELIO.Terminal.TerminalData.TerminalNetworkApplication
 Partial Public Class WebMapper
     Implements System.Web.IHttpHandler
 
-    Private Shared c66451258b53c9ae3a8e2e7e31e2b1d3a As String
-    Private cf85406424f685b9b7b8909c8909b59b8 As TORBELIO.Terminal.IdentyInterface.ITerminalIdenty
-    Private ca9efcecf34cfb357c4e25f0f16e190e3 As System.Collections.Generic.List(Of ExternalValidateEntry)
-    Private c444beefe6460f2ac2acdebc71c279c6d As System.Collections.Generic.Dictionary(Of System.Guid, ExternalTokenEntry)
-    Private c03682153f1e10ccceb6dedfe52ea8512 As Integer
-    Friend Shared c7c72e6d860585e220cb283adbe99f6e0 As TermSettings
+    Private _ValidatedIdenty As TORBELIO.Terminal.IdentyInterface.ITerminalIdenty
+    Private _ExternalValidateList As System.Collections.Generic.List(Of ExternalValidateEntry)
+    Private _ExternalTokenList As System.Collections.Generic.Dictionary(Of System.Guid, ExternalTokenEntry)
 
 #Region "External Validation"
 
@@ -24,10 +21,10 @@ Partial Public Class WebMapper
     ''' </summary>
     Public ReadOnly Property MustExternalValidate() As Boolean
         Get
-            If c7c72e6d860585e220cb283adbe99f6e0.ExternalValidateItems.Count = 0 Then
+            If _Settings.ExternalValidateItems.Count = 0 Then
                 Return False
             End If
-            For Each c As TermSettings.ExternalValidate In c7c72e6d860585e220cb283adbe99f6e0.ExternalValidateItems
+            For Each c As TermSettings.ExternalValidate In _Settings.ExternalValidateItems
                 If c.MustExternalValidate Then
                     Return True
                 End If
@@ -49,8 +46,8 @@ Partial Public Class WebMapper
             Try
                 Dim cidentitiy As New System.Guid(tokenID)
                 If IsExternalToken() Then
-                    If Not c444beefe6460f2ac2acdebc71c279c6d Is Nothing Then
-                        If c444beefe6460f2ac2acdebc71c279c6d.ContainsKey(cidentitiy) Then
+                    If Not _ExternalTokenList Is Nothing Then
+                        If _ExternalTokenList.ContainsKey(cidentitiy) Then
                             Return True
                         End If
                     End If
@@ -66,9 +63,9 @@ Partial Public Class WebMapper
             Try
                 Dim cidentitiy As New System.Guid(tokenID)
                 If IsExternalToken() Then
-                    If Not c444beefe6460f2ac2acdebc71c279c6d Is Nothing Then
-                        If c444beefe6460f2ac2acdebc71c279c6d.ContainsKey(cidentitiy) Then
-                            Return c444beefe6460f2ac2acdebc71c279c6d(cidentitiy)
+                    If Not _ExternalTokenList Is Nothing Then
+                        If _ExternalTokenList.ContainsKey(cidentitiy) Then
+                            Return _ExternalTokenList(cidentitiy)
                         End If
                     End If
                 End If
@@ -85,9 +82,9 @@ Partial Public Class WebMapper
         Dim c As Boolean = False
         Dim w As ITerminalTokenValidation = Nothing
         Try
-            If c444beefe6460f2ac2acdebc71c279c6d Is Nothing Then
-                c444beefe6460f2ac2acdebc71c279c6d = New System.Collections.Generic.Dictionary(Of System.Guid, ExternalTokenEntry)
-                For Each ee As TermSettings.ExternalToken In c7c72e6d860585e220cb283adbe99f6e0.ExternalTokenItems
+            If _ExternalTokenList Is Nothing Then
+                _ExternalTokenList = New System.Collections.Generic.Dictionary(Of System.Guid, ExternalTokenEntry)
+                For Each ee As TermSettings.ExternalToken In _Settings.ExternalTokenItems
                     Dim asm As System.Reflection.Assembly = System.Reflection.Assembly.Load(System.IO.File.ReadAllBytes(ee.ExternalTokenDll))
                     If Not asm Is Nothing Then
                         For Each ty As Type In asm.GetTypes
@@ -102,7 +99,7 @@ Partial Public Class WebMapper
                                     s.DB = New TerminalDBHandler
                                     Dim ii As Boolean = s.Worker.Init(s, s.DB)
                                     s.ID = s.Worker.ID
-                                    c444beefe6460f2ac2acdebc71c279c6d.Add(s.ID, s)
+                                    _ExternalTokenList.Add(s.ID, s)
                                 End If
                             End If
                         Next
@@ -123,9 +120,9 @@ Partial Public Class WebMapper
         Dim c As Boolean = False
         Dim w As ITerminalIdenty = Nothing
         Try
-            If ca9efcecf34cfb357c4e25f0f16e190e3 Is Nothing Then
-                ca9efcecf34cfb357c4e25f0f16e190e3 = New List(Of ExternalValidateEntry)
-                For Each ee As TermSettings.ExternalValidate In c7c72e6d860585e220cb283adbe99f6e0.ExternalValidateItems
+            If _ExternalValidateList Is Nothing Then
+                _ExternalValidateList = New List(Of ExternalValidateEntry)
+                For Each ee As TermSettings.ExternalValidate In _Settings.ExternalValidateItems
                     Dim asm As System.Reflection.Assembly = System.Reflection.Assembly.Load(System.IO.File.ReadAllBytes(ee.ExternalValidationDll))
                     If Not asm Is Nothing Then
                         For Each ty As Type In asm.GetTypes
@@ -140,7 +137,7 @@ Partial Public Class WebMapper
                                     s.Name = ee.ExternalValidationName
                                     s.DB = New TerminalDBHandler
                                     Dim ii As Boolean = s.Worker.Init(s, s.DB)
-                                    ca9efcecf34cfb357c4e25f0f16e190e3.Add(s)
+                                    _ExternalValidateList.Add(s)
                                 End If
                             End If
                         Next
@@ -175,8 +172,8 @@ Partial Public Class WebMapper
 
     Public Function GetAuthUserID() As Integer
         Try
-            If Not cf85406424f685b9b7b8909c8909b59b8 Is Nothing Then
-                Return cf85406424f685b9b7b8909c8909b59b8.CurrentUserID
+            If Not _ValidatedIdenty Is Nothing Then
+                Return _ValidatedIdenty.CurrentUserID
             End If
             Return -1
         Catch ex As Exception
@@ -187,7 +184,7 @@ Partial Public Class WebMapper
     Public Function ValidateUserMust(ByVal UserName As String, ByVal Password As String, ByVal UserData As String, ByRef Domain As String) As ITerminalIdenty.IdentyRetrunvals
         Try
             Dim ret As ITerminalIdenty.IdentyRetrunvals = ITerminalIdenty.IdentyRetrunvals.ResultError
-            For Each c As ExternalValidateEntry In ca9efcecf34cfb357c4e25f0f16e190e3
+            For Each c As ExternalValidateEntry In _ExternalValidateList
                 If Not c.Worker Is Nothing Then
                     If c.Must Then
                         Dim cIdentyUser As New IdentyUserProperty()
@@ -195,7 +192,7 @@ Partial Public Class WebMapper
                         cIdentyUser = Nothing
                         If ret = ITerminalIdenty.IdentyRetrunvals.ResultSuccessful Then
                             Domain = c.Worker.UsedDomainName
-                            cf85406424f685b9b7b8909c8909b59b8 = c.Worker
+                            _ValidatedIdenty = c.Worker
                             Exit For
                         End If
                     End If
@@ -210,14 +207,14 @@ Partial Public Class WebMapper
     Public Function ChangeUserPassword(ByVal UserProperty As ITerminalUserProperty, ByVal UserName As String, ByVal OldPassword As String, ByVal Password As String, ByVal AuthProvider As String, ByVal UserData As String, ByRef Domain As String) As ITerminalIdenty.IdentyRetrunvals
         Try
             Dim ret As ITerminalIdenty.IdentyRetrunvals = ITerminalIdenty.IdentyRetrunvals.ResultError
-            For Each c As ExternalValidateEntry In ca9efcecf34cfb357c4e25f0f16e190e3
+            For Each c As ExternalValidateEntry In _ExternalValidateList
                 If Not c.Worker Is Nothing Then
                     If c.Name = AuthProvider Then
                         If c.Worker.SupportsPasswordChanged Then
                             ret = c.Worker.ChangeUserPassword(UserProperty, UserName, OldPassword, Password, UserData)
                             If ret = ITerminalIdenty.IdentyRetrunvals.ResultSuccessful Then
                                 Domain = c.Worker.UsedDomainName
-                                cf85406424f685b9b7b8909c8909b59b8 = c.Worker
+                                _ValidatedIdenty = c.Worker
                                 Exit For
                             End If
                         Else
@@ -243,7 +240,7 @@ Partial Public Class WebMapper
         If context.Request.ContentLength > 0 Then
             Dim ds As String = ""
             Try
-                Select Case c03682153f1e10ccceb6dedfe52ea8512
+                Select Case _cryptoType
                     Case 0 'none
                         Dim bt As Byte() = context.Request.BinaryRead(context.Request.ContentLength)
                         If bt.Length > 0 Then
@@ -263,7 +260,7 @@ Partial Public Class WebMapper
                         If Not ce Is Nothing Then
 
 
-                            Call (New TerminalLog With {.EventID = TerminalLog.EventIDs.SessionEnd, .EventType = TerminalLog.EventTypes.Audit, .SaaSServer = c66451258b53c9ae3a8e2e7e31e2b1d3a, .UserID = usr.UserID, .SoftwareID = cbk, .ServerID = usr.ServerID, .Message = "WebMapper.CloseSession"}).Save()
+                            Call (New TerminalLog With {.EventID = TerminalLog.EventIDs.SessionEnd, .EventType = TerminalLog.EventTypes.Audit, .SaaSServer = _ServerName, .UserID = usr.UserID, .SoftwareID = cbk, .ServerID = usr.ServerID, .Message = "WebMapper.CloseSession"}).Save()
                             If Not String.IsNullOrEmpty(context.Request.UserHostAddress) AndAlso Not String.IsNullOrEmpty(usr.LastLogonUser) Then
                                 Dim ls As TerminalSessionCollection = TerminalSession.GetListByUserServer(usr.UserID, usr.ServerID, TerminalSession.SessionStates.Logon)
                                 For Each ss As TerminalSession In ls
@@ -274,7 +271,7 @@ Partial Public Class WebMapper
                             End If
                             If ce.UsePoolUser OrElse MustExternalValidate Then
                                 If IsExternalValidate() Then
-                                    For Each c As ExternalValidateEntry In ca9efcecf34cfb357c4e25f0f16e190e3
+                                    For Each c As ExternalValidateEntry In _ExternalValidateList
                                         If Not c Is Nothing Then
                                             Dim ei As ITerminalIdenty = TryCast(c.Worker, ITerminalIdenty)
                                             If Not ei Is Nothing Then
@@ -306,7 +303,7 @@ Partial Public Class WebMapper
                 Dim ds As String = ""
                 Dim ts As String = ""
 
-                Select Case c03682153f1e10ccceb6dedfe52ea8512
+                Select Case _cryptoType
                     Case 0 'none
                         Dim bt As Byte() = context.Request.BinaryRead(context.Request.ContentLength)
                         If bt.Length > 0 Then
@@ -329,10 +326,10 @@ Partial Public Class WebMapper
                 If Integer.TryParse(ds, cbk) Then
                     Dim ce As TerminalUser = TerminalUser.Create(cbk)
                     If Not ce Is Nothing Then
-                        Call (New TerminalLog With {.EventID = TerminalLog.EventIDs.UserLogoff, .EventType = TerminalLog.EventTypes.Audit, .SaaSServer = c66451258b53c9ae3a8e2e7e31e2b1d3a, .UserID = ce.ID, .Message = "WebMapper.UserLogoff"}).Save()
+                        Call (New TerminalLog With {.EventID = TerminalLog.EventIDs.UserLogoff, .EventType = TerminalLog.EventTypes.Audit, .SaaSServer = _ServerName, .UserID = ce.ID, .Message = "WebMapper.UserLogoff"}).Save()
                         If ce.UsePoolUser OrElse MustExternalValidate Then
                             If IsExternalValidate() Then
-                                For Each c As ExternalValidateEntry In ca9efcecf34cfb357c4e25f0f16e190e3
+                                For Each c As ExternalValidateEntry In _ExternalValidateList
                                     If Not c Is Nothing Then
                                         Dim ei As ITerminalIdenty = TryCast(c.Worker, ITerminalIdenty)
                                         If Not ei Is Nothing Then
@@ -344,7 +341,7 @@ Partial Public Class WebMapper
                                 Next
                             End If
                         End If
-                        cf85406424f685b9b7b8909c8909b59b8 = Nothing
+                        _ValidatedIdenty = Nothing
                     End If
 
                     If Not String.IsNullOrEmpty(ts) Then
@@ -369,7 +366,7 @@ Partial Public Class WebMapper
         If context.Request.ContentLength > 0 Then
             Try
                 Dim ds As String = ""
-                Select Case c03682153f1e10ccceb6dedfe52ea8512
+                Select Case _cryptoType
                     Case 0 'none
                         ds = context.Request("userID")
                     Case 1 'query
@@ -380,7 +377,7 @@ Partial Public Class WebMapper
                     If bt.Length > 0 Then
                         Dim msg As String = System.Text.Encoding.ASCII.GetString(bt)
                         Try
-                            Call (New TerminalLog With {.EventID = TerminalLog.EventIDs.None, .EventType = TerminalLog.EventTypes.Audit, .SaaSServer = c66451258b53c9ae3a8e2e7e31e2b1d3a, .UserID = System.Convert.ToInt32(ds), .Message = msg}).Save()
+                            Call (New TerminalLog With {.EventID = TerminalLog.EventIDs.None, .EventType = TerminalLog.EventTypes.Audit, .SaaSServer = _ServerName, .UserID = System.Convert.ToInt32(ds), .Message = msg}).Save()
                         Catch exLog As Exception
                         End Try
                     End If
