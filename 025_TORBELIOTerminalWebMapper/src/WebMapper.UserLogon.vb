@@ -265,7 +265,7 @@ Partial Public Class WebMapper
                                 ' count, 5 start date, 6 end date, 7 before day start, 8 after
                                 ' day end, 9 weekend. The token step is reached only when all
                                 ' of these pass.
-                                If Not (CType(tmpUser.UserFlag, TerminalUser.UserFlags) And TerminalUser.UserFlags.AllowClientLogon) = TerminalUser.UserFlags.AllowClientLogon Then
+                                If Not (tmpUser.UserFlag And TerminalUser.UserFlags.AllowClientLogon) = TerminalUser.UserFlags.AllowClientLogon Then
                                     'Not allowed to Work
                                     Logger("Code1001", "Denied")
                                     Logger("Code1094", DeniedText_LogonNotAllowed)
@@ -569,8 +569,8 @@ Partial Public Class WebMapper
                                 ' Both values are the inverse of their flag: vpnactive is True
                                 ' when VPNLogout is not set, and VPNAssistent is True when
                                 ' UseAssistent is not set.
-                                Logger("vpnactive", Not (CType(tmpUser.UserFlag, TerminalUser.UserFlags) And TerminalUser.UserFlags.VPNLogout) = TerminalUser.UserFlags.VPNLogout)
-                                Logger("VPNAssistent", Not (CType(tmpUser.UserFlag, TerminalUser.UserFlags) And TerminalUser.UserFlags.UseAssistent) = TerminalUser.UserFlags.UseAssistent)
+                                Logger("vpnactive", Not (tmpUser.UserFlag And TerminalUser.UserFlags.VPNLogout) = TerminalUser.UserFlags.VPNLogout)
+                                Logger("VPNAssistent", Not (tmpUser.UserFlag And TerminalUser.UserFlags.UseAssistent) = TerminalUser.UserFlags.UseAssistent)
 
                                 Dim ServerDt As DataTable = tmpUser.GetServerLogonData(SessionID, LocalIP, ClientVersion, TerminalUser.LogonDataModes.ClientLogon)
 
