@@ -62,13 +62,13 @@ Partial Public Class WebMapper
 
     Private ReadOnly Property _IdentyConnectivity As List(Of ExternalValidateEntry)
         Get
-            Return ca9efcecf34cfb357c4e25f0f16e190e3
+            Return _ExternalValidateList
         End Get
     End Property
 
-    Private ReadOnly Property _PlugInControll As A.ServiceLoader
+    Private ReadOnly Property _PlugInControll As Setup.ServiceLoader
         Get
-            Return _SL
+            Return _ServiceLoader
         End Get
     End Property
 #End Region
@@ -346,7 +346,7 @@ Friend Class TerminalLicenseData
     End Function
 End Class
 
-Namespace A
+Namespace Setup
     ''' <summary>The service plug-ins of the plug-in folder (002's plug-in controller).</summary>
     Friend Class ServiceLoader
         Inherits TORBELIO.RDPWeb.RDPInterface.PluginHandler
