@@ -119,7 +119,7 @@ Namespace TORBELIO.Terminal.TerminalData
                                 pCMD.Parameters.AddWithValue("@" & prm.TrimStart("@"c, ":"c), Me._Prarameter(prm))
                             Next
                             'Execute the command
-                            prdrOn = DirectCast(pCMD.ExecuteReader(), IDataReader)
+                            prdrOn = pCMD.ExecuteReader()
                             If Not (prdrOn Is Nothing) Then
                                 myResult.Load(prdrOn)
                             End If
