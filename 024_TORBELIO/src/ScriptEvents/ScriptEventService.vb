@@ -488,7 +488,7 @@ Friend Class ScriptEventService
             MainLogger.EnterMethod()
 
             Dim events As TerminalScriptEventCollection
-            ' Stale Running events are handled before Waiting ones are started, so events started
+            ' Stale Running events are handled before Created ones are started, so events started
             ' in this pass are not examined until the next pass.
             events = TerminalScriptEvent.GetListByServerState(serverID, TerminalScriptEvent.States.Running)
             If Not events Is Nothing AndAlso events.Count > 0 Then
@@ -552,7 +552,7 @@ Friend Class ScriptEventService
 
 
                     ' The text is read from a file only when ScriptFlag is non-negative and has
-                    ' the FromFile bit set. Any negative flag means the text is the code itself,
+                    ' the AsFilePath bit set. Any negative flag means the text is the code itself,
                     ' whatever its bits.
                     Dim codetext As String = ""
                     'flags must be set to execute this held script from File
@@ -585,7 +585,7 @@ Friend Class ScriptEventService
                     Dim elapsed As TimeSpan = Date.Now.Subtract(startTime)
 
                     ' A zero return from the host counts as success. Any other value marks the
-                    ' event Failed.
+                    ' event Error.
                     If executeResult <> 0 Then
                         scriptEvent.State = TerminalScriptEvent.States.Error
                         ScriptLogger.SendError(StringTable.GetString(11164) & scriptEvent.Result, Diagnostics.TraceLevel.Error)
@@ -663,7 +663,7 @@ Friend Class ScriptEventService
                         ' ID stays 0.
                         If session.SessionAccess > 0 Then _
                         accessID = session.SessionAccess
-                        ' The session is marked ScriptStarted and saved before the script runs.
+                        ' The session is marked LogonHandled and saved before the script runs.
                         session.CurrentState = TerminalSession.SessionStates.LogonHandled
                         session.Save()
                     End If

@@ -248,7 +248,7 @@ Public Class TerminalScriptEvent
 
 #Region " Functions/Events "
     ''' <summary>
-    ''' Returns Nothing for script types other than TerminalServer and User, when no script is
+    ''' Returns Nothing for script types other than TerminalServer and UserSystem, when no script is
     ''' found, or when the script has events disabled. The event is not saved, and TServerID and the
     ''' related objects are left for the caller to set.
     ''' </summary>
