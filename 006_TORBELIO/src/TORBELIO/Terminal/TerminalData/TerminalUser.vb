@@ -517,14 +517,10 @@ Public Class TerminalUser
         Return 0
     End Function
     Public Function GetScriptsForUser() As TerminalScriptCollection
-        Dim retVal As TerminalScriptCollection = Nothing
-        retVal = TerminalScript.GetScriptsForUser(Me.ID)
-        Return retVal
+        Return TerminalScript.GetScriptsForUser(Me.ID)
     End Function
     Public Function GetScriptsForUser(ByVal EventID As Integer) As TerminalScript
-        Dim retVal As TerminalScript = Nothing
-        retVal = TerminalScript.GetScriptsForUser(Me.ID, EventID)
-        Return retVal
+        Return TerminalScript.GetScriptsForUser(Me.ID, EventID)
     End Function
     Public Shared Function GetByName(ByVal Name As String) As TerminalUser
         Dim retVal As TerminalUser = Nothing
