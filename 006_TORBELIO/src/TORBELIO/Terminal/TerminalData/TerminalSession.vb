@@ -221,7 +221,7 @@ Namespace TORBELIO.Terminal.TerminalData
                          "where sessionuser = @userid and sessionstate = @sessionstate and sessionserver = @serverid"
         dh.Prarameter.Add("@userid", UserID)
         dh.Prarameter.Add("@sessionstate", CType(State, Integer))
-        dh.Prarameter.Add("@serverid", CType(ServerID, Integer))
+        dh.Prarameter.Add("@serverid", ServerID)
 
         dt = dh.ExecuteReader()
 
