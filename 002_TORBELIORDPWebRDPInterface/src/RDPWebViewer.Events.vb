@@ -156,13 +156,13 @@ Partial Public Class RDPWebViewer
                     ' The key must match the one SetSettings reads. The suffix comes from the
                     ' browser making the callback, so mobile and desktop settings are kept
                     ' apart.
-                    Dim Result = Terminal.TerminalData.TerminalUserProperty.SetOrCreate(Me.UserID, GlobalFunc.UserSettingsID, "ShowCursorMenu_" & DesktopType, Value)
+                    Terminal.TerminalData.TerminalUserProperty.SetOrCreate(Me.UserID, GlobalFunc.UserSettingsID, "ShowCursorMenu_" & DesktopType, Value)
                     _CallBackRetrun = "1"
 
                 Case "lc"
                     Dim Value As Boolean = True
                     If Not Boolean.TryParse(Params("value"), Value) Then Return
-                    Dim Result = Terminal.TerminalData.TerminalUserProperty.SetOrCreate(Me.UserID, GlobalFunc.UserSettingsID, "ShowLocalMouse_" & DesktopType, Value)
+                    Terminal.TerminalData.TerminalUserProperty.SetOrCreate(Me.UserID, GlobalFunc.UserSettingsID, "ShowLocalMouse_" & DesktopType, Value)
                     _CallBackRetrun = "1"
 
 

@@ -811,7 +811,7 @@ Public Class RDPWebService
                 Dim SItem As SessionItem = SessionServer.GetItem(SessionID)
                 If Not ServiceID.Equals(Guid.Empty) Then
                     If SItem.Contains(ServiceID) Then
-                        Dim succ = SItem.RemoveByServiceID(ServiceID)
+                        SItem.RemoveByServiceID(ServiceID)
                     End If
                 End If
             End If

@@ -352,7 +352,7 @@ Partial Friend Class ServiceItem
                 End If
             End If
             If _KeyDownlist.ContainsKey(ConvertedKeyCode.RealKeyCode) Then
-                Dim erg = _KeyDownlist.Remove(ConvertedKeyCode.RealKeyCode)
+                _KeyDownlist.Remove(ConvertedKeyCode.RealKeyCode)
             End If
             If ConvertedKeyCode.IsExtended Then
                 kflags = KeyboardEventTypes.tsrdp_extendedkey_flag
@@ -377,7 +377,7 @@ Partial Friend Class ServiceItem
             ' Dictionary while enumerating its Keys throws.
             If DelList IsNot Nothing Then
                 For Each dd In DelList
-                    Dim d = _KeyDownlist.Remove(dd)
+                    _KeyDownlist.Remove(dd)
                 Next
             End If
         End If
@@ -737,7 +737,7 @@ Partial Friend Class ServiceItem
                                     Auth.Must = Item.MustExternalValidate
                                     Auth.Name = Item.ExternalValidationName
                                     Auth.DB = New UserAuth.DataHandlerMapper
-                                    Dim ds = Auth.Worker.Init(Auth, Auth.DB)
+                                    Auth.Worker.Init(Auth, Auth.DB)
                                     _Authworker.Add(Auth)
                                 End If
                             End If
@@ -913,7 +913,7 @@ Partial Friend Class ServiceItem
             If disposing Then
                 ' Disposing runs the full StopSession, including log-off, audit log, pool
                 ' release and hooks.
-                Dim st = StopSession()
+                StopSession()
                 If _AccessData IsNot Nothing Then
                     _AccessData = Nothing
                 End If

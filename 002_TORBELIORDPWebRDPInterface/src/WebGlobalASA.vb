@@ -172,7 +172,7 @@ Public Class WebGlobalASA
 
         End If
 
-        Dim blist = GlobalFunc.Browser_Data.LoadBrowserList(System.IO.Path.Combine(SettingsTerm.BinPath, "BrowserDefinition.bmx"))
+        GlobalFunc.Browser_Data.LoadBrowserList(System.IO.Path.Combine(SettingsTerm.BinPath, "BrowserDefinition.bmx"))
         ' Created last, so any earlier exception in Application_Start leaves sessiondata
         ' Nothing.
         sessiondata = New WebSessionManager()

@@ -68,59 +68,58 @@ Partial Public Class Page_Default
         Dim sb As New Text.StringBuilder
 
 
-        Dim test = sb.AppendLine("")
+        sb.AppendLine("")
 
-        Dim ssb1 = sb.AppendLine("var $defaultconndic = {")
-        Dim ssb2 = sb.AppendLine("'reclist': $('#reclist'),")
-        Dim ssb3 = sb.AppendLine("'svrname' : $('#txtctrl_0'),")
-        Dim ssb4 = sb.AppendLine("'svrdesc' : $('#txtctrl_1'),")
+        sb.AppendLine("var $defaultconndic = {")
+        sb.AppendLine("'reclist': $('#reclist'),")
+        sb.AppendLine("'svrname' : $('#txtctrl_0'),")
+        sb.AppendLine("'svrdesc' : $('#txtctrl_1'),")
         sb.AppendLine("'UITokenSearch': null};")
 
-        Dim ssb5 = sb.AppendLine("$(function() {")
-        Dim ssb6 = sb.AppendLine("var inUse = false;")
+        sb.AppendLine("$(function() {")
+        sb.AppendLine("var inUse = false;")
 
-        Dim ssb7 = sb.AppendLine("var $$ = new LCTL.Objects.Queue(15);")
-        Dim ssb8 = sb.AppendLine("$$.DefaultKey = 'qck_0';")
+        sb.AppendLine("var $$ = new LCTL.Objects.Queue(15);")
+        sb.AppendLine("$$.DefaultKey = 'qck_0';")
         sb.AppendLine("$defaultconndic.UITokenSearch = $$;")
 
-        Dim ssb9 = sb.AppendLine("/*$defaultconndic.reclist.bind('recsel', function (event, id) {")
-        Dim ssb10 = sb.AppendLine("inUse = true;")
-        Dim ssb11 = sb.AppendLine("$defaultconndic.svrname.Text(TxtCtrlRD_GetVal('#hid_resName_' + id));")
-        Dim ssb12 = sb.AppendLine("$defaultconndic.svrdesc.Text(TxtCtrlRD_GetVal('#hid_resDescription_' + id));")
-        Dim ssb13 = sb.AppendLine("postLogonCtrl.GetObject('tctd_open').Chk(($('#hid_PlugIn_' + id).val().length > 0));")
-        Dim ssb14 = sb.AppendLine("postLogonCtrl.GetObject('tctd_openimg').Img($defaultconndic.reclist.find('#resImg_' + id).attr('src'))")
-        Dim ssb15 = sb.AppendLine("inUse = false;});*/")
+        sb.AppendLine("/*$defaultconndic.reclist.bind('recsel', function (event, id) {")
+        sb.AppendLine("inUse = true;")
+        sb.AppendLine("$defaultconndic.svrname.Text(TxtCtrlRD_GetVal('#hid_resName_' + id));")
+        sb.AppendLine("$defaultconndic.svrdesc.Text(TxtCtrlRD_GetVal('#hid_resDescription_' + id));")
+        sb.AppendLine("postLogonCtrl.GetObject('tctd_open').Chk(($('#hid_PlugIn_' + id).val().length > 0));")
+        sb.AppendLine("postLogonCtrl.GetObject('tctd_openimg').Img($defaultconndic.reclist.find('#resImg_' + id).attr('src'))")
+        sb.AppendLine("inUse = false;});*/")
 
         'Zurücksetzen für an der server seite
-        Dim ssb16 = sb.AppendLine("$('#reclist').find(':input').removeAttr('checked');")
-        Dim ssb17 = sb.AppendLine("})") 'ENDE DOCUMENT READY
+        sb.AppendLine("$('#reclist').find(':input').removeAttr('checked');")
+        sb.AppendLine("})") 'ENDE DOCUMENT READY
 
-        Dim ssb18 = sb.AppendLine("function checkBoxStateChanged(src) {")
+        sb.AppendLine("function checkBoxStateChanged(src) {")
         ' The checkbox's ClientID is written into the script so the selector matches the id that
         ' is actually rendered.
-        Dim ssb19 = sb.AppendLine("if ($('#" + OpenNewWin.ClientID + "').is(':checked')) {")
-        Dim ssb21 = sb.AppendLine("$('.trreddialog').removeClass('aspNetDisabled')")
-        Dim ssb22 = sb.AppendLine("} else {")
-        Dim ssb24 = sb.AppendLine("$('.trreddialog').addClass('aspNetDisabled')")
+        sb.AppendLine("if ($('#" + OpenNewWin.ClientID + "').is(':checked')) {")
+        sb.AppendLine("$('.trreddialog').removeClass('aspNetDisabled')")
+        sb.AppendLine("} else {")
+        sb.AppendLine("$('.trreddialog').addClass('aspNetDisabled')")
         sb.AppendLine("}")
         sb.AppendLine("}") 'ENDE checkBoxStateChanged
 
         sb.AppendLine("function $SrvGetSelectedServer() {")
-        Dim ssb27, ssb28, ssb29, ssb30, ssb31, ssb32 As Text.StringBuilder
-        ssb27 = sb.AppendLine("var $idx = -1;")
-        ssb28 = sb.AppendLine("var $tmpArr = new Array();")
-        ssb29 = sb.AppendLine("var $tmp = $$.GetAll();")
-        ssb30 = sb.AppendLine("$.each($tmp, function ($idx2, $i) {")
-        ssb31 = sb.AppendLine("$tmpArr.push($i.nkey.replace('qck_', ''));});")
-        ssb32 = sb.AppendLine("return $tmpArr;")
+        sb.AppendLine("var $idx = -1;")
+        sb.AppendLine("var $tmpArr = new Array();")
+        sb.AppendLine("var $tmp = $$.GetAll();")
+        sb.AppendLine("$.each($tmp, function ($idx2, $i) {")
+        sb.AppendLine("$tmpArr.push($i.nkey.replace('qck_', ''));});")
+        sb.AppendLine("return $tmpArr;")
         sb.AppendLine("}")
 
-        Dim ssb33 = sb.AppendLine("$('#btTestTest').bind('click', function() {")
-        Dim ssb33_2 = sb.AppendLine("var tmpArr = $SrvGetSelectedServer();")
-        Dim ssb33_3 = sb.AppendLine("alert('a');")
-        Dim ssb33_4 = sb.AppendLine("});")
+        sb.AppendLine("$('#btTestTest').bind('click', function() {")
+        sb.AppendLine("var tmpArr = $SrvGetSelectedServer();")
+        sb.AppendLine("alert('a');")
+        sb.AppendLine("});")
 
-        Dim ssb34 = sb.AppendLine("})")
+        sb.AppendLine("})")
 
         sb.AppendLine("if ($('#" + OpenNewWin.ClientID + "').is(':checked')) {")
         sb.AppendLine("$('.trreddialog').addClass('aspNetDisabled')")
@@ -133,34 +132,34 @@ Partial Public Class Page_Default
         sb.AppendLine("}") 'ENDE IF
         sb.AppendLine("}")
 
-        Dim ssb47 = sb.AppendLine("function $DemandHint51()")
+        sb.AppendLine("function $DemandHint51()")
 
         sb.AppendLine("{")
-        Dim ssb48 = sb.AppendLine("  $start_img();")
-        Dim ssb49 = sb.AppendLine("  $.getScript(""Plugins/Hint/Hint_51/Hint51r/Hint51_initial.js"");")
+        sb.AppendLine("  $start_img();")
+        sb.AppendLine("  $.getScript(""Plugins/Hint/Hint_51/Hint51r/Hint51_initial.js"");")
         sb.AppendLine("}")
 
-        Dim ssb50 = sb.AppendLine("function $RegisterOnResize()")
+        sb.AppendLine("function $RegisterOnResize()")
         sb.AppendLine("{")
-        Dim ssb51 = sb.AppendLine("  $(window).resize( function()")
+        sb.AppendLine("  $(window).resize( function()")
         sb.AppendLine("      { ")
-        Dim ssb52 = sb.AppendLine("  var txtctrllen = $('#txtctrl_0').text().length;")
-        Dim ssb53 = sb.AppendLine("  var txtctrl12len = $('#txtctrl_12').text().length;")
+        sb.AppendLine("  var txtctrllen = $('#txtctrl_0').text().length;")
+        sb.AppendLine("  var txtctrl12len = $('#txtctrl_12').text().length;")
 
         ' When the name or the txtctrl_12 text is longer than 40 characters, the details button
         ' grows from 7em to 10em.
-        Dim ssb54 = sb.AppendLine("  if (txtctrllen > 40 || txtctrl12len > 40)")
-        Dim ssb55 = sb.AppendLine("    {")
-        Dim ssb56 = sb.AppendLine("       $('#btn_s_details').css('width', '10em');")
-        Dim ssb57 = sb.AppendLine("       $('#btn_s_details').css('height', '10em');")
+        sb.AppendLine("  if (txtctrllen > 40 || txtctrl12len > 40)")
+        sb.AppendLine("    {")
+        sb.AppendLine("       $('#btn_s_details').css('width', '10em');")
+        sb.AppendLine("       $('#btn_s_details').css('height', '10em');")
 
-        Dim ssb58 = sb.AppendLine("      }")
-        Dim ssb59 = sb.AppendLine("     else")
-        Dim ssb60 = sb.AppendLine("         {")
-        Dim ssb61 = sb.AppendLine("         $('#btn_s_details').css('width', '7em');")
-        Dim ssb62 = sb.AppendLine("         $('#btn_s_details').css('height', '7em');")
-        Dim ssb63 = sb.AppendLine("         }")
-        Dim ssb64 = sb.AppendLine("   });")
+        sb.AppendLine("      }")
+        sb.AppendLine("     else")
+        sb.AppendLine("         {")
+        sb.AppendLine("         $('#btn_s_details').css('width', '7em');")
+        sb.AppendLine("         $('#btn_s_details').css('height', '7em');")
+        sb.AppendLine("         }")
+        sb.AppendLine("   });")
 
         sb.AppendLine("};")
 
