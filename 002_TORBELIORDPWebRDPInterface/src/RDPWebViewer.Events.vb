@@ -136,7 +136,7 @@ Partial Public Class RDPWebViewer
             _Browserdata = GlobalFunc.GetBrowser(Me.Context)
         End If
 
-        Dim Action As String = TryCast(Params("a"), String)
+        Dim Action As String = Params("a")
 
         If Action Is Nothing Then
             Return

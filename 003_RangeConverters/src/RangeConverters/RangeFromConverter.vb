@@ -6,7 +6,7 @@ Namespace RangeConverters
             If TypeOf value Is String Then
                 ' Blank or whitespace-only text gives a new empty RangeFrom before the base parser
                 ' runs, so an empty editor field always produces a value.
-                If CStr(value).ToString.Trim = "" Then
+                If CStr(value).Trim = "" Then
                     Return New TORBELIO.Terminal.WebSite.RangeFrom
                 End If
             End If

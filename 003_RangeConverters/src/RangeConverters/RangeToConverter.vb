@@ -25,7 +25,7 @@ Namespace RangeConverters
 
             ' Whitespace-only text counts as blank because of the Trim, so "  " also gives a new
             ' empty RangeTo. Non-string values and non-blank text go to the base converter.
-            If TypeOf value Is String AndAlso CType(value, String).ToString.Trim = "" Then
+            If TypeOf value Is String AndAlso CType(value, String).Trim = "" Then
                 Return New RangeTo
             End If
 
