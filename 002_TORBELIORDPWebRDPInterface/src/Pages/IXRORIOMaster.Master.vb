@@ -215,7 +215,7 @@ Public Partial Class VELDATECMasterPage
                   Server_Control.ShowAccount = False
                Else
                   If UserAuth.LogonUserData IsNot Nothing Then
-                     If (CInt(UserAuth.LogonUserData.UserFlag) And 16) <> 16 Then
+                     If (CInt(UserAuth.LogonUserData.UserFlag) And Terminal.TerminalData.TerminalUser.UserFlags.DisallowPasswordChange) <> Terminal.TerminalData.TerminalUser.UserFlags.DisallowPasswordChange Then
                         Server_Control.ShowAccount = True
                      Else
                         Server_Control.ShowAccount = False
