@@ -65,8 +65,7 @@ Public NotInheritable Class IXRORIODataBinder
         ' markup.
         Dim Result As Object = EvalHighLight(container, expression, SearchText, CssClass)
         If Not Result Is Nothing AndAlso Not String.IsNullOrEmpty(TitleText) AndAlso Not String.IsNullOrEmpty(TitleKeyFormat) Then
-            Dim StringResult As String = String.Format(TitleKeyFormat, TitleText, Result.ToString)
-            Return StringResult
+            Return String.Format(TitleKeyFormat, TitleText, Result.ToString)
         End If
         Return Result
     End Function
@@ -78,8 +77,7 @@ Public NotInheritable Class IXRORIODataBinder
         If Not Result Is Nothing AndAlso Not String.IsNullOrEmpty(TitleText) AndAlso Not String.IsNullOrEmpty(TitleKeyFormat) Then
             ' TitleKeyFormat receives {0}=TitleText and {1}=value text, so "{0}: {1}" with "Name"
             ' and "Ann" gives "Name: Ann".
-            Dim StringResult As String = String.Format(TitleKeyFormat, TitleText, Result.ToString)
-            Return StringResult
+            Return String.Format(TitleKeyFormat, TitleText, Result.ToString)
         End If
         Return Result
     End Function

@@ -43,8 +43,7 @@ Public Class IXRORIORequiredFieldValidator
     End Sub
 
     Protected Overrides Function EvaluateIsValid() As Boolean
-        Dim myset As Boolean = MyBase.EvaluateIsValid()
-        Return myset
+        Return MyBase.EvaluateIsValid()
     End Function
 
     Protected Overrides Sub OnPreRender(ByVal e As System.EventArgs)
