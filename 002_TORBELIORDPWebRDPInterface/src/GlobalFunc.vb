@@ -23,10 +23,10 @@ Friend Class GlobalFunc
 
     Public Shared Function CheckForMailSQLInjection(UserInput As String) As Boolean
         Dim Idx As Integer = UserInput.IndexOf(";")
-        If Idx > 0 AndAlso Idx < UserInput.Length Then
+        If Idx >= 0 AndAlso Idx < UserInput.Length Then
             Return CheckForSQLInjection(UserInput.Replace(";", ""))
         End If
-        Return True
+        Return CheckForSQLInjection(UserInput)
     End Function
 
     ''' <summary>
@@ -80,7 +80,9 @@ Friend Class GlobalFunc
                     Using iBitmap As Drawing.Bitmap = iIcon.ToBitmap()
                         Using ICOStream As New IO.MemoryStream()
                             If IsError Then
-                                iBitmap.GetThumbnailImage(Size.Width, Size.Height, Nothing, IntPtr.Zero).Save(ICOStream, System.Drawing.Imaging.ImageFormat.Png)
+                                Using iThumb As Drawing.Image = iBitmap.GetThumbnailImage(Size.Width, Size.Height, Nothing, IntPtr.Zero)
+                                    iThumb.Save(ICOStream, System.Drawing.Imaging.ImageFormat.Png)
+                                End Using
                             Else
                                 iBitmap.Save(ICOStream, System.Drawing.Imaging.ImageFormat.Png)
                             End If
@@ -96,12 +98,13 @@ Friend Class GlobalFunc
                 End Using
             Else
                 ' Null or empty bytes give a blank 32x32 PNG, whatever Size asks for.
-                Dim ICOBase As New Drawing.Bitmap(32, 32)
+                Using ICOBase As New Drawing.Bitmap(32, 32)
                 Using iStream As New IO.MemoryStream()
                     ICOBase.Save(iStream, Drawing.Imaging.ImageFormat.Png)
                     iStream.Flush()
                     b64Icon = Convert.ToBase64String(iStream.ToArray)
                     iStream.Close()
+                End Using
                 End Using
             End If
         Catch ex As Exception
