@@ -233,7 +233,7 @@ Public Partial Class VELDATECMasterPage
             Server_Control.IsLogon = True
          End If
       Catch ex As Exception
-
+         Throw
       End Try
       Exit Sub
    End Sub
