@@ -42,7 +42,9 @@ Public Class IXRORIOPage
     Friend ReadOnly Property CurrentLogonSetupID() As Guid
         Get
             If Not _CurrentLogonSetupID.Equals(Guid.Empty) Then
-                _CurrentLogonSetupID = CurrentSession.LogonSetupID
+                If Not CurrentSession Is Nothing AndAlso Not CurrentSession.LogonSetupID.Equals(Guid.Empty) Then
+                    _CurrentLogonSetupID = CurrentSession.LogonSetupID
+                End If
                 Return _CurrentLogonSetupID
             End If
 
