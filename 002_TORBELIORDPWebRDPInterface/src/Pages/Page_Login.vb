@@ -64,6 +64,7 @@ Public Class Page_Login
                 Try
                     TermSettings.Save()
                 Catch ex As Exception
+                    Throw
 
                 End Try
             End If
@@ -185,8 +186,8 @@ Public Class Page_Login
                         TxtCtrlTxtToken.DirectText = ""
                         TxtCtrlTitle.Key = "LoginTextNoTokenWorkerTitle"
                         TxtCtrlDesc.Key = "LoginTextNoTokenWorkerDesc"
+                        TokenWebData = Nothing
                     End If
-                    TokenWebData = Nothing
                 Else
                     IsTokenSystem = False
                     TxtCtrlTitle.Key = "LoginTextNoTokenWorkerTitle"
@@ -250,7 +251,7 @@ Public Class Page_Login
 
         If Not Ok Then Exit Sub
 
-        If TxtUserName.Text.StartsWith(TermSettings.UserPrefix, StringComparison.OrdinalIgnoreCase) Then
+        If Not String.IsNullOrEmpty(TermSettings.UserPrefix) AndAlso TxtUserName.Text.StartsWith(TermSettings.UserPrefix, StringComparison.OrdinalIgnoreCase) Then
             PasswordLabel.Style.Add("display", "none")
             TxtPassword.Style.Add("display", "none")
         End If
