@@ -63,6 +63,7 @@ Public Class Page_SendPass
             sb.AppendLine("    return false;")
             sb.AppendLine("}")
 
+            sb.AppendLine("return true;")
             sb.AppendLine("}")
             sb.AppendLine("function cl(){ ")
 
