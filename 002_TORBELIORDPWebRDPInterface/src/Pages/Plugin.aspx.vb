@@ -95,6 +95,7 @@ Public Class Page_Plugin
                     Response.Redirect("~/default.aspx", True)
                 End If
             Catch ex As Exception
+                Throw
             End Try
 
 
@@ -126,6 +127,10 @@ Public Class Page_Plugin
             End Try
         End If
 
+        LoadData()
+    End Sub
+
+    Private Sub Page_LoadPostBack(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.LoadPostBack
         LoadData()
     End Sub
 
