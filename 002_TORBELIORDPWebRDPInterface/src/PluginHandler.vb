@@ -38,9 +38,9 @@ Class PluginHandler
             Dim dllFiles As String() = IO.Directory.GetFiles(_PlugInPath, "*.dll")
             For Each dll_name In dllFiles
                 Try
-                    ' Matches "Core" anywhere in the full path, case-sensitive; Exit Try skips to
+                    ' Matches "Core" anywhere in the file name, case-sensitive; Exit Try skips to
                     ' the next file.
-                    While dll_name.Contains("Core") 'Das AccessCore Plugin enthaellt z.B. nur Linux / Windows Konfiguration'
+                    While IO.Path.GetFileName(dll_name).Contains("Core") 'Das AccessCore Plugin enthaellt z.B. nur Linux / Windows Konfiguration'
                         Exit Try
                     End While
                     ' Loading from bytes leaves the file unlocked on disk.
