@@ -969,7 +969,7 @@ Public Class RDPDropdownMenu
             SB.AppendLine("")
             SB.AppendLine("")
             If String.IsNullOrEmpty(RemoteViewerName) = False Then
-                SB.AppendLine(vbTab & "$("".hServerName"").append(""<a>&nbsp&nbsp&nbsp(" & HttpUtility.JavaScriptStringEncode(HttpUtility.HtmlEncode(RemoteViewerName)) & "")
+                SB.AppendLine(vbTab & "$("".hServerName"").append(""<a>&nbsp&nbsp&nbsp(" & HttpUtility.JavaScriptStringEncode(HttpUtility.HtmlEncode(RemoteViewerName)) & ")</a>"");")
             End If
             SB.AppendLine("")
             SB.AppendLine("")
