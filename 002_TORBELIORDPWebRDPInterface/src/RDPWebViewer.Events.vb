@@ -9,10 +9,6 @@ Partial Public Class RDPWebViewer
     Implements ICallbackEventHandler
 
     Private Sub RDPWebViewer_Init(sender As Object, e As EventArgs) Handles Me.Init
-        If Page.IsPostBack Then
-            Return
-        End If
-
         _Browserdata = GlobalFunc.GetBrowser(Me.Context)
         Me.IsMobile = _Browserdata.IsMobile
 
@@ -69,7 +65,8 @@ Partial Public Class RDPWebViewer
     End Property
 
     Private Sub RDPWebViewer_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        If Page.IsPostBack Then
+        ' A callback renders no page, so the script is only registered for full requests.
+        If Page.IsCallback Then
             Return
         End If
 
@@ -130,8 +127,7 @@ Partial Public Class RDPWebViewer
         ' a="sc", but "a=sc&value=true" gives param="a=sc" and no "a".
         Dim Params As Collections.Specialized.NameValueCollection = HttpUtility.ParseQueryString("param=" & eventArgument)
 
-        ' Init returns early on postbacks, and callbacks count as postbacks, so the browser
-        ' data has to be read again here.
+        ' Init normally sets the browser data; it is read again here if it is missing.
         If _Browserdata Is Nothing Then
             _Browserdata = GlobalFunc.GetBrowser(Me.Context)
         End If
@@ -296,6 +292,7 @@ Public Class RDPWebWaiter
         End If
 
         writer.Write(HtmlTextWriter.TagRightChar)
+        writer.WriteEncodedText(ButtonText)
 
         writer.WriteEndTag("button")
         writer.WriteEndTag("p")
@@ -304,7 +301,7 @@ Public Class RDPWebWaiter
 
         writer.WriteBeginTag("div")
         writer.WriteAttribute("id", "blocker_" & Me.UniqueID)
-        writer.WriteAttribute("style", "blocker_")
+        writer.WriteAttribute("class", "blocker_")
         writer.Write(HtmlTextWriter.TagRightChar)
         writer.WriteEndTag("div")
     End Sub
@@ -371,7 +368,7 @@ Public Class RDPWebWaiter
     ''' example, id "x:y" is written as '#base_x\\:y' and jQuery receives #base_x\:y.
     ''' </summary>
     Private Function JqueryEscape(Text As String) As String
-        Return Text.Replace(":", "\\:")
+        Return Text.Replace(":", "\\:").Replace("$", "\\$")
     End Function
 
 End Class
