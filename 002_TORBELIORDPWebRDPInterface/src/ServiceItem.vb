@@ -450,7 +450,7 @@ Partial Friend Class ServiceItem
                     ' server sees the same hold. For example, T = 500 with 200 ms elapsed
                     ' sleeps 300 ms. A remainder of 10000 ms or more is not waited for.
                     If T > 0 Then
-                        Dim Diff As Int32 = CInt(Date.Now.Subtract(_MouseDowntimer).TotalMilliseconds)
+                        Dim Diff As Int32 = CInt(Math.Min(Date.Now.Subtract(_MouseDowntimer).TotalMilliseconds, Int32.MaxValue))
                         If Diff < T Then
                             If T - Diff < 10000 Then
                                 System.Threading.Thread.Sleep(T - Diff)
@@ -562,7 +562,7 @@ Partial Friend Class ServiceItem
                                     Dim sArgs As String = _AccessData.StartProgramArgs
                                     sArgs = CStr(UserDataArgsTokenizer.SetArgsData(sArgs, AUser))
                                     sArgs = sArgs.Replace(UserDataArgsTokenizerSAAS.cSaaSIDInCall, _AccessData.ID.ToString)
-                                    _RDP.Settings.Shell = sExe & Chr(34) & sArgs
+                                    _RDP.Settings.Shell = sExe & Chr(32) & sArgs
                                 Else
                                     _RDP.Settings.Shell = sExe
                                 End If
