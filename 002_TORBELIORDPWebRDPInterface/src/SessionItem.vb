@@ -54,12 +54,16 @@ Friend Class SessionItem
     End Function
 
     Public Function Contains(ByVal ServiceID As Guid) As Boolean
-        Return _RDPServiceItems.ContainsKey(ServiceID)
+        SyncLock (_RDPServiceItems)
+            Return _RDPServiceItems.ContainsKey(ServiceID)
+        End SyncLock
     End Function
     Public Function GetByServiceID(ByVal ServiceID As Guid) As Object
-        If _RDPServiceItems.ContainsKey(ServiceID) Then
-            Return _RDPServiceItems(ServiceID)
-        End If
+        SyncLock (_RDPServiceItems)
+            If _RDPServiceItems.ContainsKey(ServiceID) Then
+                Return _RDPServiceItems(ServiceID)
+            End If
+        End SyncLock
         Return Nothing
     End Function
     Public Function RemoveByServiceID(ByVal ServiceID As Guid) As Boolean
@@ -87,7 +91,6 @@ Friend Class SessionItem
                         Return tmp
                     End If
                 Next
-            End SyncLock
 
             Dim tmpServiceItem As New ServiceItem
             With tmpServiceItem
@@ -103,6 +106,7 @@ Friend Class SessionItem
             End With
             _RDPServiceItems.Add(tmpServiceItem.ServiceID, tmpServiceItem)
             Return tmpServiceItem
+            End SyncLock
 
         End If
         Return Nothing
@@ -119,7 +123,6 @@ Friend Class SessionItem
                         Return tmp
                     End If
                 Next
-            End SyncLock
 
             Dim tmpServiceItem As New PluginItem
 
@@ -130,6 +133,7 @@ Friend Class SessionItem
             _RDPServiceItems.Add(tmpServiceItem.ServiceID, tmpServiceItem)
 
             Return tmpServiceItem
+            End SyncLock
         End If
         Return Nothing
     End Function
