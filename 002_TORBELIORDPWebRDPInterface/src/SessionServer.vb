@@ -32,9 +32,11 @@ Friend Class SessionServer
         Dim tmp As Guid = Guid.Empty
         Do
             tmp = Guid.NewGuid
-            If _SessionList.ContainsKey(tmp.ToString("N")) = True Then
-                Continue Do
-            End If
+            SyncLock (_SessionList)
+                If _SessionList.ContainsKey(tmp.ToString("N")) = True Then
+                    Continue Do
+                End If
+            End SyncLock
             Exit Do
         Loop
         Return tmp
@@ -114,7 +116,9 @@ Friend Class SessionServer
 
     Public Shared Function Contains(ByVal ASPSessionID As String) As Boolean
         If String.IsNullOrEmpty(ASPSessionID) = False Then
-            Return _SessionList.ContainsKey(ASPSessionID)
+            SyncLock (_SessionList)
+                Return _SessionList.ContainsKey(ASPSessionID)
+            End SyncLock
         Else
             Return False
         End If
@@ -122,11 +126,13 @@ Friend Class SessionServer
 
     Public Shared Function GetItem(ByVal NewASPSessionID As String) As SessionItem
         If String.IsNullOrEmpty(NewASPSessionID) = False Then
-            If _SessionList.ContainsKey(NewASPSessionID) = True Then
-                ' Reading a session counts as activity and keeps it from the idle sweep.
-                _SessionList(NewASPSessionID).LastAccess = Date.Now
-                Return _SessionList(NewASPSessionID)
-            End If
+            SyncLock (_SessionList)
+                If _SessionList.ContainsKey(NewASPSessionID) = True Then
+                    ' Reading a session counts as activity and keeps it from the idle sweep.
+                    _SessionList(NewASPSessionID).LastAccess = Date.Now
+                    Return _SessionList(NewASPSessionID)
+                End If
+            End SyncLock
         End If
         Return Nothing
 
