@@ -55,8 +55,8 @@ Friend Class UserDataArgsTokenizer
 
             End Select
             TermLine = UDT.GetResult
-            ' Scanning resumes at tokenpos, which still marks the start of the inserted value,
-            ' so that value is scanned again.
+            ' Scanning resumes at tokenpos, which now marks the end of the inserted value,
+            ' so that value is not scanned again.
             token = UDT.MoveToNext
 
         End While
@@ -78,6 +78,7 @@ Friend Class UserDataArgsTokenizer
         If Not String.IsNullOrEmpty(currenttoken) Then
             stringbuffer = stringbuffer.Remove(tokenpos, currenttoken.Length)
             stringbuffer = stringbuffer.Insert(tokenpos, ReplaceText)
+            tokenpos += ReplaceText.Length
             Return True
 
         End If
