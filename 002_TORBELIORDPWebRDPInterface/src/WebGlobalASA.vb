@@ -203,7 +203,8 @@ Public Class WebGlobalASA
             Dim Culture As String = ""
             ' The parent culture, e.g. "de-DE" to "de", selects error/error_de.aspx.
             ' error/error.aspx is used when no such file exists.
-            If Thread.CurrentThread.CurrentCulture.Parent IsNot Nothing Then
+            If Thread.CurrentThread.CurrentUICulture.Parent IsNot Nothing AndAlso
+                Not String.IsNullOrEmpty(Thread.CurrentThread.CurrentUICulture.Parent.Name) Then
                 Culture = Thread.CurrentThread.CurrentUICulture.Parent.Name
             Else
                 Culture = Thread.CurrentThread.CurrentUICulture.Name
@@ -217,9 +218,9 @@ Public Class WebGlobalASA
 
                 Dim Text As String = IO.File.ReadAllText(DefaultFilePath)
 
-                If Not exc Is Nothing AndAlso Not String.IsNullOrEmpty(exc.Message) Then
-                    ' The full exception text, stack trace included, is HTML-encoded before it
-                    ' goes into the page.
+                If Request.IsLocal AndAlso Not exc Is Nothing AndAlso Not String.IsNullOrEmpty(exc.Message) Then
+                    ' For local requests only, the full exception text, stack trace included, is
+                    ' HTML-encoded before it goes into the page.
                     Text = Text.Replace("[ERROR]", HttpUtility.HtmlEncode(exc.ToString()))
                 Else
                     Text = Text.Replace("[ERROR]", "No detail message")
