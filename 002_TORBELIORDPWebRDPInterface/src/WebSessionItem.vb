@@ -49,9 +49,9 @@ Friend Class WebSessionItem
                     End If
                 Else
                     Dim q As Double = 0.0R
-                    ' An entry whose weight does not parse is skipped entirely. The dot is
-                    ' swapped for a comma, then parsed with the thread's current culture.
-                    If Double.TryParse(chunks(1).Replace("q=", "").Replace(".", ","), q) = True Then
+                    ' An entry whose weight does not parse is skipped entirely. The weight is
+                    ' parsed with the invariant culture, so the dot is the decimal separator.
+                    If Double.TryParse(chunks(1).Replace("q=", ""), System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, q) = True Then
                         If ordered.ContainsKey(1 - q) = False Then
                             ' Among entries with equal weight, the earlier one wins.
                             ordered.Add(1 - q, chunks(0))
@@ -62,9 +62,13 @@ Friend Class WebSessionItem
 
             For Each l In ordered.Values
                 ' A neutral name such as "en" becomes its specific culture, so it can still
-                ' match. A name the framework does not know throws CultureNotFoundException
-                ' out of this method.
-                Dim ci As System.Globalization.CultureInfo = System.Globalization.CultureInfo.CreateSpecificCulture(l)
+                ' match. A name the framework does not know is passed over.
+                Dim ci As System.Globalization.CultureInfo = Nothing
+                Try
+                    ci = System.Globalization.CultureInfo.CreateSpecificCulture(l)
+                Catch ex As System.Globalization.CultureNotFoundException
+                    ci = Nothing
+                End Try
                 If ci IsNot Nothing Then
                     Dim t = ci.LCID
                     ' Only these two LCIDs are accepted. Any other language is passed over and
