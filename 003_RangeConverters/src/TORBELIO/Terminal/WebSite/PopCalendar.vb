@@ -243,8 +243,8 @@ Namespace TORBELIO.Terminal.WebSite
                         ''
                         ''-- Agregamos el OnBlur
                         ''
-                        If (Not (m_strMarkText.Trim = "")) Then
-                            objScriptCodeTextBox.Attributes.Add("onblur", m_strMarkText.Replace("'", "\'"))
+                        If (Not (m_strOnBlurOnInternalTextBox.Trim = "")) Then
+                            objScriptCodeTextBox.Attributes.Add("onblur", m_strOnBlurOnInternalTextBox.Replace("'", "\'"))
                         End If
 
                         ''
