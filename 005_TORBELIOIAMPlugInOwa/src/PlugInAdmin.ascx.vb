@@ -210,7 +210,9 @@ Public Class PlugInAdmin
                     Owa.AccessID = mintAccessID
                 End If
                 Owa.UserName = _TxtUsername.Text
-                Owa.Password = _TxtPassword.Text
+                If Not String.IsNullOrEmpty(_TxtPassword.Text) OrElse Owa.Password Is Nothing Then
+                    Owa.Password = _TxtPassword.Text
+                End If
                 Owa.OwaUrl = _TxtOwaUrl.Text
                 Owa.Save(DB)
             End If
