@@ -61,6 +61,8 @@ Public Class Connection
 			abyData = ms.ToArray()
 			If abyData.Length <= 0 Then Return Nothing
 			result = New System.Drawing.Bitmap(ms)
+			' The bitmap keeps reading from its stream, so the stream stays open with it.
+			ms = Nothing
 		Catch ex As Exception
 			result = Nothing
 		Finally
