@@ -448,8 +448,8 @@ Namespace TORBELIO.Terminal.TerminalData
 
 
         ''' <summary>
-        ''' All three conditions must match. EventType is sent as its integer value and compared
-        ''' with EventLogType as stored by Save.
+        ''' All three conditions must match. EventType is converted to the matching EventTypes
+        ''' value and compared with EventLogType as stored by Save.
         ''' </summary>
         Public Shared Function GetFilterListByUserID(ByVal UserID As Integer, ByVal EventType As TraceEventType, ByVal EventID As EventIDs) As TerminalLogCollection
 
@@ -461,7 +461,7 @@ Namespace TORBELIO.Terminal.TerminalData
                 With _eh
                     .CommandText = "SELECT * FROM EventLog_V3_6_1 WHERE EventUserID=@EventUserID AND EventLogType=@EventLogType AND EventID=@EventID"
                     .Prarameter.Add("@EventUserID", UserID)
-                    .Prarameter.Add("@EventLogType", CType(EventType, Integer))
+                    .Prarameter.Add("@EventLogType", CType(ToEventType(EventType), Integer))
                     .Prarameter.Add("@EventID", CType(EventID, Integer))
                     Debug.WriteLine(.CommandText)
                     _dt = .ExecuteReader
@@ -485,8 +485,8 @@ Namespace TORBELIO.Terminal.TerminalData
         End Function
 
         ''' <summary>
-        ''' All three conditions must match. EventType is sent as its integer value and compared
-        ''' with EventLogType as stored by Save.
+        ''' All three conditions must match. EventType is converted to the matching EventTypes
+        ''' value and compared with EventLogType as stored by Save.
         ''' </summary>
         Public Shared Function GetFilterListByServerID(ByVal ServerID As Integer, ByVal EventType As TraceEventType, ByVal EventID As EventIDs) As TerminalLogCollection
 
@@ -498,7 +498,7 @@ Namespace TORBELIO.Terminal.TerminalData
                 With _eh
                     .CommandText = "SELECT * FROM EventLog_V3_6_1 WHERE ServerID=@ServerID AND EventLogType=@EventLogType AND EventID=@EventID"
                     .Prarameter.Add("@ServerID", ServerID)
-                    .Prarameter.Add("@EventLogType", CType(EventType, Integer))
+                    .Prarameter.Add("@EventLogType", CType(ToEventType(EventType), Integer))
                     .Prarameter.Add("@EventID", CType(EventID, Integer))
                     Debug.WriteLine(.CommandText)
                     _dt = .ExecuteReader
@@ -521,6 +521,23 @@ Namespace TORBELIO.Terminal.TerminalData
 
         End Function
 
+
+        Private Shared Function ToEventType(ByVal value As TraceEventType) As EventTypes
+            Select Case value
+                Case TraceEventType.Critical
+                    Return EventTypes.Critical
+                Case TraceEventType.Error
+                    Return EventTypes.Error
+                Case TraceEventType.Warning
+                    Return EventTypes.Warning
+                Case TraceEventType.Information
+                    Return EventTypes.Information
+                Case TraceEventType.Verbose
+                    Return EventTypes.Verbose
+                Case Else
+                    Return EventTypes.None
+            End Select
+        End Function
 
         Public Shared Function GetListByUserID(ByVal SUserID As Integer) As TerminalLogCollection
 
