@@ -6,10 +6,12 @@ Imports System.Web
 Public Class SR
 
     ''' <summary>
-    ''' One value is shared by all threads and requests. It starts as the culture of the thread that
-    ''' first uses this class.
+    ''' One value per web request, or per thread outside a request. When unset, the current
+    ''' thread's CurrentUICulture is used.
     ''' </summary>
-    Private Shared resourceCulture As CultureInfo = CultureInfo.CurrentCulture
+    <ThreadStatic()> Private Shared resourceCulture As CultureInfo
+
+    Private Const CultureItemKey As String = "SR.resourceCulture"
 
     ''' <summary>
     '''   Overrides the current thread's CurrentUICulture property for all
@@ -17,16 +19,23 @@ Public Class SR
     ''' </summary>
     Public Shared Property Culture() As CultureInfo
         Get
-            Return resourceCulture
+            Dim ctx As HttpContext = HttpContext.Current
+            Dim c As CultureInfo = If(ctx IsNot Nothing, TryCast(ctx.Items(CultureItemKey), CultureInfo), resourceCulture)
+            Return If(c, CultureInfo.CurrentUICulture)
         End Get
         Set(ByVal value As CultureInfo)
-            resourceCulture = value
+            Dim ctx As HttpContext = HttpContext.Current
+            If ctx IsNot Nothing Then
+                ctx.Items(CultureItemKey) = value
+            Else
+                resourceCulture = value
+            End If
         End Set
     End Property
 
     Public Shared Function GetString(ByVal Key As String) As String
         Try
-            Return My.Resources.ResData.ResourceManager.GetString(Key, resourceCulture)
+            Return My.Resources.ResData.ResourceManager.GetString(Key, Culture)
         Catch ex As Exception
             Return "Error Key:" & Key
         End Try
@@ -58,7 +67,7 @@ Public Class SR
             ' Single quotes are escaped before double quotes are replaced, so the quotes added
             ' around String.fromCharCode(34) still end the literal. The result only fits inside a
             ' single-quoted script literal.
-            Return s.Replace("'", "\'").Replace(vbLf, "\n").Replace("""", "' + String.fromCharCode(34) + '").Replace(vbCr, "")
+            Return s.Replace("\", "\\").Replace("'", "\'").Replace(vbLf, "\n").Replace("""", "' + String.fromCharCode(34) + '").Replace(vbCr, "")
         End If
         Return ""
     End Function
