@@ -287,6 +287,8 @@ Public Class Form1
                 Catch ex As Exception
                     logfile.WriteLine("[" & DateTime.Now.ToString() & "] !!!ERROR: " & ex.ToString())
                     Return False
+                Finally
+                    Trace.Listeners.Remove(consoleOutput)
                 End Try
             End Using
         End If
