@@ -48,7 +48,7 @@ Public Class IXRORIOCustomValidator
         ' styling.
         If Not String.IsNullOrEmpty(_CssClassDefault) Then
             Dim _Control As WebControl
-            _Control = Me.NamingContainer.FindControl(Me.ControlToValidate)
+            _Control = TryCast(Me.NamingContainer.FindControl(Me.ControlToValidate), WebControl)
             If Not _Control Is Nothing Then
                 _Control.CssClass = _CssClassDefault
                 _Control.Attributes.Remove("onChange")
@@ -67,13 +67,15 @@ Public Class IXRORIOCustomValidator
         If Not Me.IsValid AndAlso Me.Enabled AndAlso Not String.IsNullOrEmpty(_CssClassError) Then
             If Not String.IsNullOrEmpty(Me.ControlToValidate) Then
                 Dim _Control As WebControl
-                _Control = Me.NamingContainer.FindControl(Me.ControlToValidate)
+                _Control = TryCast(Me.NamingContainer.FindControl(Me.ControlToValidate), WebControl)
                 If Not _Control Is Nothing Then
                     Dim oldclass As String = _Control.CssClass
                     _Control.CssClass = _CssClassError
                     ' The browser restores the class the control had before the error class once
                     ' the user changes its value.
-                    _Control.Attributes.Add("onChange", "this.className=""" & oldclass & """;")
+                    If oldclass <> _CssClassError OrElse _Control.Attributes("onChange") Is Nothing Then
+                        _Control.Attributes.Add("onChange", "this.className=""" & oldclass & """;")
+                    End If
                     ' If ControlFocusOnInvalid is set but not found, no focus is set. If it is
                     ' empty, focus goes to the validated control.
                     If Not String.IsNullOrEmpty(_ControlFocusOnInvalid) Then _Control = Me.NamingContainer.FindControl(_ControlFocusOnInvalid)
