@@ -32,9 +32,8 @@ Public Class IXRORIORequiredFieldValidator
         ' error styling. This only runs when CssClassControlDefault is set.
         MyBase.OnLoad(e)
         If Not String.IsNullOrEmpty(CssClassControlDefault) = True Then
-            ' ControlToValidate must name a WebControl in the same naming container, or the cast
-            ' throws.
-            Dim Ctrl As WebControl = CType(NamingContainer.FindControl(ControlToValidate), WebControl)
+            ' A ControlToValidate that is no WebControl, such as a plain HTML input, is passed over.
+            Dim Ctrl As WebControl = TryCast(NamingContainer.FindControl(ControlToValidate), WebControl)
             If Ctrl Is Nothing = False Then
                 Ctrl.CssClass = CssClassControlDefault
                 Ctrl.Attributes.Remove("onChange")
@@ -49,7 +48,7 @@ Public Class IXRORIORequiredFieldValidator
     Protected Overrides Sub OnPreRender(ByVal e As System.EventArgs)
         If Not IsValid AndAlso Enabled AndAlso Not String.IsNullOrEmpty(CssClassControlError) Then
             If String.IsNullOrEmpty(ControlToValidate) = False Then
-                Dim Ctrl As WebControl = CType(NamingContainer.FindControl(ControlToValidate), WebControl)
+                Dim Ctrl As WebControl = TryCast(NamingContainer.FindControl(ControlToValidate), WebControl)
 
                 If Ctrl Is Nothing = False Then
                     ' The class in place before the error class is kept, so that the onChange
@@ -57,7 +56,9 @@ Public Class IXRORIORequiredFieldValidator
                     Dim OldValue As String = Ctrl.CssClass
                     Ctrl.CssClass = CssClassControlError
 
-                    Ctrl.Attributes.Add("onChange", "this.className=""" & OldValue & """;")
+                    If OldValue <> CssClassControlError OrElse Ctrl.Attributes("onChange") Is Nothing Then
+                        Ctrl.Attributes.Add("onChange", "this.className=""" & OldValue & """;")
+                    End If
 
                     ' When ControlFocusOnInvalid is set but not found, no control gets focus at
                     ' all. It does not fall back to the validated field.
