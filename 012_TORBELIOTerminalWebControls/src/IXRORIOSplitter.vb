@@ -88,7 +88,7 @@ Public Class IXRORIOSplitter
     Private Sub IXRORIOSplitter_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         ' The script is built once per page, keyed "JQuerySplitter". A second splitter on the same
         ' page gets no script and raises no RegisterScript.
-        If Page.ClientScript.IsClientScriptIncludeRegistered("JQuerySplitter") = False Then
+        If Page.ClientScript.IsClientScriptIncludeRegistered(Me.GetType(), "JQuerySplitter") = False Then
             Page.ClientScript.RegisterClientScriptInclude(Me.GetType(), "JQuerySplitter", _Scriptfile)
 
             Dim sb As New System.Text.StringBuilder
