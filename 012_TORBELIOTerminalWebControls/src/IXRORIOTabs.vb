@@ -167,7 +167,7 @@ Public Class IXRORIOTabs
                         ' The postback argument is "select=<index>", so the third tab sends
                         ' "select=2".
                         lnk.NavigateUrl = Page.ClientScript.GetPostBackClientHyperlink(Me, "select=" & i)
-                        lnk.Text = .Text
+                        lnk.Text = Me.Page.Server.HtmlEncode(.Text)
                         If String.IsNullOrEmpty(CssClassTabTextLink) = False Then
                             lnk.CssClass = CssClassTabTextLink
                         End If
