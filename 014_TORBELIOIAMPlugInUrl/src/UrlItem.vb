@@ -236,6 +236,7 @@ Public Class UrlItem
             IsNewDatabaseObject = False
         Catch ex As Exception
             Call PlugInInformation.WriteTraceLine("Error on UrlItem.Create: " & ex.ToString)
+            Throw
         End Try
     End Sub
 
