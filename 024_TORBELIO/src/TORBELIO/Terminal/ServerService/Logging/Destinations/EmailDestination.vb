@@ -117,7 +117,7 @@ Friend Class EmailDestination
     Public Overrides Sub SendValue(ByVal VM As ValueMessage)
         Dim Data As Dictionary(Of String, Object) = CreateDefaultData(VM)
         If Not Data Is Nothing Then
-            If VM.Value = Nothing Then
+            If VM.Value Is Nothing Then
                 Data("Message") = VM.Message
             Else
                 ' The value comes before the message, each on its own line: value 5 and message
