@@ -71,7 +71,7 @@ Public Class DirectoryEntry
         End Get
     End Property
 
-    ''' <summary>SetPassword on a user; add and Remove (a member's path) on a group.</summary>
+    ''' <summary>SetPassword on a user; add, Remove and IsMember (a member's path) on a group.</summary>
     Public Function Invoke(ByVal methodName As String, ByVal ParamArray args() As Object) As Object
         Select Case methodName.ToLowerInvariant
             Case "setpassword"
@@ -80,6 +80,8 @@ Public Class DirectoryEntry
                 If Not Properties("member").Contains(args(0)) Then Properties("member").Add(args(0))
             Case "remove"
                 Properties("member").Remove(args(0))
+            Case "ismember"
+                Return Properties("member").Contains(args(0))
             Case Else
                 Throw New NotSupportedException(methodName)
         End Select

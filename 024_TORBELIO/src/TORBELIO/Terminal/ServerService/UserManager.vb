@@ -269,6 +269,8 @@ Public Class UserManager
                         End Try
                         entIUser.Dispose()
                         entIUser = Nothing
+                        entIGroup.Dispose()
+                        entIDirectory.Dispose()
                         Return True
                     Else
                         Throw New ArgumentException("UserNotFound", "UserName")
@@ -581,6 +583,8 @@ Public Class UserManager
                                 End Try
                                 entIUser.Dispose()
                                 entIUser = Nothing
+                                entIGroup.Dispose()
+                                entIDirectory.Dispose()
                                 Return True
                             Else
                                 Throw New ArgumentException("UserNotFound", "UserName")
@@ -638,6 +642,7 @@ Public Class UserManager
                     Catch COMEx As Runtime.InteropServices.COMException
                         Select Case COMEx.ErrorCode
                             Case -2147022675
+                                entIDirectory.Dispose()
                                 Return False
                             Case Else
                                 Throw COMEx
@@ -823,9 +828,11 @@ Public Class UserManager
                         If Not entIGroup Is Nothing Then
                             If Not entIUser Is Nothing Then
                                 Dim blnMember As Boolean = _
-                                      entIGroup.Properties("member").Contains(entIUser.Properties("distinguishedName").Value)
+                                      CBool(entIGroup.Invoke("IsMember", New Object() {entIUser.Path}))
                                 entIUser.Dispose()
                                 entIUser = Nothing
+                                entIGroup.Dispose()
+                                entIDirectory.Dispose()
                                 Return blnMember
                             Else
                                 Throw New ArgumentException("UserNotFound", "UserName")
