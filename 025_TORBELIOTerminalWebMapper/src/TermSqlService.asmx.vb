@@ -49,6 +49,7 @@ Partial Public Class TermSqlService
 
             Catch ex As Exception
                 System.Diagnostics.Trace.WriteLine(":" & ex.ToString)
+                Throw
             Finally
 
             End Try
@@ -81,6 +82,7 @@ Partial Public Class TermSqlService
                 Return sql.ExecuteNonQuery
             Catch ex As Exception
                 System.Diagnostics.Trace.WriteLine(":" & ex.ToString)
+                Throw
             Finally
 
             End Try
@@ -118,6 +120,7 @@ Partial Public Class TermSqlService
 
             Catch ex As Exception
                 System.Diagnostics.Trace.WriteLine(":" & ex.ToString)
+                Throw
             Finally
 
             End Try
