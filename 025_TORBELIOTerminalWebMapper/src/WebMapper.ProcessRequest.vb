@@ -35,6 +35,7 @@ Partial Public Class WebMapper
     Try
       If (context.Request Is Nothing) Then Return
       If (context.Response Is Nothing) Then Return
+      If (context.Request.UserAgent Is Nothing) Then Return
       If context.Request.UserAgent.StartsWith("DorlelorWebClient") Then
         If context.Response IsNot Nothing Then
           Response = context.Response
@@ -95,7 +96,7 @@ Partial Public Class WebMapper
                         Case ""
                           sessionId = New Guid(row("").ToString())
                         Case ""
-                          Integer.TryParse(CStr(row("")), lcid)
+                          Integer.TryParse(CStr(row("")), requestedLcid)
                         Case ""
                           Integer.TryParse(CStr(row("")), idValue)
                       End Select
@@ -122,7 +123,7 @@ Partial Public Class WebMapper
             End Try
           End If
           If context.Request("") IsNot Nothing Then
-            requestedLcid = Convert.ToInt32(context.Request(""))
+            Integer.TryParse(context.Request(""), requestedLcid)
           End If
         End If
         clientVersion = New Version(1, 0)
