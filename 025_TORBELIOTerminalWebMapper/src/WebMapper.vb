@@ -150,6 +150,9 @@ Partial Public Class WebMapper
                 WriteDebugLog(ST(4683), ST(4816))
                 Return
             Catch ex As Exception
+                System.Diagnostics.Trace.TraceError(ex.ToString())
+                WriteDebugLog(ST(4683), ST(4761))
+                Return
             End Try
             WriteDebugLog(ST(4683), ST(4694))
         End If
@@ -194,7 +197,8 @@ Partial Public Class WebMapper
                                 Dim mpid As Guid = Guid.Empty
                                 Try
                                     Dim ok As Boolean = TerminalUserPool.UpdateLockBySessionID(New System.Guid(value))
-                                Catch
+                                Catch ex2 As Exception
+                                    System.Diagnostics.Trace.TraceError(ex2.ToString())
                                 End Try
                             End If
                         End If
@@ -251,6 +255,7 @@ Partial Public Class WebMapper
                     End If
                 End If
             Catch ex As Exception
+                System.Diagnostics.Trace.TraceError(ex.ToString())
             End Try
         End If
     End Sub
