@@ -183,7 +183,7 @@ Friend Class WebMapperLoader
         If Not RequestData Is Nothing AndAlso RequestData.Rows.Count > 0 AndAlso Not String.IsNullOrEmpty(Key) Then
             Dim FoundRows As DataRow() = RequestData.Select("Key='" & Key & "'")
             If Not FoundRows Is Nothing AndAlso FoundRows.Length > 0 Then
-                If String.IsNullOrEmpty(CStr(FoundRows(0).Item("Type"))) Then Return FoundRows(0).Item("Value")
+                If IsDBNull(FoundRows(0).Item("Type")) OrElse String.IsNullOrEmpty(CStr(FoundRows(0).Item("Type"))) Then Return FoundRows(0).Item("Value")
                 Select Case FoundRows(0).Item("Type")
                     Case "bool", "Boolean"
                         Dim Ret As Boolean = CBool(DefaultValue)
