@@ -254,6 +254,7 @@ Friend Class UserDataArgsTokenizer
             stringbuffer = stringbuffer.Remove(tokenpos, currenttoken.Length)
             ' Now insert the replacement, and update the position.
             stringbuffer = stringbuffer.Insert(tokenpos, ReplaceText)
+            tokenpos += ReplaceText.Length
             Return True
         Else
             Return False
