@@ -230,10 +230,11 @@ Public Class OwaItem
                 End If
             End If
             ' Reached only without an exception. A failed insert leaves the flag True, so the next
-            ' Save inserts again. Errors are logged, not thrown.
+            ' Save inserts again. Errors are logged, then thrown.
             Me.IsNewDatabaseObject = False
         Catch ex As Exception
             PlugInInformation.ConsoleOutput("OwaItem.Create : " & ex.ToString)
+            Throw
         End Try
     End Sub
 
