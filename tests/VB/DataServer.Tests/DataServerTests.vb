@@ -68,9 +68,12 @@ Public Class DataServerTests
         Dim log As New TerminalLog()
         log.UserID = 42
         log.Message = "hello"
+        log.EventType = TerminalLog.EventTypes.Warning
+        log.EventID = TerminalLog.EventIDs.UserAdd
         log.Save()
         Assert.Equal("hello", TerminalLog.Create(log.LogID).Message)
         Assert.Equal(1, TerminalLog.GetListByUserID(42).Count)
+        Assert.Equal(1, TerminalLog.GetFilterListByUserID(42, Diagnostics.TraceEventType.Warning, TerminalLog.EventIDs.UserAdd).Count)
     End Sub
 
     <Fact>

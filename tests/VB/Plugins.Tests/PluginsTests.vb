@@ -97,6 +97,11 @@ Public Class PluginsTests
         Dim loaded As PlugInAdminControl = Admin(PlugInHost.OwaInfo, 21, 1033)
         Assert.True(loaded.LoadData())
         Assert.Equal({"anna", "pw", "https://127.0.0.1/owa/"}, {Box(loaded, "txt_Admin_Username").Text, Box(loaded, "txt_Admin_Password").Text, Box(loaded, "txt_Admin_OwaUrl").Text})
+        ' A password box posts back empty, so a save without retyping keeps the stored password.
+        Box(loaded, "txt_Admin_Username").Text = "anne"
+        Box(loaded, "txt_Admin_Password").Text = ""
+        Assert.True(loaded.SaveData())
+        Assert.Equal("pw", TORBELIO.IAM.PlugInOwa.OwaItem.CreateByAccessID(_Host.Handler, 21).Password)
     End Sub
 
     Private Const Url As String = "http://127.0.0.1/a?x=1&y=""<b>"""

@@ -100,6 +100,7 @@ Public Class PortalTests
         Dim user As TerminalUser = PortalHost.NewUser("hans", "secret")
         PortalHost.NewRequest("passwordforgot.aspx")
         Dim page As New Page_SendPass()
+        Assert.False(GlobalFunc.CheckForMailSQLInjection("hans@example.org"))
         Assert.True(CBool(GetType(Page_SendPass).GetMethod("SendInternalPasswordMail", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(page, {user})))
         Dim mail = _Host.Sink.Mails.Find(Function(m) m.Recipients.Contains("hans@example.org"))
         Assert.NotNull(mail)
