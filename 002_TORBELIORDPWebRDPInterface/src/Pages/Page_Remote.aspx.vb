@@ -153,12 +153,12 @@ Public Class Page_Remote
                 Me.UserAuth.Waittoken = CurrentSession.WaitForToken
                 If Not Me.UserAuth.IsLogOn() Then
                     ' Response.Redirect with True ends the request by aborting the thread. The
-                    ' empty Catch below does not stop it, because ThreadAbortException is raised
+                    ' Catch below does not stop it, because ThreadAbortException is raised
                     ' again when the Catch block ends.
                     Me.Response.Redirect("~/login.aspx", True)
                 End If
             Catch ex As Exception
-
+                Throw
             End Try
         Else
             Throw New Exception("No HTTP context available.")
