@@ -135,7 +135,8 @@ Public Class Page_Account
                 Me.TxtValueUser.Text = Me.MasterPage.UserAuth.LogonUserData.NumberUser
                 ' Numbers starting with UserPrefix get no password panel and the NoLocal text. The
                 ' comparison is culture-invariant, so the prefix must match exactly as configured.
-                If Me.MasterPage.UserAuth.LogonUserData.NumberUser.StartsWith(Me.TermSettings.UserPrefix, StringComparison.InvariantCulture) Then
+                ' An empty prefix matches no number.
+                If Not String.IsNullOrEmpty(Me.TermSettings.UserPrefix) AndAlso Me.MasterPage.UserAuth.LogonUserData.NumberUser.StartsWith(Me.TermSettings.UserPrefix, StringComparison.InvariantCulture) Then
                     Me.passpanel.Visible = False
                     Me.TxtCtrlDesc.Key = "Account_Desc_NoLocal"
                 Else
