@@ -57,9 +57,7 @@ Public Class IXRORIOCustomValidator
     End Sub
 
     Protected Overrides Function EvaluateIsValid() As Boolean
-        Dim Result As Boolean = MyBase.EvaluateIsValid()
-
-        Return Result
+        Return MyBase.EvaluateIsValid()
     End Function
 
     Protected Overrides Sub OnPreRender(ByVal e As System.EventArgs)
