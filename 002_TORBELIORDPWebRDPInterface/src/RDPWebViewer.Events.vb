@@ -366,6 +366,7 @@ Public Class RDPWebWaiter
     ''' <summary>
     ''' The VB literal "\\:" is two backslashes, which the JavaScript string turns into one. For
     ''' example, id "x:y" is written as '#base_x\\:y' and jQuery receives #base_x\:y.
+    ''' The "$" between naming containers in a UniqueID is escaped the same way.
     ''' </summary>
     Private Function JqueryEscape(Text As String) As String
         Return Text.Replace(":", "\\:").Replace("$", "\\$")
