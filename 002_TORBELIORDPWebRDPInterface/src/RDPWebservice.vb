@@ -22,8 +22,8 @@ Public Class RDPWebService
     Friend Shared Key_Mapper As KeyMapper
     Private _currentSession As IWebSessionItem
     ''' <summary>
-    ''' Fetched lazily and cached. Commands that replace or remove the session set the field back to
-    ''' Nothing, so the next read fetches it again.
+    ''' Fetched lazily and cached for one request. ProcessRequest and the commands that replace or
+    ''' remove the session set the field back to Nothing, so the next read fetches it again.
     ''' </summary>
     Friend ReadOnly Property CurrentSession() As IWebSessionItem
         Get
@@ -71,6 +71,7 @@ Public Class RDPWebService
 #Region " Handler Function "
     Public Sub ProcessRequest(ByVal context As System.Web.HttpContext) Implements System.Web.IHttpHandler.ProcessRequest
         Dim jresultobjekt As JObject = Nothing
+        _currentSession = Nothing
         If Not context Is Nothing Then
             If Not context.Request Is Nothing Then
 
@@ -299,12 +300,12 @@ Public Class RDPWebService
     End Sub
 
     ''' <summary>
-    ''' This acts only when the internal ID is set and still known to SessionServer. The ASP.NET key
+    ''' This acts only when there is a session whose internal ID is set and still known to SessionServer. The ASP.NET key
     ''' is removed before the server session. Errors are swallowed so the response can still be
     ''' written.
     ''' </summary>
     Private Sub DeleteCurrentSession()
-        If Not String.IsNullOrEmpty(CurrentSession.InternalSessionID) AndAlso SessionServer.Contains(CurrentSession.InternalSessionID) Then
+        If CurrentSession IsNot Nothing AndAlso Not String.IsNullOrEmpty(CurrentSession.InternalSessionID) AndAlso SessionServer.Contains(CurrentSession.InternalSessionID) Then
             Try
                 System.Web.HttpContext.Current.Session.Remove(ProtectedStrings.GetText(106110))
                 SessionServer.DeleteSession(CurrentSession.InternalSessionID)
