@@ -128,7 +128,7 @@ Public Class ServerControl
 			writer.Write(">")
 
 			writer.WriteBeginTag(A.HtmlTagNameControlAnchor)
-			writer.WriteAttribute(A.HtmlAttrNameHRef, A.HtmlHrefNextPage)
+			writer.WriteAttribute(A.HtmlAttrNameHRef, A.HtmlHrefPrevPage)
 			writer.WriteAttribute(A.HtmlAttrNameTitle, SR.GetString(A.SrKeyB_PrevPage))
 			writer.Write(">")
 			writer.WriteEndTag(A.HtmlTagNameControlAnchor)
@@ -140,7 +140,7 @@ Public Class ServerControl
 			writer.Write(">")
 
 			writer.WriteBeginTag(A.HtmlTagNameControlAnchor)
-			writer.WriteAttribute(A.HtmlAttrNameHRef, A.HtmlHrefPrevPage)
+			writer.WriteAttribute(A.HtmlAttrNameHRef, A.HtmlHrefNextPage)
 			writer.WriteAttribute(A.HtmlAttrNameTitle, SR.GetString(A.SrKeyB_NextPage))
 			writer.Write(">")
 			writer.WriteEndTag(A.HtmlTagNameControlAnchor)

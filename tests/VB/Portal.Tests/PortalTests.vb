@@ -151,6 +151,17 @@ Public Class PortalTests
         Assert.Equal(6, panel.Controls.Count)
     End Sub
     <Fact>
+    Public Sub NavigatorArrowsLeadBackAndForward()
+        Dim page As New UI.Page() With {.EnableEventValidation = False}
+        GetType(UI.Page).GetField("_request", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(page, PortalHost.NewRequest("page_help.aspx").Request)
+        Dim html As New StringWriter()
+        Call New ServerControl With {.ShowArrows = True, .ShowServer = False, .ShowHelp = False, .ShowSupport = False, .ShowAccount = False, .Page = page}.RenderControl(New UI.HtmlTextWriter(html))
+        Dim arrows As String() = html.ToString().Split({"class=""arrownext"""}, StringSplitOptions.None)
+        Assert.Contains("history.back()", arrows(0))
+        Assert.Contains("history.forward()", arrows(1))
+    End Sub
+
+    <Fact>
     Public Sub ErrorPageShowsTheErrorOfARequest()
         Dim output As New StringWriter()
         Dim context As New HttpContext(New Hosting.SimpleWorkerRequest("default.aspx", "", output))
