@@ -836,7 +836,7 @@ Public Class TerminalAllowServerUser
              "@AppCreatePath2, @AppCreatePath1, @AppFlags, @DescriptSource, @DescriptShort, " & _
              "@Description, @PlugInClass, @TemplateFlag, @TemplateName, @TemplateUseID, " & _
              "@HtmlStarterTemplate, @BaseColor, @OrderNr, @AllowedDrives, @AllowedPrinters, " & _
-             "@MessageBoxTemplate, @ClientScriptTemplate)SELECT @@IDENTITY AS 'Identity'"
+             "@MessageBoxTemplate, @ClientScriptTemplate)SELECT * FROM TerminalAllowServerUser WHERE ID = SCOPE_IDENTITY()"
       Else
         DBData.Prarameter.Add("@ID", ID)
         DBData.CommandText = "UPDATE TerminalAllowServerUser SET UserID= @UserID, ServerID = @ServerID, " & _
