@@ -205,11 +205,11 @@ Public Class IXRORIOPicturePanel
         End Set
     End Property
 
-    Public Property UploadPath() As Boolean
+    Public Property UploadPath() As String
         Get
             Return _UploadPath
         End Get
-        Set(ByVal Value As Boolean)
+        Set(ByVal Value As String)
             _UploadPath = Value
         End Set
     End Property

@@ -191,7 +191,8 @@ Public Class ControlsTests
 
     <Fact>
     Public Sub PicturePanelListsPicturesWithIdAndName()
-        Dim panel = Hosted(New PicturePanel() With {.ID = "Pictures", .DataIdField = "Id", .DataNameField = "Name"})
+        Dim panel = Hosted(New PicturePanel() With {.ID = "Pictures", .DataIdField = "Id", .DataNameField = "Name", .UploadPath = "/srv/pictures"})
+        Assert.Equal("/srv/pictures", panel.UploadPath)
         panel.Init()
         Dim id = Guid.NewGuid()
         panel.DataSource = {New Picture With {.Id = id, .Name = "Sea"}, New Picture With {.Id = Guid.Empty, .Name = "None"}, New Picture With {.Id = Guid.NewGuid()}}
