@@ -559,11 +559,11 @@ Public Class UserAuth
 								Case TerminalUser.LogonReturns.OK
 							End Select
 						End If
-					End If
-				Else
+					Else
 					LogonDeniedText = SR.GetString("ALogin_LoginFailed_Info1")
 					LogonDeniedCode = 2
 					Return False
+					End If
 				End If
 
 				If (CurrentUser.UserFlag And TerminalUser.UserFlags.UserNoCredentials) = TerminalUser.UserFlags.UserNoCredentials AndAlso (DisallowPasswordChange = True OrElse (CurrentUser.UserFlag And TerminalUser.UserFlags.DisallowPasswordChange) = TerminalUser.UserFlags.DisallowPasswordChange) Then
