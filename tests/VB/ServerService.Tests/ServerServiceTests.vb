@@ -135,6 +135,9 @@ Public Class ServerServiceTests
         Dim exe As String = GetType(FormDebug).Assembly.Location
         Dim app As New TerminalAppsBase With {.ServerID = NewServer(), .AppExecutePath = exe, .AppName = "probe", .AppFlag = TerminalAppsBase.AppFlags.RemoteApp}
         app.Save()
+        app.AppImageStore = New Drawing.Bitmap(2, 2)
+        TerminalAppsBase.Create(app.ID).AppIconStore = Drawing.SystemIcons.Application
+        Assert.NotNull(TerminalAppsBase.Create(app.ID).AppImageStore)
         Registry.LocalMachine.CreateSubKey(AllowList).Close()
         Dim entry As String = AllowList & "\Applications\" & Path.GetFileNameWithoutExtension(exe)
 

@@ -429,9 +429,10 @@ Public Class TerminalAppsBase
         End Get
         Set(ByVal Value As System.Drawing.Icon)
             ' Only a reference comparison. Assigning the same object writes nothing, while any
-            ' other value is written to the database immediately, together with whatever image
-            ' this instance currently caches.
+            ' other value is written to the database immediately, together with the image, which
+            ' is read first if this instance has not cached it yet.
             If Value Is mAppIconStore Then Exit Property
+            If mAppImageStore Is Nothing Then GetImages()
             mAppIconStore = Value
             SaveImages()
         End Set
@@ -456,8 +457,9 @@ Public Class TerminalAppsBase
             Return mAppImageStore
         End Get
         Set(ByVal Value As System.Drawing.Bitmap)
-            ' Same rule as AppIconStore. The cached icon is written along with the new image.
+            ' Same rule as AppIconStore. The icon is written along with the new image.
             If Value Is mAppImageStore Then Exit Property
+            If mAppIconStore Is Nothing Then GetImages()
             mAppImageStore = Value
             SaveImages()
         End Set
