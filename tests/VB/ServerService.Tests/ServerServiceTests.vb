@@ -147,6 +147,11 @@ Public Class ServerServiceTests
         app.Save()
         Call New AppDetect("", "", False).SetRemoteApp(app.ID)
         Assert.Null(Registry.LocalMachine.OpenSubKey(entry))
+        Dim other As RegistryKey = Registry.LocalMachine.CreateSubKey(AllowList & "\Applications\Probe 2")
+        other.SetValue("Path", exe)
+        other.Close()
+        Call New AppDetect("", "", False).SetRemoteApp(app.ID)
+        Assert.Null(Registry.LocalMachine.OpenSubKey(AllowList & "\Applications\Probe 2"))
     End Sub
 
     <Fact>

@@ -232,7 +232,7 @@ Namespace TORBELIO.Terminal.ServerService
                         If remoteappcollection.ContainsKey(tal.AppExecutePath.ToLower) Then
                             If Not String.IsNullOrEmpty(remoteappcollection.Item(tal.AppExecutePath.ToLower)) Then
                                 'registry key name is not empty, remove from registry
-                                ClearApplicationRemoteTrust(tal.AppExecutePath)
+                                ClearApplicationRemoteTrust(tal.AppExecutePath, remoteappcollection.Item(tal.AppExecutePath.ToLower))
                             End If
                         End If
                     End If
@@ -342,7 +342,8 @@ Namespace TORBELIO.Terminal.ServerService
         ''' Mengahapus aplikasi agar menjadi non remoteapp
         ''' </summary>
         ''' <param name="AppPath">folder full path</param>
-        Public Function ClearApplicationRemoteTrust(ByVal AppPath As String) As Integer
+        ''' <param name="KeyName">name of the allow-list entry; without it, the file name of AppPath</param>
+        Public Function ClearApplicationRemoteTrust(ByVal AppPath As String, Optional ByVal KeyName As String = Nothing) As Integer
 
             Dim hasil As Integer = 0
 
@@ -355,7 +356,7 @@ Namespace TORBELIO.Terminal.ServerService
 
                 If envversion >= New Version(6, 1) Then
 
-                    Dim appNameID As String = Path.GetFileNameWithoutExtension(AppPath)
+                    Dim appNameID As String = If(KeyName, Path.GetFileNameWithoutExtension(AppPath))
                     Dim rh As RegistryKey = RegistryHelper.OpenSubKey(Registry.LocalMachine, "SOFTWARE\Microsoft\Windows NT\CurrentVersion\Terminal Server\TSAppAllowList\Applications", True, IIf(RegistryHelper.g_WindowsIsX64, RegistryHelper.RegWow64Options.KEY_WOW64_64KEY, RegistryHelper.RegWow64Options.None))
 
                     If rh IsNot Nothing Then
