@@ -26,6 +26,9 @@ Public Class DataServerTests
         Assert.Equal(TerminalUser.LogonReturns.WrongUserOrPassword, TerminalUser.LogonUser("alice", "wrong", 2, 5, "127.0.0.1", "1.0"))
         Assert.Equal(TerminalUser.LogonReturns.UserLocked, TerminalUser.LogonUser("alice", "secret", 2, 5, "127.0.0.1", "1.0"))
         Assert.True(TerminalUser.GetByName("alice").UserIsLocked)
+        user("Color") = "blue"
+        Assert.True(user.DeleteUserProperty("Color"))
+        Assert.False(TerminalUser.GetByName("alice").ContainsUserProperty("Color"))
         Assert.Equal(1, TerminalUser.Delete(user.ID))
         Assert.Null(TerminalUser.GetByName("alice"))
     End Sub

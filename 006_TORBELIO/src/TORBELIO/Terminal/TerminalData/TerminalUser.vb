@@ -684,8 +684,9 @@ Public Class TerminalUser
     Public Function DeleteUserProperty(ByVal Name As String) As Boolean
         If Me._isNewDatabaseObject Then Return False
         If String.IsNullOrEmpty(Name) Then Return False
-        Dim Prop As TerminalUserProperty = CType(Me.UserProperty(Name), TerminalUserProperty)
-        If Not Prop Is Nothing Then
+        LoadUserPropertys()
+        Dim Prop As TerminalUserProperty = Nothing
+        If Me._userProperties.TryGetValue(Name, Prop) Then
             TerminalUserProperty.Delete(Prop.ID)
             Dim dummy As Boolean = Me._userProperties.Remove(Name)
             Return True
