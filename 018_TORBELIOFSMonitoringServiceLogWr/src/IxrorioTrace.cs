@@ -273,16 +273,16 @@ namespace TORBELIO.FSMonitoring.Service.LogWriter
                         // Resetting this postpones the next age pass by an hour.
                         _lastTimeFilesDelete = DateTime.Now;
 
-                        // Only the current file is deleted, so if older files alone exceed the
-                        // limit the loop ends here once that file is gone.
-                        if (!File.Exists(strFileName))
+                        // The oldest file is deleted first, so the newest trace data is kept.
+                        if (aFi.Length == 0)
                         {
                             break;
                         }
+                        Array.Sort(aFi, (a, b) => a.CreationTime.CompareTo(b.CreationTime));
 
                         try
                         {
-                            File.Delete(strFileName);
+                            File.Delete(aFi[0].FullName);
                         }
                         catch
                         {

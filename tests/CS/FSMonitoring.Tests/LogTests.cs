@@ -63,8 +63,14 @@ namespace FSMonitoring.Tests
             Assert.True(Temp.WaitFor(() => Directory.GetFiles(dir).Length == 1 && File.ReadAllLines(current = Directory.GetFiles(dir)[0]).Length == 300, 5));
             Assert.NotEqual(old, current);
 
+            string older = Path.Combine(dir, "TRC_Y2020_M01_D02_H00.TXT");
+            File.WriteAllText(older, new string('x', 1024 * 1024));
+            File.SetLastWriteTime(older, DateTime.Now.AddHours(-5));
             IxrorioTrace.DeleteBySize = true;
             IxrorioTrace.SizeLimit = 1;
+            IxrorioTrace.Info("kept");
+            Assert.True(Temp.WaitFor(() => !File.Exists(older), 5));
+            Assert.True(File.Exists(current));
             File.AppendAllText(current, new string('x', 1024 * 1024));
             IxrorioTrace.Info("more");
             Assert.True(Temp.WaitFor(() => !File.Exists(current), 5));
