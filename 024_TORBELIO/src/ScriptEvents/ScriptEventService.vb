@@ -90,7 +90,7 @@ Friend Class ScriptEventService
             If Not config.AppSettings.Settings(StringTable.GetString(8978)) Is Nothing Then _
             Boolean.TryParse(config.AppSettings.Settings(StringTable.GetString(8978)).Value, logStartupInfo)
 
-            If Not String.IsNullOrEmpty(config.AppSettings.Settings(StringTable.GetString(9019)).Value) Then _
+            If config.AppSettings.Settings(StringTable.GetString(9019)) IsNot Nothing AndAlso Not String.IsNullOrEmpty(config.AppSettings.Settings(StringTable.GetString(9019)).Value) Then _
                     dllBasePath = config.AppSettings.Settings(StringTable.GetString(9019)).Value
 
             ' With no base path configured, script DLL references resolve against the service
