@@ -271,7 +271,7 @@ Friend Class ScriptEventService
                 mailDestination.Level = Diagnostics.TraceLevel.Warning
             End If
 
-            If Not String.IsNullOrEmpty(config.AppSettings.Settings(StringTable.GetString(9802)).Value) Then _
+            If config.AppSettings.Settings(StringTable.GetString(9802)) IsNot Nothing AndAlso Not String.IsNullOrEmpty(config.AppSettings.Settings(StringTable.GetString(9802)).Value) Then _
             mailDestination.AddSetting(StringTable.GetString(9847), config.AppSettings.Settings(StringTable.GetString(9802)).Value)
 
             If Not config.AppSettings.Settings(StringTable.GetString(9874)) Is Nothing Then
