@@ -417,7 +417,7 @@ Partial Public Class Page_Default
     End Sub
 
     Private Sub logonremoteButton_Click(sender As Object, e As EventArgs) Handles logonremoteButton.Click
-        Response.Redirect("javascript:postLogonCtrl.Submit('msrc, );")
+        ClientScript.RegisterStartupScript(Me.GetType(), "logonremote", "postLogonCtrl.Submit('msrc', " & SelectItem & ");", True)
     End Sub
 
     Private Sub ServerListRepeater_ItemDataBound(sender As Object, e As System.Web.UI.WebControls.RepeaterItemEventArgs) Handles ServerListRepeater.ItemDataBound
