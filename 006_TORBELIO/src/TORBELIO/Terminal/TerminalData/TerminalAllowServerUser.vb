@@ -912,7 +912,7 @@ Public Class TerminalAllowServerUser
       DBData.Prarameter.Add("@DataID", DataID)
       DBData.Prarameter.Add("@DataStr", DataStr)
       DBData.Prarameter.Add("@ExternalUserID", ExternalUserID)
-      DBData.Prarameter.Add("@LastLogonUser", LastLogonUser)
+      DBData.Prarameter.Add("@LastLogonUser", mLastLogonUser)
       DBData.Prarameter.Add("@TermFlags", CInt(TermFlags))
       DBData.Prarameter.Add("@AppCreatePath2", AppCreatePath2)
       DBData.Prarameter.Add("@AppCreatePath1", AppCreatePath1)
