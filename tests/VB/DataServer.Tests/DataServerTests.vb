@@ -26,6 +26,8 @@ Public Class DataServerTests
         Assert.Equal(TerminalUser.LogonReturns.WrongUserOrPassword, TerminalUser.LogonUser("alice", "wrong", 2, 5, "127.0.0.1", "1.0"))
         Assert.Equal(TerminalUser.LogonReturns.UserLocked, TerminalUser.LogonUser("alice", "secret", 2, 5, "127.0.0.1", "1.0"))
         Assert.True(TerminalUser.GetByName("alice").UserIsLocked)
+        Assert.True(user.SaveToken("123456"))
+        Assert.False(New TerminalUser().SaveToken("123456"))
         user("Color") = "blue"
         Assert.True(user.DeleteUserProperty("Color"))
         Assert.False(TerminalUser.GetByName("alice").ContainsUserProperty("Color"))

@@ -1156,7 +1156,7 @@ Public Class TerminalUser
 
     End Sub
     Public Function SaveToken(ByVal Token As String) As Boolean
-        Dim retVal As Boolean = True
+        Dim retVal As Boolean = False
         If Me.IsNewDatabaseObject = False Then
             Dim db As New DataHandler
             Try
