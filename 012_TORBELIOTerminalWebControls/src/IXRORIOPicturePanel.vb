@@ -362,7 +362,7 @@ Public Class IXRORIOPicturePanel
         lotab.Style.Add("text-align", "left")
 
         If _PanelHeight.Value > 0 Then
-            lotab.Style.Add("height", _PanelHeight.ToString & "px")
+            lotab.Style.Add("height", _PanelHeight.ToString)
         End If
 
 

@@ -191,7 +191,7 @@ Public Class ControlsTests
 
     <Fact>
     Public Sub PicturePanelListsPicturesWithIdAndName()
-        Dim panel = Hosted(New PicturePanel() With {.ID = "Pictures", .DataIdField = "Id", .DataNameField = "Name", .UploadPath = "/srv/pictures"})
+        Dim panel = Hosted(New PicturePanel() With {.ID = "Pictures", .DataIdField = "Id", .DataNameField = "Name", .UploadPath = "/srv/pictures", .PanelHeight = Unit.Pixel(200)})
         Assert.Equal("/srv/pictures", panel.UploadPath)
         panel.Init()
         Dim id = Guid.NewGuid()
@@ -199,6 +199,7 @@ Public Class ControlsTests
         panel.DataBind()
         Assert.Equal(1, panel.ImageSet.Count)
         Assert.Contains("SelectItem=" & id.ToString("N"), Rendered(panel))
+        Assert.Contains("height:200px;", Rendered(panel))
     End Sub
 
     <Fact>
