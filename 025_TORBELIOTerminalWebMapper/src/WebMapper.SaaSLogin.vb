@@ -96,7 +96,7 @@ Partial Public Class WebMapper
         Dim sVersion As String = ""
         ' Only 0 (request value) and 1 (session value) read a client version. Any other value
         ' leaves it empty, which skips the check and approves the login.
-        Select Case Version
+        Select Case _AccessMode
 
             Case 0
                 sVersion = context.Request(My.Resources.IAM_ClientVersion)
