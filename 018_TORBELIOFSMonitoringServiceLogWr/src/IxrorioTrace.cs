@@ -217,7 +217,6 @@ namespace TORBELIO.FSMonitoring.Service.LogWriter
 			DirectoryInfo di = new DirectoryInfo(_tracePath);
             FileInfo[] aFi = di.GetFiles(MASK_TRACEFILE_NAME);
 			DateTime dtLimit, dtCreate;
-            string strFileName = Path.Combine(_tracePath, _traceFileName);
 
 			// Age cleanup runs at most once an hour; the size check runs only in calls between
 			// those hourly passes.
