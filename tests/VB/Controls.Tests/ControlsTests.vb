@@ -198,8 +198,9 @@ Public Class ControlsTests
         panel.DataSource = {New Picture With {.Id = id, .Name = "Sea"}, New Picture With {.Id = Guid.Empty, .Name = "None"}, New Picture With {.Id = Guid.NewGuid()}}
         panel.DataBind()
         Assert.Equal(1, panel.ImageSet.Count)
-        Assert.Contains("SelectItem=" & id.ToString("N"), Rendered(panel))
-        Assert.Contains("height:200px;", Rendered(panel))
+        Dim html = Rendered(panel)
+        Assert.Contains("SelectItem=" & id.ToString("N"), html)
+        Assert.Contains("height:200px;", html)
     End Sub
 
     <Fact>
