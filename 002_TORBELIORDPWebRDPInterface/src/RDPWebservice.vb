@@ -300,9 +300,9 @@ Public Class RDPWebService
     End Sub
 
     ''' <summary>
-    ''' This acts only when there is a session whose internal ID is set and still known to SessionServer. The ASP.NET key
-    ''' is removed before the server session. Errors are swallowed so the response can still be
-    ''' written.
+    ''' This acts only when there is a session whose internal ID is set and still known to
+    ''' SessionServer. The ASP.NET key is removed before the server session. Errors are swallowed so
+    ''' the response can still be written.
     ''' </summary>
     Private Sub DeleteCurrentSession()
         If CurrentSession IsNot Nothing AndAlso Not String.IsNullOrEmpty(CurrentSession.InternalSessionID) AndAlso SessionServer.Contains(CurrentSession.InternalSessionID) Then
