@@ -469,6 +469,7 @@ Public Class UserAuth
 
 			'Wartezeit auf Token Null und reset
 			Waittoken = 0
+			LogonDeniedCode = 0
 
 			Try
 				Dim l As New TerminalLog()

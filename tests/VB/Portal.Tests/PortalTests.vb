@@ -35,6 +35,10 @@ Public Class PortalTests
         Assert.False(String.IsNullOrEmpty(auth.CurrentSession.InternalSessionID))
         Assert.Equal(2, LogOn("anna", "wrong").LogonDeniedCode)
         Assert.Equal(1, LogOn("nobody", "secret").LogonDeniedCode)
+        ' The right password after a wrong one on the same page fills the session.
+        Dim retry As UserAuth = LogOn("anna", "wrong")
+        Assert.True(retry.LogOn(PortalHost.NewRequest("login.aspx"), "anna", "secret", False, 3, 5))
+        Assert.Equal("anna", retry.LogonUserData.NumberUser)
     End Sub
 
     <Fact>
