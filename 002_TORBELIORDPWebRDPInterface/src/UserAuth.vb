@@ -843,6 +843,7 @@ Public Class UserAuth
 							If LastToken.Equals(Token, StringComparison.OrdinalIgnoreCase) = True Then
 								LogonDeniedCode = 0
 								CurrentSession.WaitForToken = 0
+								Waittoken = 0
 
 								Return True
 							Else

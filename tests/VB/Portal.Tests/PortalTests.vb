@@ -88,6 +88,19 @@ Public Class PortalTests
     End Sub
 
     <Fact>
+    Public Sub MailedTokenFinishesTheLogOn()
+        Dim user As TerminalUser = PortalHost.NewUser("jana", "secret")
+        Assert.True(user.SaveToken("ABCD1234"))
+        HttpContext.Current = Nothing
+        Dim auth As New UserAuth()
+        ' As the master page sets them from the cookie and from the session that waits for the token.
+        auth.UserSetupID = user.SetupID
+        auth.Waittoken = 1
+        Assert.True(auth.LogonToken(PortalHost.NewRequest("login.aspx"), "abcd1234"))
+        Assert.True(auth.IsLogOn())
+    End Sub
+
+    <Fact>
     Public Sub PasswordChangeAsTheAccountPageSavesIt()
         PortalHost.NewUser("gina", "secret")
         Dim auth As UserAuth = LogOn("gina", "secret")
