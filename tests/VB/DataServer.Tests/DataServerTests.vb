@@ -31,6 +31,10 @@ Public Class DataServerTests
         user("Color") = "blue"
         Assert.True(user.DeleteUserProperty("Color"))
         Assert.False(TerminalUser.GetByName("alice").ContainsUserProperty("Color"))
+        user("Color") = "green"
+        Dim copy As TerminalUser = user.CopyUser("alice2")
+        copy("Color") = "red"
+        Assert.Equal("green", TerminalUser.GetByName("alice")("Color"))
         Assert.Equal(1, TerminalUser.Delete(user.ID))
         Assert.Null(TerminalUser.GetByName("alice"))
     End Sub

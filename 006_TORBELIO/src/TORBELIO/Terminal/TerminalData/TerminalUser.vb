@@ -276,6 +276,8 @@ Public Class TerminalUser
         For Each myField As System.Reflection.FieldInfo In GetType(TerminalUser).GetFields(Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic)
             myField.SetValue(CLoned, myField.GetValue(Me))
         Next
+        ' The copy reads its own properties on first use instead of sharing this user's.
+        CLoned._userProperties = Nothing
         Return CLoned
     End Function
     Public Enum LogonReturns
