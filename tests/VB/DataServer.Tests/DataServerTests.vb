@@ -35,6 +35,8 @@ Public Class DataServerTests
         Dim copy As TerminalUser = user.CopyUser("alice2")
         copy("Color") = "red"
         Assert.Equal("green", TerminalUser.GetByName("alice")("Color"))
+        user("Home") = New Uri("http://example.org/")
+        Assert.Equal("example.org", Assert.IsType(Of Uri)(TerminalUser.GetByName("alice")("Home")).Host)
         Assert.Equal(1, TerminalUser.Delete(user.ID))
         Assert.Null(TerminalUser.GetByName("alice"))
     End Sub

@@ -350,7 +350,8 @@ Public Class TerminalUserProperty
                If Not String.IsNullOrEmpty(_PropertyType) Then
                   Dim t As Type
                   ' False makes an unknown name yield Nothing instead of throwing. A name without
-                  ' an assembly is searched only in the calling assembly and mscorlib.
+                  ' an assembly (as older rows hold) is searched only in the calling assembly and
+                  ' mscorlib.
                   t = System.Type.GetType(_PropertyType, False)
                   If Not t Is Nothing Then
                      Dim tc As ComponentModel.TypeConverter = ComponentModel.TypeDescriptor.GetConverter(t)
@@ -368,11 +369,11 @@ Public Class TerminalUserProperty
       Set(ByVal Value As Object)
          If Not Value Is Nothing Then
             ' Nothing, or a value with no string conversion, leaves both fields unchanged. The
-            ' type name comes from the runtime type, not the declared one.
+            ' type name comes from the runtime type, not the declared one, and names its assembly.
             Dim tc As ComponentModel.TypeConverter = ComponentModel.TypeDescriptor.GetConverter(Value)
             If tc.CanConvertTo(GetType(String)) Then
                _PropertyValue = CStr(tc.ConvertTo(Value, GetType(String)))
-               _PropertyType = Value.GetType.FullName
+               _PropertyType = Value.GetType.AssemblyQualifiedName
             End If
          End If
       End Set
