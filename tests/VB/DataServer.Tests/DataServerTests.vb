@@ -21,6 +21,10 @@ Public Class DataServerTests
     Public Sub LogonUserAcceptsThePasswordRefusesAWrongOneAndLocksAfterMaxRetry()
         Dim user As TerminalUser = NewUser("alice")
         Assert.Equal("secret", user.Password)
+        user.CreatedByUser = "admin"
+        user.Save()
+        NewUser("bea")
+        Assert.Equal("alice", Assert.Single(TerminalUser.GetListEnable("admin")).NumberUser)
         Assert.Equal(TerminalUser.LogonReturns.OK, TerminalUser.LogonUser("alice", "secret", 2, 5, "127.0.0.1", "1.0"))
         Assert.Equal(TerminalUser.LogonReturns.WrongUserOrPassword, TerminalUser.LogonUser("alice", "wrong", 2, 5, "127.0.0.1", "1.0"))
         Assert.Equal(TerminalUser.LogonReturns.WrongUserOrPassword, TerminalUser.LogonUser("alice", "wrong", 2, 5, "127.0.0.1", "1.0"))

@@ -755,7 +755,7 @@ Public Class TerminalUser
         Dim Data As DataTable = Nothing
         Dim db As New DataHandler
         Try
-            db.CommandText = "select * from TV_User where Enabled=1"
+            db.CommandText = "select * from TV_User where Enabled=1 and CreatedByUser = @CreatedByUser"
             db.Prarameter.Add("@CreatedByUser", ByUser)
             Data = db.ExecuteReader()
             If Not Data Is Nothing Then
