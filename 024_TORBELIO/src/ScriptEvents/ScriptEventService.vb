@@ -703,8 +703,8 @@ Friend Class ScriptEventService
         Dim result As String = ""
         Try
 
-            ' The ExecuteResult passed in by reference keeps the caller's value if an exception
-            ' occurs before Execute returns.
+            ' An exception sets the ExecuteResult passed in by reference to -1, so the caller
+            ' marks the event Error.
             Dim host As New TORBELIO.ScriptingHost.ScriptHost(Scriptlang)
             host.DLLBasePath = dllBasePath
 
@@ -779,6 +779,7 @@ Friend Class ScriptEventService
             End If
 
         Catch ex As Exception
+            ExecuteResult = -1
             SystemLog.LogException(StringTable.GetString(12135), ex)
         End Try
         Return result
