@@ -1901,8 +1901,8 @@ Imports System.Web.UI.HtmlControls
                 PageCount = mydataSource.PageCount
                 If Me.CurrentPage > PageCount Then Me.CurrentPage = PageCount : mydataSource.CurrentPageIndex = Me.CurrentPage - 1
                 ' Applies the identity match found above if it survived filtering. SelectIndex
-                ' then holds its position in the whole filtered, sorted list, not its position
-                ' within the page.
+                ' first holds its position in the whole filtered, sorted list, and then its row on
+                ' the page, as a clicked row sets it.
                 If Not (tmpSelectItem Is Nothing) AndAlso _DataList.Contains(tmpSelectItem) Then
                     Me.SelectIndex = _DataList.IndexOf(tmpSelectItem)
                     tmpSelectItem = Nothing
@@ -1917,7 +1917,8 @@ Imports System.Web.UI.HtmlControls
                     End If
                     ' Turns the index into the whole filtered list into a row index on the page
                     ' shown.
-                    _DataRepeater.SelectedIndex = Me.SelectIndex - (pageS * mydataSource.CurrentPageIndex)
+                    Me.SelectIndex -= pageS * mydataSource.CurrentPageIndex
+                    _DataRepeater.SelectedIndex = Me.SelectIndex
                 ElseIf _DataList.Count > 0 AndAlso Me.SelectIndex = -1 AndAlso AutoSelectFirst Then
                     NeedSelectFirst = True
                     Me.SelectIndex = 0

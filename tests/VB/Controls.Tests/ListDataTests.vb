@@ -93,5 +93,14 @@ Public Class ListDataTests
         list.DataBind()
         list.RaisePostBackEvent("Select=1")
         Assert.Equal("Emil", CType(list.SelectItem, Person).Name)
+        ' An item selected by identity on the third page stays selected when the list is bound again.
+        Dim paged As New HostedList(4) With {.DataIdentyField = "Name"}
+        paged.DataSortDirection = ComponentModel.ListSortDirection.Ascending
+        paged.DataBind()
+        paged.SelectByIdenty(New Person With {.Name = "Zoe"})
+        Assert.Equal(3, paged.CurrentPage)
+        Assert.Equal("Zoe", CType(paged.SelectItem, Person).Name)
+        paged.DataBind()
+        Assert.Equal("Zoe", CType(paged.SelectItem, Person).Name)
     End Sub
 End Class
