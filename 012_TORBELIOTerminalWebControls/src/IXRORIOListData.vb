@@ -1837,8 +1837,8 @@ Imports System.Web.UI.HtmlControls
                     ' e.g. "  apple" gives "A". A key that is not in _LetterData (punctuation,
                     ' accented letters, or digits when the number list is off) enables no button.
                     ' Its item is listed only in ALL mode or when SelectedLetter equals that
-                    ' character.
-                    Dim myKey As String = sdatakey.Trim.Substring(0, 1).ToUpper
+                    ' character. Text of only spaces gives an empty key.
+                    Dim myKey As String = Microsoft.VisualBasic.Left(sdatakey.Trim, 1).ToUpper
 
 
                     If Not (String.IsNullOrEmpty(myKey)) AndAlso (Me._LetterData.ContainsKey(myKey)) Then

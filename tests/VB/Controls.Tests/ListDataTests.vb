@@ -69,6 +69,9 @@ Public Class ListDataTests
         Dim list As New HostedList()
         list.SelectedLetter = "7"
         Assert.Equal("7up", Shown(list))
+        list.DataSource = {New Person With {.Name = "   "}, New Person With {.Name = "Anna"}}
+        list.SelectedLetter = "ALL"
+        Assert.Contains("   ", list.Rows)
     End Sub
 
     <Fact>
