@@ -229,8 +229,8 @@ Public Class IXRORIOPicturePanel
     ''' <returns>ArrayList containing all ImageItem object</returns>
     Public ReadOnly Property ImageSet() As System.Collections.IList
         Get
-            ' The list is created on first use. Each PerformDataBinding call appends to it, and
-            ' nothing in this class removes items.
+            ' The list is created on first use. Each PerformDataBinding call with data fills it
+            ' anew.
             If alImageSet Is Nothing Then
                 alImageSet = New System.Collections.ArrayList
             End If
@@ -511,6 +511,7 @@ Public Class IXRORIOPicturePanel
 
         MyBase.PerformDataBinding(retrievedData)
         If Not retrievedData Is Nothing Then
+            Me.ImageSet.Clear()
 
 
             Dim obj As Object

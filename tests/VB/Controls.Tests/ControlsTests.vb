@@ -197,6 +197,7 @@ Public Class ControlsTests
         Dim id = Guid.NewGuid()
         panel.DataSource = {New Picture With {.Id = id, .Name = "Sea"}, New Picture With {.Id = Guid.Empty, .Name = "None"}, New Picture With {.Id = Guid.NewGuid()}}
         panel.DataBind()
+        panel.DataBind()
         Assert.Equal(1, panel.ImageSet.Count)
         Dim html = Rendered(panel)
         Assert.Contains("SelectItem=" & id.ToString("N"), html)
