@@ -468,6 +468,11 @@ Public Class IXRORIOPicturePanel
         BuildControls()
     End Sub
 
+    Private Sub IXRORIOPicturePanel_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        ' The picture links are created only while the list is bound, so a postback binds it again.
+        If Page.IsPostBack AndAlso DoDataSource() Then Me.DataBind()
+    End Sub
+
     Protected Overrides Sub PerformSelect()
         ' Call OnDataBinding here if bound to a data source using the
         ' DataSource property (instead of a DataSourceID), because the

@@ -182,6 +182,9 @@ Public Class ControlsTests
         Public Overloads Sub Init()
             OnInit(EventArgs.Empty)
         End Sub
+        Public Sub Loaded()
+            OnLoad(EventArgs.Empty)
+        End Sub
     End Class
 
     Public Class Picture
@@ -210,6 +213,10 @@ Public Class ControlsTests
         panel.Init()
         Dim id = Guid.NewGuid()
         AddHandler panel.RequestDataSource, Sub() panel.DataSource = {New Picture With {.Id = Guid.NewGuid(), .Name = "Sea"}, New Picture With {.Id = id, .Name = "Hill"}}
+        ' Any postback (marked as the page marks a posted form) lists the pictures again.
+        GetType(Page).GetField("isPostBack", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(panel.Page, True)
+        panel.Loaded()
+        Assert.Contains("<span>Sea</span>", Rendered(panel))
         panel.RaisePostBackEvent("SelectItem=" & id.ToString("N"))
         Dim html = Rendered(panel)
         Assert.Matches("<a [^>]*class=""chosen""[^>]*SelectItem=" & id.ToString("N") & "[^>]*><span>Hill</span></a>", html)
