@@ -247,9 +247,9 @@ Partial Public Class Page_Default
                     ' directly as the image URL.
                     d.ImageData = GlobalFunc.IconToPngBase64(d.IconData, New System.Drawing.Size(32, 32))
 
-                    ' Tables without a PlugInClass column leave PlugClass empty. When the column
-                    ' exists, CStr does not accept DBNull, so each row needs a value there.
-                    If tbl.Columns.Contains("PlugInClass") Then
+                    ' Tables without a PlugInClass column, and rows with a null there, leave
+                    ' PlugClass empty.
+                    If tbl.Columns.Contains("PlugInClass") AndAlso Not row.IsNull("PlugInClass") Then
                         d.PlugClass = CStr(row("PlugInClass"))
                     End If
 
