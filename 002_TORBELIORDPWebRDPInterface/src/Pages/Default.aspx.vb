@@ -122,12 +122,12 @@ Partial Public Class Page_Default
         sb.AppendLine("})")
 
         sb.AppendLine("if ($('#" + OpenNewWin.ClientID + "').is(':checked')) {")
-        sb.AppendLine("$('.trreddialog').addClass('aspNetDisabled')")
+        sb.AppendLine("$('.trreddialog').removeClass('aspNetDisabled')")
 
         sb.AppendLine("} else {")
 
-        sb.AppendLine("if ($('#" + OpenNewWin.ClientID + "').is(':checked')) {")
-        sb.AppendLine("$('.trreddialog').removeClass('aspNetDisabled')")
+        sb.AppendLine("if (!$('#" + OpenNewWin.ClientID + "').is(':checked')) {")
+        sb.AppendLine("$('.trreddialog').addClass('aspNetDisabled')")
 
         sb.AppendLine("}") 'ENDE IF
         sb.AppendLine("}")
