@@ -63,7 +63,7 @@ Public Class CookieRealData
                         End If
                     Else
                         Dim LanguageQuality As Double = 0
-                        If Not Double.TryParse(tmp(1).Replace("q=", "").Replace(".", ","), LanguageQuality) Then
+                        If Not Double.TryParse(tmp(1).Replace("q=", ""), System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, LanguageQuality) Then
                             Continue For
                         End If
                         If LanguageTable.ContainsKey(1D - LanguageQuality) = True Then

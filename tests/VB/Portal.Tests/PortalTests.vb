@@ -140,12 +140,15 @@ Public Class PortalTests
     Private Class AgentRequest
         Inherits Hosting.SimpleWorkerRequest
         Private ReadOnly _Agent As String
-        Public Sub New(ByVal agent As String)
+        Private ReadOnly _Languages As String
+        Public Sub New(ByVal agent As String, Optional ByVal languages As String = Nothing)
             MyBase.New("default.aspx", "", New StringWriter())
             _Agent = agent
+            _Languages = languages
         End Sub
         Public Overrides Function GetKnownRequestHeader(ByVal index As Integer) As String
             If index = HeaderUserAgent Then Return _Agent
+            If index = HeaderAcceptLanguage Then Return _Languages
             Return MyBase.GetKnownRequestHeader(index)
         End Function
     End Class
@@ -154,6 +157,11 @@ Public Class PortalTests
     Public Sub BrowserDefinitionsExcludeAnOldBrowser()
         Assert.False(GlobalFunc.GetBrowser(New HttpContext(New AgentRequest("Mozilla/4.0 (compatible; MSIE 8.0; Windows NT 6.1; Trident/4.0)"))).IsSupported)
         Assert.True(GlobalFunc.GetBrowser(New HttpContext(New AgentRequest("Mozilla/5.0 (X11; Linux x86_64) Epiphany/44"))).IsSupported)
+    End Sub
+
+    <Fact>
+    Public Sub BrowserLanguageOfTheHighestQualityIsTaken()
+        Assert.Equal(1031, New Session.CookieRealData(New HttpContext(New AgentRequest("Mozilla/5.0", "de-DE,en-US;q=0.8"))).Data.LanguageID)
     End Sub
     <Fact>
     Public Sub HelpPageShowsTheItemsOfTheHelpFile()
