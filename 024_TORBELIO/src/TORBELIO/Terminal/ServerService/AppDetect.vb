@@ -398,9 +398,8 @@ Namespace TORBELIO.Terminal.ServerService
                 SF.WriteLog("appdetect.startdetect", "Start")
 
                 Dim remoteAppList As New List(Of String)
-                ' Unlike SetRemoteApp, these reads use the process's default registry view without
-                ' the 64-bit option.
-                Dim rsk As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Windows NT\CurrentVersion\Terminal Server\TSAppAllowList\Applications", False)
+                ' As in SetRemoteApp, these reads use the 64-bit view on 64-bit Windows.
+                Dim rsk As RegistryKey = RegistryHelper.OpenSubKey(Registry.LocalMachine, "SOFTWARE\Microsoft\Windows NT\CurrentVersion\Terminal Server\TSAppAllowList\Applications", False, IIf(RegistryHelper.g_WindowsIsX64, RegistryHelper.RegWow64Options.KEY_WOW64_64KEY, RegistryHelper.RegWow64Options.None))
                 If rsk IsNot Nothing Then
 
                     'list subkey
@@ -409,7 +408,7 @@ Namespace TORBELIO.Terminal.ServerService
 
                     For Each rk In rk_list
                         'search rk
-                        rsk = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Windows NT\CurrentVersion\Terminal Server\TSAppAllowList\Applications\" & rk, False)
+                        rsk = RegistryHelper.OpenSubKey(Registry.LocalMachine, "SOFTWARE\Microsoft\Windows NT\CurrentVersion\Terminal Server\TSAppAllowList\Applications\" & rk, False, IIf(RegistryHelper.g_WindowsIsX64, RegistryHelper.RegWow64Options.KEY_WOW64_64KEY, RegistryHelper.RegWow64Options.None))
                         If rsk IsNot Nothing Then
                             'get registry
                             Dim strpath As String = rsk.GetValue("Path", "").ToString.ToLower
