@@ -132,6 +132,7 @@ namespace TORBELIO.FSMonitoring.Service
         /// </summary>
         private void LogDeleted(LogRecord record)
         {
+            lock (_deleted)
             if (_deleted.ContainsKey(record.Path))
             {
                 record.RequestID = DELETED;
@@ -545,6 +546,8 @@ namespace TORBELIO.FSMonitoring.Service
             // deletes that could be logged are remembered.
             bool includeResult = this.IsIncluded(path, true);
             bool excludeResult = this.IsIncluded(path, false);
+            // The timer thread reads and removes entries while watcher threads add them.
+            lock (_deleted)
             if (includeResult && !excludeResult)
             {
                 // Keeps the pending-delete set small: when it reaches 5 entries it is emptied
@@ -608,7 +611,7 @@ namespace TORBELIO.FSMonitoring.Service
                 _logType = value;
                 // Pending deletions are dropped when the log type changes, so a delete seen under
                 // the old setting is not reported under the new one.
-                _deleted.Clear();
+                lock (_deleted) _deleted.Clear();
                 if(_logType != LogType.All && (_logType & LogType.Delete) == LogType.Delete) SetDeleteWatcher(true);
                 Settings.Instance.LogType = _logType;
                 // The filter is sent to the driver again only when a device handle is open.
