@@ -1791,8 +1791,8 @@ Imports System.Web.UI.HtmlControls
                     Dim actvalue As Object = DataBinder.GetPropertyValue(itm, DataIdentyField)
                     Dim selvalue As Object = DataBinder.GetPropertyValue(SelectIdent, DataIdentyField)
                     ' Both values must have exactly the same runtime type, so an Integer identity
-                    ' does not match a Long with the same number.
-                    If actvalue.GetType.Equals(selvalue.GetType) AndAlso selvalue.Equals(actvalue) Then
+                    ' does not match a Long with the same number. A null identity matches nothing.
+                    If actvalue IsNot Nothing AndAlso selvalue IsNot Nothing AndAlso actvalue.GetType.Equals(selvalue.GetType) AndAlso selvalue.Equals(actvalue) Then
                         tmpSelectItem = itm
                         If _AllowInlineScrolling AndAlso Not String.IsNullOrEmpty(ItemIDTemplate) Then
                             ' Example: ItemIDTemplate "row_%ID%" with identity 42 gives the client

@@ -105,5 +105,9 @@ Public Class ListDataTests
         Assert.Equal("Zoe", CType(paged.SelectItem, Person).Name)
         paged.DataBind()
         Assert.Equal("Zoe", CType(paged.SelectItem, Person).Name)
+        ' A row without an identity is passed over.
+        paged.DataSource = {New Person, New Person With {.Name = "Zoe"}}
+        paged.SelectByIdenty(New Person With {.Name = "Zoe"})
+        Assert.Equal("Zoe", CType(paged.SelectItem, Person).Name)
     End Sub
 End Class
